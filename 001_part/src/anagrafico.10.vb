@@ -1,0 +1,187 @@
+Partial Public Class anagrafico
+
+	Partial Public Class _FormScelte6
+		Inherits System.Windows.Forms.Form
+
+		Public quale As Object
+		Public RecRicerca As Object
+		Public Ritorno As Object
+
+		Public Property GRIGLIA_CELLDOUBLECLICK() As Object
+			Get
+			End Get
+			Set(ByVal GRIGLIA_CELLDOUBLECLICK_row As Object)
+				Dim table As Object = GRIGLIA_CELLDOUBLECLICK_row(0)
+				Dim colname As Object = GRIGLIA_CELLDOUBLECLICK_row(1)
+
+
+				' Ticket 1 covers the whole handler, and the ticket 2 queries run inside it.
+				' Ticket 1 is released only after the dialog is closed.
+				InternalReflection.RT_WaitForMyTurnTicketStacker(1)
+
+				' Any other value of quale fills no record, leaves Ritorno as it was, and still
+				' closes the dialog.
+				Select Case RecRicerca.quale
+
+						'####################################################
+					Case "Anagrafico"
+						' The record is returned even when no row matches, so the caller can get
+						' one with no values loaded.
+						Dim rec1 As New ___1gTabAnagrafica
+
+						Dim cmd1 As Object
+						Dim passedRowsAffected As Integer
+
+
+						InternalReflection.RT_WaitForMyTurnTicketStacker(2)
+						InternalReflection.AutoCloseNewSql("DBDEMO")
+						'======================================================
+
+						passedRowsAffected = 0
+
+						InternalReflection.SetSQLState(True)
+
+						Try
+							Dim HH0000 As Boolean = True
+							If DBDEMO.State <> ConnectionState.Open Then
+								DBDEMO.Open()
+								HH0000 = False
+							End If
+
+							'=============================================================================
+							Dim HH1451 As Boolean = True
+							cmd1 = DBDEMO.CreateCommand
+							cmd1.CommandText = "Select *, Cognome+ ' '+ Nome as DesAnagrafico From TabAnagrafica Where Codice= @Par1 "
+							cmd1.Connection = DBDEMO
+
+							InternalReflection.Setinaddparameter(True)
+
+							' The code comes from the grid's selected row and is passed as a
+							' parameter, not concatenated into the SQL.
+							InternalReflection.AddParameter(cmd1, "@Par1", InternalReflection.GetObjectContainer("FormScelte.griglia").Get_SelectedItem("Codice"), "Microsoft")
+							InternalReflection.Setinaddparameter(False)
+
+							Dim chiamante21 As New DataSet()
+
+							RowsAffected = InternalReflection.ExecuteQuery("DBDEMO", cmd1, chiamante21)
+
+
+							Dim rsTabAnagrafica As DataSet = chiamante21
+							RowsAffected = 0
+
+							passedRowsAffected = 0
+							' Only the first row is copied. With zero rows the record stays
+							' unfilled.
+							If rsTabAnagrafica.Tables(0).Rows.Count > 0 Then
+								RowsAffected = rsTabAnagrafica.Tables(0).Rows.Count
+								passedRowsAffected = rsTabAnagrafica.Tables(0).Rows.Count
+
+								InternalReflection.Let_Value_TableRow(rec1, rsTabAnagrafica.Tables(0), 0)
+							End If
+
+							If HH1451 = False Then DBDEMO.Close()
+							'============================================================================
+
+							'=================================================
+
+
+						Catch chiamante20 As Exception   'errore trappola
+
+							Dim ee As Exception = chiamante20
+
+							' The error is shown and then swallowed, so execution goes on to the
+							' state reset and ticket release below. The caller still gets an empty
+							' record.
+							MsgBox(ee.Message.ToString)
+						End Try
+
+						' This runs on both success and error, because the Catch above does not
+						' rethrow.
+						InternalReflection.SetSQLState(False)
+						InternalReflection.RT_TurnTicketStackerCompleted(2)
+						'======================================================
+
+						Ritorno = rec1
+
+						'####################################################
+					Case "TipoMovimenti"
+						Dim rec1 As New ___2gTabTipoMovimenti
+
+						Dim cmd1 As Object
+						Dim passedRowsAffected As Integer
+
+
+						InternalReflection.RT_WaitForMyTurnTicketStacker(2)
+						InternalReflection.AutoCloseNewSql("DBDEMO")
+						'======================================================
+
+						passedRowsAffected = 0
+
+						InternalReflection.SetSQLState(True)
+
+						Try
+							Dim HH0000 As Boolean = True
+							If DBDEMO.State <> ConnectionState.Open Then
+								DBDEMO.Open()
+								HH0000 = False
+							End If
+
+							'=============================================================================
+							Dim HH2283 As Boolean = True
+							cmd1 = DBDEMO.CreateCommand
+							cmd1.CommandText = "Select * From TabTipoMovimenti Where CodiceMov= @Par1 "
+							cmd1.Connection = DBDEMO
+
+							InternalReflection.Setinaddparameter(True)
+
+							' The grid value is read from the CodiceMov column, matching the WHERE
+							' clause.
+							InternalReflection.AddParameter(cmd1, "@Par1", InternalReflection.GetObjectContainer("FormScelte.griglia").Get_SelectedItem("CodiceMov"), "Microsoft")
+							InternalReflection.Setinaddparameter(False)
+
+							Dim chiamante22 As New DataSet()
+
+							RowsAffected = InternalReflection.ExecuteQuery("DBDEMO", cmd1, chiamante22)
+
+
+							Dim rsTabTipoMovimenti As DataSet = chiamante22
+							RowsAffected = 0
+
+							passedRowsAffected = 0
+							If rsTabTipoMovimenti.Tables(0).Rows.Count > 0 Then
+								RowsAffected = rsTabTipoMovimenti.Tables(0).Rows.Count
+								passedRowsAffected = rsTabTipoMovimenti.Tables(0).Rows.Count
+
+								InternalReflection.Let_Value_TableRow(rec1, rsTabTipoMovimenti.Tables(0), 0)
+							End If
+
+							If HH2283 = False Then DBDEMO.Close()
+							'============================================================================
+
+							'=================================================
+
+
+						Catch chiamante20 As Exception   'errore trappola
+
+							Dim ee As Exception = chiamante20
+
+							MsgBox(ee.Message.ToString)
+						End Try
+
+						InternalReflection.SetSQLState(False)
+						InternalReflection.RT_TurnTicketStackerCompleted(2)
+						'======================================================
+
+
+						Ritorno = rec1
+				End Select
+
+				' The dialog closes only after Ritorno has been set for the caller.
+				InternalReflection.GetObjectContainer("FormScelte").Close()
+				InternalReflection.RT_TurnTicketStackerCompleted(1)
+			End Set
+		End Property
+
+	End Class
+
+End Class
