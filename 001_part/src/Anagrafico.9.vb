@@ -196,7 +196,7 @@ Partial Public Class anagrafico
 		''' </summary>
 		Public Sub AggiornaGriglia(Optional ByVal __SubroutineID As Integer = 7, Optional ByVal __TicketID As Integer = Nothing)
 			' ### wfm:AggiornaGriglia ###
-			Call InternalReflection.GetObjectContainer("FormMovimenti.griglia").RefreshDataSource(__ISqlOperator5("DATASET", "SELECT TabMovimenti.Progressivo, TabMovimenti.DataMov, " & "TabMovimenti.CodiceMov, TabAnagrafica.Cognome, TabAnagrafica.Nome " & "FROM( TabMovimenti INNER JOIN TabTipoMovimenti ON " & "TabMovimenti.CodiceMov= TabTipoMovimenti.CodiceMov) " & "INNER JOIN TabAnagrafica ON " & "TabMovimenti.Codice= TabAnagrafica.Codice"))
+			Call InternalReflection.GetObjectContainer("FormMovimenti.griglia").RefreshDataSource(__ISqlOperator5("DATASET", "SELECT TabMovimenti.Progressivo, TabMovimenti.DataMov, " & "TabMovimenti.CodiceMov, TabAnagrafica.Cognome, TabAnagrafica.Nome " & "FROM( TabMovimenti INNER JOIN TabTipoMovimenti ON " & "TabMovimenti.CodiceMov= TabTipoMovimenti.CodiceMov) " & "INNER JOIN TabAnagrafica ON " & "TabMovimenti.Codice= TabAnagrafica.Codice", New Object() {}))
 		End Sub
 
 	End Class

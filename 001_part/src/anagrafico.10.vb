@@ -3,9 +3,31 @@ Partial Public Class anagrafico
 	Partial Public Class _FormScelte6
 		Inherits System.Windows.Forms.Form
 
+		Public MyParent As Object
+		Public MyFillCollection As New Collection
+		Public MyFillNameCollection As New Collection
+		Public MyThreadsToKill As New Collection
+		Public __MyTimer As New System.Windows.Forms.Timer
+		Public Scelta As Object
 		Public quale As Object
+		Public descrizione As Object
+		Public Ricerca As Object
+		Public Codice1 As Integer
+		Public Codice2 As Integer
 		Public RecRicerca As Object
 		Public Ritorno As Object
+		Public Sub __MyInterval()
+			Me.TopMost = True
+			Me.__MyTimer.Enabled = False
+			Me.BringToFront()
+			Application.DoEvents()
+		End Sub
+		Public Sub New()
+			MyParent = Me
+			Me.Name = "FormScelte"
+			Me.__MyTimer.Interval = 1000
+			AddHandler __MyTimer.Tick, AddressOf __MyInterval
+		End Sub
 
 		Public Property GRIGLIA_CELLDOUBLECLICK() As Object
 			Get
@@ -182,6 +204,49 @@ Partial Public Class anagrafico
 			End Set
 		End Property
 
+	End Class
+
+	Public Class ___9RecRicerca
+		Public MyForms As New Collection
+		Public _Default_quale As String = ""
+		Public _Default_parametro As String = ""
+		Private _quale As String
+		Private _parametro As String
+		Public __Fields As String = "quale|parametro"
+
+		Public Property quale() As String
+			Get
+				Return _quale
+			End Get
+			Set(ByVal Value As String)
+				_quale = Value
+				gInternalReflection.RefreshFromClass(MyForms)
+			End Set
+		End Property
+		Public Property parametro() As String
+			Get
+				Return _parametro
+			End Get
+			Set(ByVal Value As String)
+				_parametro = Value
+				gInternalReflection.RefreshFromClass(MyForms)
+			End Set
+		End Property
+
+		Public Sub Initialize()
+			_quale = _Default_quale
+			_parametro = _Default_parametro
+			If Not IsNothing(gInternalReflection) Then gInternalReflection.RefreshFromClass(MyForms)
+		End Sub
+		Public Sub New()
+			Initialize()
+		End Sub
+		Public Sub InitClever()
+
+		End Sub
+		Public Function RecordName() As String
+			RecordName = "RecRicerca"
+		End Function
 	End Class
 
 End Class

@@ -143,7 +143,7 @@ Partial Public Class anagrafico
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
                 ' The check uses the bound record's code, not Value(0). A count above zero means
                 ' the code already exists, so it is cleared and focus returns to the field.
-                If __ISqlOperator1("", "select * from TabAnagrafica where Codice= @Par1 ", cTabAnagrafica.Codice) > 0 Then
+                If __ISqlOperator1("", "select * from TabAnagrafica where Codice= @Par1 ", New Object() {cTabAnagrafica.Codice}) > 0 Then
                     MsgBox("Codice duplicato!")
                     cTabAnagrafica.Codice = ""
                     InternalReflection.GetObjectContainer("FormAnag.Codice").FocusField()

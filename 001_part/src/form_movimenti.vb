@@ -111,7 +111,7 @@ Partial Public Class _FormMovimenti5
 
             InternalReflection.RT_TurnTicketStackerCompleted(2)
             cTabMovimenti.Codice = cTabAnagrafica.Codice
-            cTabMovimenti.DesAnagrafico = cTabAnagrafica.Nome + " " + cTabAnagrafica.Nome
+            cTabMovimenti.DesAnagrafico = cTabAnagrafica.Cognome + " " + cTabAnagrafica.Nome
 
             InternalReflection.RT_TurnTicketStackerCompleted(1)
         End Set
@@ -137,7 +137,7 @@ Partial Public Class _FormMovimenti5
                 ' copied into cTabAnagrafica.
                 InternalReflection.Let_Value_Record(cTabAnagrafica, Scelta("Anagrafico", "Anagrafiche", cTabMovimenti.DesAnagrafico, 0, 0, 8, 0))
                 cTabMovimenti.Codice = cTabAnagrafica.Codice
-                cTabMovimenti.DesAnagrafico = cTabAnagrafica.Nome + " " + cTabAnagrafica.Nome
+                cTabMovimenti.DesAnagrafico = cTabAnagrafica.Cognome + " " + cTabAnagrafica.Nome
             End If               'If evt.KeyCode = Keys.f8 Then
 
             InternalReflection.RT_TurnTicketStackerCompleted(1)

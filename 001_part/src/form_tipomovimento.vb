@@ -86,7 +86,7 @@ Partial Public Class _FormTipoMov4
     End Property
     Public Sub AggiornaGriglia(Optional ByVal __SubroutineID As Integer = 5, Optional ByVal __TicketID As Integer = 0)
         ' The grid is rebuilt from the table and ordered by description.
-        InternalReflection.GetObjectContainer("FormTipoMov.griglia").RefreshDataSource(__ISqlOperator4("DATASET", "Select CodiceMov, DesMovimento, TipoMov from TabTipoMovimenti order by DesMovimento"))                                                                                         'Fine Mettere il dataset in una griglia
+        InternalReflection.GetObjectContainer("FormTipoMov.griglia").RefreshDataSource(__ISqlOperator4("DATASET", "Select CodiceMov, DesMovimento, TipoMov from TabTipoMovimenti order by DesMovimento", New Object() {}))                                                                                         'Fine Mettere il dataset in una griglia
     End Sub
 End Class
 End Class

@@ -27,7 +27,7 @@ Partial Public Class documental
 
                     ' The category is inserted only when no row has that exact name, so picking an
                     ' existing one never adds a duplicate.
-                    If __ISqlOperator4("", "select count( *) from TabCategorie where Categoria= @Par1 ", lTabDocumenti.Categoria) = 0 Then
+                    If __ISqlOperator4("", "select count( *) from TabCategorie where Categoria= @Par1 ", New Object() {lTabDocumenti.Categoria}) = 0 Then
 
                         InternalReflection.RT_WaitForMyTurnTicketStacker(2)
 
@@ -68,7 +68,7 @@ Partial Public Class documental
 
                     ' The ID is read back by name, so this covers both an existing category and
                     ' one just inserted.
-                    lTabDocumenti.IDCategoria = __ISqlOperator5("INTEGER", "select ID from TabCategorie where Categoria= @Par1 ", lTabDocumenti.Categoria)
+                    lTabDocumenti.IDCategoria = __ISqlOperator5("INTEGER", "select ID from TabCategorie where Categoria= @Par1 ", New Object() {lTabDocumenti.Categoria})
 
                     'Qui lavoro anche con i file originali
                     System.IO.File.Copy(lTabDocumenti.PercorsoOriginale, RecINI.FileIn & "\" & lTabDocumenti.Titolo, True)
@@ -196,7 +196,7 @@ Partial Public Class documental
             InternalReflection.GetObjectContainer("fGesSingleDoc.griglia").RefreshDataSource( _
             __ISqlOperator6("DATASET", _
             "select * from TabCategorie where Categoria like @Par1  order by Categoria", _
-            ricerca))
+            New Object() {ricerca}))
 
         End Sub
     End Class
@@ -208,7 +208,8 @@ End Class
 Partial Public Class documental
 
     Partial Class ___20RecDocumenti
-        Public MyForms As Collection
+        Public MyForms As New Collection
+        Public __Fields As String = "SiNo|ID|Titolo|DataUltimaMod|Annotazioni"
         Private _SiNo As Boolean
         Public _Default_SiNo As Boolean
         Private _ID As Integer

@@ -283,48 +283,6 @@ Partial Public Class documental
             Return String.Equals(IO.Path.GetFileName(Nome), Nome, StringComparison.Ordinal)
         End Function
 
-        Public Class ___22RecInp
-            Public MyForms As New Collection
-
-            ''' <summary>
-            ''' With no folder chosen, copies go to the same Temp folder used for opening.
-            ''' </summary>
-            Public _Default_CopiaIn As String = "Temp"
-            Private _CopiaIn As String
-            Public Property CopiaIn As String
-                Get
-                    CopiaIn = _CopiaIn
-                End Get
-                Set(ByVal Value As String)
-                    ' Every assignment refreshes the bound forms so they show the new folder.
-                    _CopiaIn = Value
-
-                    gInternalReflection.RefreshFromClass(MyForms)
-                End Set
-            End Property
-            Public Sub Initialize()
-                _CopiaIn = _Default_CopiaIn
-
-
-                If Not IsNothing(gInternalReflection) Then
-                    gInternalReflection.RefreshFromClass(MyForms)
-                End If
-            End Sub
-            Public __Fields As String = "CopiaIn"
-
-            Public Sub New()
-                Call Initialize()
-            End Sub
-
-            Public Sub InitClever()
-
-            End Sub
-
-            Public Function RecordName() As String
-                RecordName = "RecInp"
-            End Function
-        End Class
-
     End Class
 
     Partial Public Class _fCopia10

@@ -45,7 +45,7 @@ Partial Public Class documental
 
                     ' The category is inserted only when no row has that exact name, so picking an
                     ' existing one never creates a duplicate.
-                    If __ISqlOperator8("", "select count( *) from TabCategorie where Categoria= @Par1 ", lTabDocumenti.Categoria) = 0 Then
+                    If __ISqlOperator8("", "select count( *) from TabCategorie where Categoria= @Par1 ", New Object() {lTabDocumenti.Categoria}) = 0 Then
 
                         InternalReflection.RT_WaitForMyTurnTicketStacker(2)
 
@@ -79,7 +79,7 @@ Partial Public Class documental
 
                     ' This runs after the optional insert, so it finds the ID whether the category
                     ' already existed or was just created.
-                    lTabDocumenti.IDCategoria = __ISqlOperator9("INTEGER", "select ID from TabCategorie where Categoria= @Par1 ", lTabDocumenti.Categoria)
+                    lTabDocumenti.IDCategoria = __ISqlOperator9("INTEGER", "select ID from TabCategorie where Categoria= @Par1 ", New Object() {lTabDocumenti.Categoria})
 
                     For i As Integer = 0 To ArrDocumenti.Count - 1
                         ' The copy is named after the title rather than the source file name, and
@@ -194,7 +194,7 @@ Partial Public Class documental
             If InStr(ricerca, "%") = 0 Then
                 ricerca = "%" & ricerca & "%"
             End If
-            InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").RefreshDataSource(__ISqlOperator10("DATASET", "select * from TabCategorie where Categoria like @Par1  order by Categoria", ricerca))
+            InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").RefreshDataSource(__ISqlOperator10("DATASET", "select * from TabCategorie where Categoria like @Par1  order by Categoria", New Object() {ricerca}))
         End Sub
 
     End Class

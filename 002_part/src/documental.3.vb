@@ -75,7 +75,6 @@ Partial Public Class documental
 
 	End Sub
 
-	Public Shared InternalReflection As Object, DB As Object
 
 	'Bloccare omonimia tra una variabile locale e una parametrica.
 #Region "__ISqlOperator1"

@@ -253,7 +253,7 @@ Partial Public Class documental
 
         Public Sub RefreshGriglia(Optional ByVal __SubroutineID As Integer = 5, Optional ByVal __TicketID As Integer = 0)
 
-            InternalReflection.GetObjectContainer("fGesDocum.griglia").RefreshDataSource(__ISqlOperator1("DATASET", "select ID, RagioneSociale, Cognome, Nome from TabAnagrafica order by RagioneSociale, Cognome, Nome"))
+            InternalReflection.GetObjectContainer("fGesDocum.griglia").RefreshDataSource(__ISqlOperator1("DATASET", "select ID, RagioneSociale, Cognome, Nome from TabAnagrafica order by RagioneSociale, Cognome, Nome", New Object() {}))
         End Sub
 
 

@@ -126,7 +126,7 @@ Partial Public Class documental
                     ' This runs after ticket 2 is released and whether or not the insert
                     ' succeeded. It takes the highest ID as the new record's number. For example,
                     ' with rows 1 to 41 present, a successful insert of 42 returns 42.
-                    CallAnagrafica = __ISqlOperator2("", "select max( ID) from TabAnagrafica")
+                    CallAnagrafica = __ISqlOperator2("", "select max( ID) from TabAnagrafica", New Object() {})
                 Else
                     InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                     InternalReflection.AutoCloseNewSql("DB")

@@ -152,7 +152,7 @@ Partial Public Class documental
         Private Sub fDocumenti_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
 
             ' IDAnagrafico is passed as @Par1 rather than concatenated into the query text.
-            InternalReflection.GetObjectContainer("fDocumenti.lv").RefreshDataSource(__ISqlOperator3("DATASET", "select * from TabDocumenti where IDAnagrafico= @Par1  order by Titolo", Me.IDAnagrafico))
+            InternalReflection.GetObjectContainer("fDocumenti.lv").RefreshDataSource(__ISqlOperator3("DATASET", "select * from TabDocumenti where IDAnagrafico= @Par1  order by Titolo", New Object() {Me.IDAnagrafico}))
         End Sub
         Public Property BRICHIAMA_CLICK As Object
             Get

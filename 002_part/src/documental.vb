@@ -2,9 +2,6 @@ Partial Public Class documental
 
     Public Shared __Gui
     Public Shared IFile
-    Public StandardInput As String
-    Public sInDebug As Boolean
-    Public GPString As String
     Public Args
     ''' <summary>
     ''' The getter always returns Nothing; assigning this property runs the whole startup, and the

@@ -125,7 +125,7 @@ Public Class serverside
                 Delete(FileName)
             Case "LOAD"
                 Console.WriteLine("Finding server location...")
-                Dim Ticket As New TabDocumenti
+                Dim Ticket As New ___2TabDocumenti
                 Call Ticket.Initialize()
 
                 ' Titolo is preset so the reply reads "Not Found: <id>" when no row matches.
@@ -198,7 +198,7 @@ Public Class serverside
 
             Case "DELETE"
 
-                Dim Ticket As New TabDocumenti
+                Dim Ticket As New ___2TabDocumenti
                 Call Ticket.Initialize()
 
                 Ticket.Titolo = "Not Found: " & xData(0)
