@@ -209,7 +209,6 @@ Partial Public Class documental
 
     Partial Class ___20RecDocumenti
         Public MyForms As New Collection
-        Public __Fields As String = "SiNo|ID|Titolo|DataUltimaMod|Annotazioni"
         Private _SiNo As Boolean
         Public _Default_SiNo As Boolean
         Private _ID As Integer
@@ -271,7 +270,7 @@ Partial Public Class documental
             End Set
         End Property
 
-        Public __Fields As String
+        Public __Fields As String = "SiNo|ID|Titolo|DataUltimaMod|Annotazioni"
 
     End Class
 
