@@ -1055,12 +1055,13 @@ Public Class ClsFormProcessor
                     colcount += 1
                     For i As Integer = 1 To Len(Ln)
 
-                        ' Every character other than "]" or a space is appended to CurLabel, "["
-                        ' included. The text is cleared only at a "]", so everything collected
-                        ' since the previous "]" forms the name that is looked up.
+                        ' A "[" starts a new name; every character after it other than "]" or a
+                        ' space is appended to CurLabel, and the "]" looks the name up.
                         Select Case Mid(Ln, i, 1)
                             Case "["
                                 CurCol = i
+                                CurLabel = ""
+                                Continue For
                             Case "]"
                                 ' A "]" with no open "[" is skipped entirely: nothing is looked up
                                 ' and the collected text is kept.

@@ -496,4 +496,24 @@ Partial Public Class ClsReflection
 
     End Function
 
+    Private WaitFormStub As FormGeneric
+
+    ''' <summary>
+    ''' Shows a small window on top with the message, or closes it.
+    ''' </summary>
+    Public Sub WaitForm(ByVal show As Boolean, ByVal message As String)
+        If show Then
+            If IsNothing(WaitFormStub) OrElse WaitFormStub.IsDisposed Then
+                WaitFormStub = New FormGeneric With {.Name = "WaitForm", .TopMost = True, .ControlBox = False, .StartPosition = FormStartPosition.CenterScreen, .Height = 80}
+                WaitFormStub.Controls.Add(New Label With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter})
+                WaitFormStub.Show()
+            End If
+            WaitFormStub.Controls(0).Text = message
+            Application.DoEvents()
+        ElseIf Not IsNothing(WaitFormStub) Then
+            WaitFormStub.Close()
+            WaitFormStub = Nothing
+        End If
+    End Sub
+
 End Class

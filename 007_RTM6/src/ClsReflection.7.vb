@@ -280,7 +280,7 @@ ByVal m_color As Pen)
         Return Verify_time(stringa)
     End Function
     Public Function GetDay(ByVal miadata As Date) As Integer
-        Return Day(miadata)
+        Return DateAndTime.Day(miadata)
     End Function
 
     Public Sub RT_FixTicketLevel(ByVal NewLevel As Integer)

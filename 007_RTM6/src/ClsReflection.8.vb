@@ -96,7 +96,7 @@ Partial Public Class ClsReflection
 
                 CType(recdest, IBindingList).AddNew()
 
-                Dim recfields() = Split(rigalett, fieldsep)
+                Dim recfields() As Object = Split(rigalett, fieldsep)
                 Dim keyindex As Integer = -1
 
                 ' Cells map to the names in __Fields by position. Extra cells are ignored and

@@ -32,3 +32,24 @@ Public Enum RuleType
     NotFound 'Not Found - Non trovato
     Expression 'Expression rule - formula
 End Enum
+
+'***** Field kind enum: what ClsFormProcessor builds for a field
+Public Enum ObjectType
+    IsATextBox
+    IsAObject
+    IsALed
+    IsASwitch
+    IsALabel
+    IsAButton
+    IsDataGridView
+    IsCellOfDataGridView
+    IsAReport
+    IsAProgressbar
+    IsATreeView
+    IsAPictureBox
+    IsATimer
+    IsAListView
+    IsATCPServer
+    IsATCPClient
+    IaAJobQueue
+End Enum

@@ -4,7 +4,7 @@ Public Class FSendMail
     Public MailTo() As Object
     Public MailCC() As Object
     Public MailBCC() As Object
-    Public MailAttach As Collection
+    Public MailAttach As New Collection
     Public MailObject As String = """"""
     Public MailBody As String = """"""
     Public UseSSL As String = ""

@@ -37,7 +37,7 @@ Public Class RTMImage
     ''' </summary>
     Private Sub RTMImage_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' ParentForm must expose MyParent; it is read late-bound here and again in RefreshField.
-        MyParent = ParentForm.MyParent
+        MyParent = CType(ParentForm, Object).MyParent
         RefreshField()
         If IsNothing(Player) Then
             If OnlyRead Then
@@ -66,7 +66,7 @@ Public Class RTMImage
     ''' </summary>
     Public Sub RefreshField()
 
-        MyParent = ParentForm.MyParent
+        MyParent = CType(ParentForm, Object).MyParent
         Try
             If MyParent.MyParent.MyFillNameCollection.Contains(UCase(PictureBox1.Name)) Then
                 ' Reads the property named in MyFillNameCollection from the object held in

@@ -26,7 +26,7 @@ Public Class clsDocuments
             If TypeOf value Is String Then
                 ' A string counts as a path only when the resolved file exists; otherwise the
                 ' string itself is stored as the data.
-                If Exists(GetRelativePath(value)) Then
+                If File.Exists(GetRelativePath(value)) Then
 
                     Dim fInfo As New FileInfo(GetRelativePath(value))
                     ' The file name is used only when no name is set yet, so a name given
