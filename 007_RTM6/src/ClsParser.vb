@@ -64,7 +64,7 @@ Public Class ClsParser
             ' Characters below code 14, such as tab, CR and LF, are left out of the instruction
             ' text.
             If Asc(SrcChar) < 14 Then
-
+                If SrcChar = vbCr Then contaCRLF += 1
             Else
                 If SrcChar = "*" And InRemark Then SlashStar = True
                 If SrcChar = "/" And SlashStar And InRemark Then
@@ -207,6 +207,7 @@ Public Class ClsParser
             If StrChar = vbCr Then contaCRII += 1
             If Asc(StrChar) < 14 Then StrChar = " "
 
+            If InRemark And StrChar <> "*" And StrChar <> "/" Then Continue For
             If (InRemark And (StrChar = "*" Or StrChar = "/")) Or Not InRemark Then
                 Select Case StrChar
                     Case "+", "-", "*", "/", "\", "=", "(", "[", ")", "]", "{", "}", ";", ",", " ", """", "'"

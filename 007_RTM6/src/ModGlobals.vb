@@ -73,18 +73,26 @@ Public Module ModGlobals
     <STAThread()>
     Public Sub Main(ByVal args() As String)
         Application.EnableVisualStyles()
-        GLOBAL_PATH = Directory.GetCurrentDirectory
-        PATH_EXE = Application.StartupPath
-        PATH_IMG = PATH_EXE
-        PATH_DBS = GLOBAL_PATH
-        PATH_TMP = Path.GetTempPath
-        InternalReflection = New ClsReflection
-        InternalFormProcessor = New ClsFormProcessor
+        InitRuntime()
         If args.Length = 0 Then
             Application.Run(New Form1)
         Else
             InternalReflection.LoadAssemblyRTM(args(0), If(args.Length > 1, args(1), Path.GetFileNameWithoutExtension(args(0))))
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Sets the paths from the working folder and creates the runtime's reflection and form
+    ''' processor.
+    ''' </summary>
+    Public Sub InitRuntime()
+        GLOBAL_PATH = Directory.GetCurrentDirectory
+        PATH_EXE = Path.GetDirectoryName([Assembly].GetExecutingAssembly().Location)
+        PATH_IMG = PATH_EXE
+        PATH_DBS = GLOBAL_PATH
+        PATH_TMP = Path.GetTempPath
+        InternalReflection = New ClsReflection
+        InternalFormProcessor = New ClsFormProcessor
     End Sub
 
     ''' <summary>
@@ -206,6 +214,7 @@ Public Module ModGlobals
 
     ''' <summary>
     ''' Wraps generated code as an application class, the way the applications 001–008 are built.
+    ''' Its EntryMain comes from the script's main block (ClsInterpreter.Analyze).
     ''' </summary>
     Public Function GenerateClass(ByVal nome As String, ByVal codice As String) As String
         Return "Partial Public Class " & nome & vbCrLf &
@@ -215,14 +224,6 @@ Public Module ModGlobals
             "    Public Shared IFile" & vbCrLf &
             "    Public Args" & vbCrLf &
             "    Public sInDebug As Boolean = False" & vbCrLf &
-            "    Public Property EntryMain()" & vbCrLf &
-            "        Get" & vbCrLf & "        End Get" & vbCrLf &
-            "        Set(value)" & vbCrLf &
-            "            Args = value" & vbCrLf &
-            "            gInternalReflection = InternalReflection" & vbCrLf &
-            "            InDebug = sInDebug" & vbCrLf &
-            "        End Set" & vbCrLf &
-            "    End Property" & vbCrLf &
             codice & vbCrLf &
             "End Class" & vbCrLf
     End Function
