@@ -1,0 +1,87 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports RTM6
+
+''' <summary>
+''' Test helper: starts the runtime as its Sub Main does, and the SQL Server stand-in once for the
+''' whole run, on a free port of 127.0.0.1 with its databases in a new temporary folder.
+''' </summary>
+Public Module TestDb
+    Public Const Key As String = "prova"
+    Private Server As Process
+    Public Port As Integer
+
+    Public Sub StartRuntime()
+        If IsNothing(ModGlobals.InternalReflection) Then ModGlobals.InitRuntime()
+    End Sub
+
+    Public Function ConnectionString(ByVal dbname As String) As String
+        Return "Data Source=127.0.0.1," & Port & ";Initial Catalog=" & dbname & ";User ID=sa;Password=x"
+    End Function
+
+    ''' <summary>
+    ''' Starts the stand-in, creates each database from its schema file (NAME.sql beside the
+    ''' applications) and returns the configuration lines (TYPE|NAME|connection|BRAND|).
+    ''' </summary>
+    Public Function StartDatabases(ByVal ParamArray names() As String) As String
+        StartRuntime()
+        If IsNothing(Server) Then
+            Dim l As New TcpListener(IPAddress.Loopback, 0)
+            l.Start()
+            Port = CType(l.LocalEndpoint, IPEndPoint).Port
+            l.Stop()
+            Dim folder As String = Path.Combine(Path.GetTempPath(), "rtmdb_" & Guid.NewGuid.ToString("N"))
+            Directory.CreateDirectory(folder)
+            Server = Process.Start(New ProcessStartInfo("mono", "SqlServer.exe " & Port & " """ & folder & """") With {.UseShellExecute = False, .WorkingDirectory = ModGlobals.PATH_EXE, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Server.BeginOutputReadLine()
+            Server.BeginErrorReadLine()
+            For i As Integer = 1 To 100
+                Try
+                    Using c As New TcpClient("127.0.0.1", Port)
+                    End Using
+                    Exit For
+                Catch
+                    Threading.Thread.Sleep(100)
+                End Try
+            Next
+        End If
+        Dim lines As String = ""
+        For Each n As String In names
+            Using c As New SqlClient.SqlConnection(ConnectionString(n))
+                c.Open()
+                Dim cmd = c.CreateCommand()
+                cmd.CommandText = "SELECT COUNT(*) FROM sqlite_master"
+                If CInt(cmd.ExecuteScalar()) = 0 Then
+                    cmd.CommandText = File.ReadAllText(Path.Combine(ModGlobals.PATH_EXE, n & ".sql"))
+                    cmd.ExecuteNonQuery()
+                End If
+            End Using
+            lines &= "MSSQL|" & n & "|" & ConnectionString(n) & "|Microsoft|" & vbCrLf
+        Next
+        Return lines
+    End Function
+
+    ''' <summary>
+    ''' Writes the runtime's database configuration for the databases, with the applications' key.
+    ''' </summary>
+    Public Sub WriteConfiguration(ByVal ParamArray names() As String)
+        Dim lines As String = StartDatabases(names)
+        Directory.CreateDirectory(ModGlobals.PATH_DBS & "\Config")
+        ModGlobals.SQL_DECRYPT_PASSWORD = Key
+        ModGlobals.WriteEncryptedFile(ModGlobals.PATH_DBS & "\Config\DatabaseConnections", lines)
+    End Sub
+
+    Public Sub StopServer()
+        If Not IsNothing(Server) AndAlso Not Server.HasExited Then Server.Kill()
+        Server = Nothing
+    End Sub
+End Module
+
+<NUnit.Framework.SetUpFixture>
+Public Class TestRun
+    <NUnit.Framework.OneTimeTearDown>
+    Public Sub StopStandIns()
+        TestDb.StopServer()
+    End Sub
+End Class
