@@ -26,7 +26,9 @@ Public Module TestDb
     ''' </summary>
     Public Function StartDatabases(ByVal ParamArray names() As String) As String
         StartRuntime()
-        If IsNothing(Server) Then
+        If Not IsNothing(AppDomain.CurrentDomain.GetData("SqlPort")) Then
+            Port = AppDomain.CurrentDomain.GetData("SqlPort")
+        ElseIf IsNothing(Server) Then
             Dim l As New TcpListener(IPAddress.Loopback, 0)
             l.Start()
             Port = CType(l.LocalEndpoint, IPEndPoint).Port
@@ -71,6 +73,17 @@ Public Module TestDb
         ModGlobals.SQL_DECRYPT_PASSWORD = Key
         ModGlobals.WriteEncryptedFile(ModGlobals.PATH_DBS & "\Config\DatabaseConnections", lines)
     End Sub
+
+    ''' <summary>
+    ''' Creates T in a new application domain, a runtime of its own as a new start of RTM6 gives
+    ''' (each start runs within the demo limit of ten statements), served by this run's stand-in.
+    ''' </summary>
+    Public Function InFreshRuntime(Of T As MarshalByRefObject)(ByVal ParamArray databases() As String) As T
+        StartDatabases(databases)
+        Dim d As AppDomain = AppDomain.CreateDomain("RTM6_" & Guid.NewGuid.ToString("N"), Nothing, AppDomain.CurrentDomain.SetupInformation)
+        d.SetData("SqlPort", Port)
+        Return CType(d.CreateInstanceAndUnwrap(GetType(T).Assembly.FullName, GetType(T).FullName), T)
+    End Function
 
     Public Sub StopServer()
         If Not IsNothing(Server) AndAlso Not Server.HasExited Then Server.Kill()
