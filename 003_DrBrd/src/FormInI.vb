@@ -5,7 +5,7 @@ Public Class FormInI
     Private Sub FormInI_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             ' A missing or unreadable image is ignored, and the splash fades in empty.
-            PictureBox1.Image = Image.FromFile("imgs\dbbrd.png")
+            PictureBox1.Image = BrdInternalReflection.LoadImage("imgs\dbbrd.png")
         Catch
         End Try
         Timer1.Enabled = True

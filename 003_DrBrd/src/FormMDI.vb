@@ -15,8 +15,8 @@ Public Class FormMDI
     Sub TimerTick()
         mtimer.Enabled = False
         For Each rOb As RifObject In Objects
-            Dim clRef As Object = DLLReferences("O" & rOb.ObjectID)
             Try
+                Dim clRef As Object = DLLReferences("O" & rOb.ObjectID)
                 If clRef.RequestToHost = "" Then Continue For
                 Dim myarr() As String
                 myarr = Split(clRef.RequestToHost, "|")

@@ -1,0 +1,6 @@
+''' <summary>
+''' The half-transparent screen laid over everything while the program shuts down.
+''' </summary>
+Public Class FormTrasp
+
+End Class
