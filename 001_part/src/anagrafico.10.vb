@@ -29,6 +29,23 @@ Partial Public Class anagrafico
 			AddHandler __MyTimer.Tick, AddressOf __MyInterval
 		End Sub
 
+		Private Sub FormScelte_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+			AggiornaCursoreScelta(RecRicerca, Codice1, Codice2)
+		End Sub
+
+		''' <summary>
+		''' Leaving the filter field refills the grid from the filter typed.
+		''' </summary>
+		Public Property PARAMETRO_LEAVE() As Object
+			Get
+			End Get
+			Set(ByVal value As Object)
+				InternalReflection.RT_WaitForMyTurnTicketStacker(1)
+				AggiornaCursoreScelta(RecRicerca, Codice1, Codice2)
+				InternalReflection.RT_TurnTicketStackerCompleted(1)
+			End Set
+		End Property
+
 		Public Property GRIGLIA_CELLDOUBLECLICK() As Object
 			Get
 			End Get

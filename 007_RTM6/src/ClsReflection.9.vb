@@ -27,7 +27,7 @@ Partial Public Class ClsReflection
         End If
 
         If FolderCounters = "" Then
-            FolderCounters = "FolderCounters"
+            FolderCounters = GetRelativePath("FolderCounters")
         End If
         If Not IO.Directory.Exists(FolderCounters) Then
             Try

@@ -1,0 +1,7 @@
+FIELD parametro TYPE TEXTBOX & COMMENT "Filtro" ;
+FIELD griglia TYPE DATAGRIDVIEW & READONLY & LINES 10 ;
+
+SCREEN "Scelta" {
+[PARAMETRO                                    ]
+[GRIGLIA                                      ]
+}
