@@ -142,10 +142,12 @@ Public Class AnagraficoJobs
     End Function
 
     ''' <summary>
-    ''' The movement counter is first set to the last number given, as its keeper would set it.
+    ''' The movement counter is first set to the last number given, as its keeper would set it (the
+    ''' first call creates a counter that is not there yet, at 0).
     ''' </summary>
     Public Function Movements(ByVal person As String, ByVal type As String, ByVal lastNumber As Integer) As String()
         TestDb.StartRuntime()
+        ModGlobals.InternalReflection.InitCounter("contatorediprova")
         ModGlobals.InternalReflection.InitCounter("contatorediprova", lastNumber)
         Return Run("Movimenti", "FormMovimenti", Sub(f)
                                                      Dim rec As Object = f.cTabMovimenti
