@@ -338,7 +338,7 @@ Partial Public Class ClsReflection
 
 			Marshal.Copy(Bytes2, 0, scan1, length2)
 			oldBitmap.UnlockBits(data)
-			newBitmap.UnlockBits(data)
+			newBitmap.UnlockBits(data2)
 			Return newBitmap
 		Catch
 			ConsWrite("There Was An Error", 0)

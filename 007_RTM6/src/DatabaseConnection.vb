@@ -45,7 +45,7 @@ Public Class DatabaseConnection
             End Try
         End If
 
-        ToolStripButton1.Image = Image.FromFile(PATH_IMG & "\Imgs\Save.png")
+        ToolStripButton1.Image = InternalReflection.LoadImage(PATH_IMG & "\Imgs\Save.png")
         If File.Exists(PATH_DBS & "\Config\DatabaseConnections") Then
 
             Dim Int() As String
@@ -78,6 +78,11 @@ Public Class DatabaseConnection
                 End Try
 
             Next
+            ' Under Mono the first cell is already being edited (EditOnEnter) before the rows are
+            ' filled: its editor takes the loaded value and is closed, or it would show and save
+            ' that cell empty.
+            DataGridView1.RefreshEdit()
+            DataGridView1.CurrentCell = Nothing
 
         End If
     End Sub

@@ -14,9 +14,9 @@ Public Class FSendMail
 
 
     Private Sub FSendMail_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Button1.Image = Image.FromFile(PATH_IMG & "\Imgs\email.png")
-        Button2.Image = Image.FromFile(PATH_IMG & "\imgs\smallplus.png")
-        Button3.Image = Image.FromFile(PATH_IMG & "\Imgs\smalldelete.png")
+        Button1.Image = InternalReflection.LoadImage(PATH_IMG & "\Imgs\email.png")
+        Button2.Image = InternalReflection.LoadImage(PATH_IMG & "\imgs\smallplus.png")
+        Button3.Image = InternalReflection.LoadImage(PATH_IMG & "\Imgs\smalldelete.png")
         Da.Text = Me.MailFROM
         If Not IsNothing(Me.MailTo) Then
             For Each mm In Me.MailTo

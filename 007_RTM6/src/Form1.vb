@@ -62,6 +62,9 @@ Public Class Form1
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
 
 
+        ' The list is read and saved with the key typed here, the one the applications pass to
+        ' ReadDatabases; without a key the screen is not opened.
+        If New DecryptKey().ShowDialog() <> DialogResult.OK Then Exit Sub
         ' ShowDialog is modal, so this handler waits until the dialog is closed.
         Dim dbc As New DatabaseConnection
         dbc.ShowDialog()

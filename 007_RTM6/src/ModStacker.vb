@@ -59,9 +59,11 @@ Public Module ModStacker
                 End Try
             End While
 
-        End SyncLock
+            ' Read before the lock is released, or a caller that takes the next number at once
+            ' would hand both callers the same ticket and leave the first one unclaimed.
+            Return ContaTicket
 
-        Return ContaTicket
+        End SyncLock
 
     End Function
 
