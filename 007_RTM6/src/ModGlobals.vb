@@ -78,6 +78,8 @@ Public Module ModGlobals
             Application.Run(New Form1)
         Else
             InternalReflection.LoadAssemblyRTM(args(0), If(args.Length > 1, args(1), Path.GetFileNameWithoutExtension(args(0))))
+            ' The application's EntryMain has returned: the runtime ends, auto-close threads too.
+            InternalReflection.ApplicationTerminate()
         End If
     End Sub
 
