@@ -13,11 +13,12 @@ Module Globals_documental
     'tabella "Anagrafica"
     Public Class ___1TabAnagrafica
         ''' <summary>
-        ''' This class has no constructor. MyForms, __Fields and the _Default_ fields keep their
-        ''' type defaults (Nothing for strings and the collection, 0 for ID, Date.MinValue for
-        ''' DataNasc) until a caller sets them, and Initialize only runs when a caller invokes it.
+        ''' This class has no constructor. MyForms is created with the record, and DataNasc starts
+        ''' at 1 January 1800, the applications' empty date (SQL Server takes no earlier date);
+        ''' __Fields and the other _Default_ fields keep their type defaults (Nothing for strings, 0
+        ''' for ID) until a caller sets them, and Initialize only runs when a caller invokes it.
         ''' </summary>
-        Public MyForms As Collection 'dynamic linkage to the form that uses this record
+        Public MyForms As New Collection 'dynamic linkage to the form that uses this record
         Public _Default_ID As Integer
         Public _Default_PersFisica As String
         Public _Default_PartIVA As String
@@ -26,7 +27,7 @@ Module Globals_documental
         Public _Default_Cognome As String
         Public _Default_Nome As String
         Public _Default_Sex As String
-        Public _Default_DataNasc As Date
+        Public _Default_DataNasc As Date = #1/1/1800#
         Public _Default_Indirizzo As String
         Public _Default_Cap As String
         Public _Default_Paese As String
@@ -46,7 +47,7 @@ Module Globals_documental
         Private _Cognome As String
         Private _Nome As String
         Private _Sex As String
-        Private _DataNasc As Date
+        Private _DataNasc As Date = #1/1/1800#
         Private _Indirizzo As String
         Private _Cap As String
         Private _Paese As String

@@ -264,8 +264,9 @@ Partial Public Class documental
             IO.File.Delete(RecINI.FileOut & "\" & Righe(1))
             IO.File.Delete(RecINI.FileOut & "\" & NomeFile & ".done")
             If CopiaIn = "" Then
-                ' The document opens in the application associated with its extension.
-                Dim Avvio As System.Diagnostics.Process = System.Diagnostics.Process.Start("Temp\" & Righe(1))
+                ' The document opens in the application associated with its extension (on Linux
+                ' through xdg-open: Mono 6.8's Process.Start opens no document, mono/mono#17204).
+                Dim Avvio As System.Diagnostics.Process = If(Environment.OSVersion.Platform = PlatformID.Unix, Process.Start("xdg-open", """Temp/" & Righe(1) & """"), Process.Start("Temp\" & Righe(1)))
             End If
             InternalReflection.WaitForm(False, Nothing)
         End Sub

@@ -250,7 +250,9 @@ Partial Public Class documental
                 End Try
                 ' This runs after errors as well, so the folder opens even when some or all copies
                 ' failed.
-                Dim ProcessObj As Process = System.Diagnostics.Process.Start("Temp")
+                ' Mono 6.8's Process.Start opens no folder or document (mono/mono#17204): on Linux
+                ' xdg-open opens them.
+                Dim ProcessObj As Process = If(Environment.OSVersion.Platform = PlatformID.Unix, Process.Start("xdg-open", "Temp"), Process.Start("Temp"))
                 InternalReflection.GetObjectContainer("fDocumenti").Close
                 InternalReflection.WaitForm(False, Nothing)
 ExitProc:

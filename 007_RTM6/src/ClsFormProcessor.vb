@@ -2081,6 +2081,12 @@ Public Class ClsFormProcessor
 
         Next
 
+        ' Escape anywhere on the form reaches the form's member FORMNAME_ESCKEY, as a field's
+        ' Escape reaches FIELD_ESCKEY.
+        If Not IsNothing(lform) AndAlso Not lform.KeyPreview Then
+            lform.KeyPreview = True
+            AddHandler lform.KeyDown, Sub(s, e) If e.KeyCode = Keys.Escape Then ExecuteEvent(s, UCase(s.Name) & "_ESCKEY", s, e)
+        End If
 
         ' ************* MULTI SCREEN ************** '
         If MULTISCREEN Then

@@ -170,7 +170,7 @@ Public Class RTMListView
         ' delle immagini
         If Not SaveImgKey.Contains(imgpath) Then
             SaveImgKey.Add(imgpath, imgpath)
-            Image_List.Images.Add(imgpath, Image.FromFile(imgpath))
+            Image_List.Images.Add(imgpath, InternalReflection.LoadImage(imgpath))
         End If
 
         Dim itm As New ListViewItem
@@ -207,13 +207,13 @@ Public Class RTMListView
         ' dal listview collegato
         If IsNothing(LinkedTo) And Not SaveImgKey.Contains(myItem.ImageKey) Then
             SaveImgKey.Add(myItem.ImageKey, myItem.ImageKey)
-            Image_List.Images.Add(myItem.ImageKey, Image.FromFile(myItem.ImageKey))
+            Image_List.Images.Add(myItem.ImageKey, InternalReflection.LoadImage(myItem.ImageKey))
         End If
 
         If Not IsNothing(LinkedTo) Then
             If Not SaveImgKey.Contains(myItem.ImageKey) Then
                 SaveImgKey.Add(myItem.ImageKey, myItem.ImageKey)
-                Image_List.Images.Add(myItem.ImageKey, Image.FromFile(myItem.ImageKey))
+                Image_List.Images.Add(myItem.ImageKey, InternalReflection.LoadImage(myItem.ImageKey))
             Else
                 If IsNothing(Image_List) Then Image_List = DirectCast(LinkedTo, RTMListView).Image_List
             End If

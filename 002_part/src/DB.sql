@@ -1,0 +1,4 @@
+CREATE TABLE TabAnagrafica (ID int IDENTITY(1,1) PRIMARY KEY, PersFisica varchar(1), PartIVA varchar(20), CodFisc varchar(20), RagioneSociale varchar(100), Cognome varchar(50), Nome varchar(50), Sex varchar(1), DataNasc datetime, Indirizzo varchar(100), Cap varchar(10), Paese varchar(50), Citta varchar(50), Tel1 varchar(30), Tel2 varchar(30), TelCell varchar(30), Fax varchar(30), EMail varchar(100), EMailPEC varchar(100), Annotazioni varchar(255));
+CREATE TABLE TabUtenti (ID int IDENTITY(1,1) PRIMARY KEY, iUtente varchar(50), iPassword varchar(50));
+CREATE TABLE TabCategorie (ID int IDENTITY(1,1) PRIMARY KEY, Categoria varchar(100));
+CREATE TABLE TabDocumenti (ID int IDENTITY(1,1) PRIMARY KEY, Titolo varchar(255), PercorsoOriginale varchar(255), IDUtente varchar(10), DataUltimaMod varchar(10), Annotazioni varchar(255), IDAnagrafico int, IDCategoria int);

@@ -1,0 +1,5 @@
+FIELD oMenu TYPE TREEVIEW & LINES 16 ;
+
+SCREEN "Menu" {
+[OMENU                        ]
+}
