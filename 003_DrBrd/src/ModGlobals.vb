@@ -48,10 +48,7 @@ Public Module ModGlobals
     ''' The image file as an icon; Nothing if it cannot be read.
     ''' </summary>
     Public Function GetIcon(ByVal file As String) As Icon
-        ' libgdiplus takes no backslash paths; on Windows the separator is the backslash itself.
-        ' (String.Replace, as VB's Replace turns "" into Nothing, which Mono's Image.FromFile
-        ' answers with an exception that has no message.)
-        Return New RTM6.ClsGDI().GetIconFromImage(file.Replace("\", Path.DirectorySeparatorChar))
+        Return New RTM6.ClsGDI().GetIconFromImage(file)
     End Function
 
     ''' <summary>
