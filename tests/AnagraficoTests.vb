@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports NUnit.Framework
 Imports RTM6
 
@@ -72,15 +71,7 @@ Public Class AnagraficoTests
     ''' </summary>
     Private Shared Function Query(ByVal sql As String, ByVal ParamArray values() As Object) As Object
         TestDb.StartDatabases("DBDEMO")
-        Using c As New SqlConnection(TestDb.ConnectionString("DBDEMO"))
-            c.Open()
-            Dim cmd As SqlCommand = c.CreateCommand()
-            cmd.CommandText = sql
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@Par" & (i + 1), values(i))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
+        Return TestDb.Scalar("DBDEMO", sql, values)
     End Function
 End Class
 

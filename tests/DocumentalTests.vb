@@ -90,7 +90,7 @@ Public Class DocumentalTests
         Dim categoria As String = "Cat " & Guid.NewGuid.ToString("N")
         Dim documento As String = Archive.NewFile("fattura.txt", "fattura 1")
         Dim esito As String() = TestDb.InFreshRuntime(Of DocumentalJob)("DB").StoreOne(cliente, documento, categoria)
-        Dim idcat As Object = Archive.Sql("select ID from TabCategorie where Categoria= @p0 ", categoria)
+        Dim idcat As Object = Archive.Sql("select ID from TabCategorie where Categoria= @Par1 ", categoria)
         Assert.IsNotNull(idcat)
         Assert.AreEqual({"0", "fattura.txt", documento, CStr(utente), Format(Now, "dd/MM/yyyy"), "", CStr(cliente), CStr(idcat)}, esito(0).Split({vbCrLf, vbLf}, StringSplitOptions.None))
         Assert.AreEqual("fattura 1", File.ReadAllText(Path.Combine(Archive.FileIn, "fattura.txt")))
@@ -101,8 +101,8 @@ Public Class DocumentalTests
         Archive.User()
         Dim cliente As Integer = Archive.Customer("Multiplo srl")
         Dim categoria As String = "Cat " & Guid.NewGuid.ToString("N")
-        Archive.Sql("insert into TabCategorie( Categoria) values( @p0 )", categoria)
-        Dim idcat As Integer = CInt(Archive.Sql("select ID from TabCategorie where Categoria= @p0 ", categoria))
+        Archive.Sql("insert into TabCategorie( Categoria) values( @Par1 )", categoria)
+        Dim idcat As Integer = CInt(Archive.Sql("select ID from TabCategorie where Categoria= @Par1 ", categoria))
         Dim a As String = Archive.NewFile("a.txt", "A"), b As String = Archive.NewFile("b.txt", "B")
         Dim esito As String() = TestDb.InFreshRuntime(Of DocumentalJob)("DB").StoreMany(cliente, {a, b}, categoria)
         Assert.AreEqual({"a.txt|" & cliente & "|" & idcat, "b.txt|" & cliente & "|" & idcat}, esito)
@@ -144,7 +144,7 @@ Public Class DocumentalTests
         Dim cartella As String = Path.GetDirectoryName(Archive.NewFile("x.txt", ""))
         Using New ServerProcess()
             Assert.AreEqual(2, TestDb.InFreshRuntime(Of DocumentalJob)("DB").RetrieveAndDeleteMany(cliente, cartella))
-            Assert.IsTrue(Archive.WaitFor(Function() CInt(Archive.Sql("select count( *) from TabDocumenti where IDAnagrafico= @p0 ", cliente)) = 0))
+            Assert.IsTrue(Archive.WaitFor(Function() CInt(Archive.Sql("select count( *) from TabDocumenti where IDAnagrafico= @Par1 ", cliente)) = 0))
         End Using
         Assert.AreEqual({"uno", "due"}, {File.ReadAllText(Path.Combine(cartella, "uno.txt")), File.ReadAllText(Path.Combine(cartella, "due.txt"))})
         Assert.IsFalse(File.Exists(Path.Combine(Archive.FileStorage, CStr(cliente), "2", CStr(uno))))
@@ -194,7 +194,7 @@ Public Class DocumentalJob
     ''' </summary>
     Public Function Register(ByVal nome As String) As String()
         Dim esito As New List(Of String)
-        Dim letto As Func(Of String) = Function() String.Join("|", Archive.Row("select PersFisica, Citta from TabAnagrafica where RagioneSociale= @p0 ", nome))
+        Dim letto As Func(Of String) = Function() String.Join("|", TestDb.Row("DB", "select PersFisica, Citta from TabAnagrafica where RagioneSociale= @Par1 ", nome))
         Run(Sub(m)
                 OnForm("fGesDocum", Sub(g)
                                         OnForm("fTabAnagrafica", Sub(a)
@@ -214,7 +214,7 @@ Public Class DocumentalJob
                                         Dim id As Object = Grid(g, "GRIGLIA").Get_SelectedItem("ID")
                                         Answer(DialogResult.Yes)
                                         Click(g, "BCANCELLA")
-                                        esito.AddRange({CStr(Archive.Sql("select count( *) from TabAnagrafica where RagioneSociale= @p0 ", nome)), CStr(id)})
+                                        esito.AddRange({CStr(Archive.Sql("select count( *) from TabAnagrafica where RagioneSociale= @Par1 ", nome)), CStr(id)})
                                         esito.Add(File.ReadAllText(Directory.GetFiles(Archive.FileIn, "*.job").Single()))
                                         Quit()
                                     End Sub)
@@ -471,29 +471,8 @@ Public Module Archive
         Next
     End Sub
 
-    ''' <summary>
-    ''' Runs the statement with the values as @p0, @p1…; gives the first value of the first row.
-    ''' </summary>
     Public Function Sql(ByVal testo As String, ByVal ParamArray valori() As Object) As Object
-        Dim riga As Object() = Row(testo, valori)
-        Return If(riga.Length = 0, Nothing, riga(0))
-    End Function
-
-    Public Function Row(ByVal testo As String, ByVal ParamArray valori() As Object) As Object()
-        Using c As New SqlClient.SqlConnection(TestDb.ConnectionString("DB"))
-            c.Open()
-            Dim cmd As SqlClient.SqlCommand = c.CreateCommand()
-            cmd.CommandText = testo
-            For i As Integer = 0 To valori.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, valori(i))
-            Next
-            Using r As SqlClient.SqlDataReader = cmd.ExecuteReader()
-                If Not r.Read() Then Return {}
-                Dim riga(r.FieldCount - 1) As Object
-                r.GetValues(riga)
-                Return riga
-            End Using
-        End Using
+        Return TestDb.Scalar("DB", testo, valori)
     End Function
 
     ''' <summary>
@@ -501,13 +480,13 @@ Public Module Archive
     ''' </summary>
     Public Function User() As Integer
         TestDb.StartDatabases("DB")
-        If IsNothing(Sql("select ID from TabUtenti where iUtente= @p0 ", "admin")) Then Sql("insert into TabUtenti( iUtente, iPassword) values( @p0 , @p1 )", "admin", "segreta")
-        Return CInt(Sql("select ID from TabUtenti where iUtente= @p0 ", "admin"))
+        If IsNothing(Sql("select ID from TabUtenti where iUtente= @Par1 ", "admin")) Then Sql("insert into TabUtenti( iUtente, iPassword) values( @Par1 , @Par2 )", "admin", "segreta")
+        Return CInt(Sql("select ID from TabUtenti where iUtente= @Par1 ", "admin"))
     End Function
 
     Public Function Customer(ByVal nome As String) As Integer
         TestDb.StartDatabases("DB")
-        Sql("insert into TabAnagrafica( PersFisica, RagioneSociale, DataNasc) values( @p0 , @p1 , @p2 )", "N", nome, New Date(1800, 1, 1))
+        Sql("insert into TabAnagrafica( PersFisica, RagioneSociale, DataNasc) values( @Par1 , @Par2 , @Par3 )", "N", nome, New Date(1800, 1, 1))
         Return CInt(Sql("select max( ID) from TabAnagrafica"))
     End Function
 
@@ -516,7 +495,7 @@ Public Module Archive
     ''' STORAGE\customer\category\ID.
     ''' </summary>
     Public Function Document(ByVal cliente As Integer, ByVal categoria As Integer, ByVal titolo As String, ByVal testo As String) As Integer
-        Sql("insert into TabDocumenti( Titolo, PercorsoOriginale, IDUtente, DataUltimaMod, Annotazioni, IDAnagrafico, IDCategoria) values( @p0 , @p1 , @p2 , @p3 , @p4 , @p5 , @p6 )",
+        Sql("insert into TabDocumenti( Titolo, PercorsoOriginale, IDUtente, DataUltimaMod, Annotazioni, IDAnagrafico, IDCategoria) values( @Par1 , @Par2 , @Par3 , @Par4 , @Par5 , @Par6 , @Par7 )",
             titolo, "/tmp/" & titolo, "1", Format(Now, "dd/MM/yyyy"), "", cliente, categoria)
         Dim id As Integer = CInt(Sql("select max( ID) from TabDocumenti"))
         Dim cartella As String = Path.Combine(FileStorage, CStr(cliente), CStr(categoria))

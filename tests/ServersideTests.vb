@@ -27,7 +27,7 @@ Public Class ServersideTests
         Using s As New ServerProcess()
             Assert.IsTrue(Archive.WaitFor(Function() Directory.GetFiles(Archive.FileIn).Length = 0), s.Output.ToString())
         End Using
-        Dim riga As Object() = Archive.Row("select ID, Titolo, PercorsoOriginale, IDUtente, DataUltimaMod, Annotazioni, IDCategoria from TabDocumenti where IDAnagrafico= @p0 ", cliente)
+        Dim riga As Object() = TestDb.Row("DB", "select ID, Titolo, PercorsoOriginale, IDUtente, DataUltimaMod, Annotazioni, IDCategoria from TabDocumenti where IDAnagrafico= @Par1 ", cliente)
         Assert.AreEqual({"preventivo.txt", "/tmp/preventivo.txt", "1", "15/12/2024", "nota", 3}, riga.Skip(1))
         Assert.AreEqual("preventivo 1", File.ReadAllText(Path.Combine(Archive.FileStorage, CStr(cliente), "3", CStr(riga(0)))))
     End Sub
@@ -57,7 +57,7 @@ Public Class ServersideTests
             Assert.IsTrue(Archive.WaitFor(Function() File.Exists(Path.Combine(Archive.FileOut, "3.job.done"))), s.Output.ToString())
         End Using
         Assert.AreEqual({"DELETED", "ordine.txt"}, File.ReadAllLines(Path.Combine(Archive.FileOut, "3.job.done")))
-        Assert.IsNull(Archive.Sql("select ID from TabDocumenti where ID= @p0 ", id))
+        Assert.IsNull(Archive.Sql("select ID from TabDocumenti where ID= @Par1 ", id))
         Assert.IsFalse(File.Exists(Path.Combine(Archive.FileStorage, CStr(cliente), "5", CStr(id))))
     End Sub
 
@@ -71,7 +71,7 @@ Public Class ServersideTests
             Assert.IsTrue(Archive.WaitFor(Function() File.Exists(Path.Combine(Archive.FileIn, "4.job.done"))), s.Output.ToString())
         End Using
         Assert.AreEqual({"DELETED ALL", CStr(cliente)}, File.ReadAllLines(Path.Combine(Archive.FileIn, "4.job.done")))
-        Assert.AreEqual(0, Archive.Sql("select count( *) from TabDocumenti where IDAnagrafico= @p0 ", cliente))
+        Assert.AreEqual(0, Archive.Sql("select count( *) from TabDocumenti where IDAnagrafico= @Par1 ", cliente))
         Assert.IsFalse(Directory.Exists(Path.Combine(Archive.FileStorage, CStr(cliente))))
     End Sub
 

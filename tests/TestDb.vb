@@ -85,6 +85,35 @@ Public Module TestDb
         Return CType(d.CreateInstanceAndUnwrap(GetType(T).Assembly.FullName, GetType(T).FullName), T)
     End Function
 
+    ''' <summary>
+    ''' Runs the statement on the database, straight through SqlClient, with the values as @Par1,
+    ''' @Par2…; gives the values of the first row (none when there is no row).
+    ''' </summary>
+    Public Function Row(ByVal dbname As String, ByVal sql As String, ByVal ParamArray values() As Object) As Object()
+        Using c As New SqlClient.SqlConnection(ConnectionString(dbname))
+            c.Open()
+            Dim cmd As SqlClient.SqlCommand = c.CreateCommand()
+            cmd.CommandText = sql
+            For i As Integer = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@Par" & (i + 1), values(i))
+            Next
+            Using r As SqlClient.SqlDataReader = cmd.ExecuteReader()
+                If Not r.Read() Then Return {}
+                Dim riga(r.FieldCount - 1) As Object
+                r.GetValues(riga)
+                Return riga
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The first value of the statement's first row, Nothing when there is no row.
+    ''' </summary>
+    Public Function Scalar(ByVal dbname As String, ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Dim riga As Object() = Row(dbname, sql, values)
+        Return If(riga.Length = 0, Nothing, riga(0))
+    End Function
+
     Public Sub StopServer()
         If Not IsNothing(Server) AndAlso Not Server.HasExited Then Server.Kill()
         Server = Nothing
