@@ -12,6 +12,7 @@ Imports NUnit.Framework
 Public Class DrBrdTests
 
     Private Shared runNotes As String()
+    Private Shared runExited As Boolean
     ''' <summary>
     ''' Never shown: in this process its Load would take the test runner's command line for a
     ''' project, so the windows open in a plain MDI window instead.
@@ -54,6 +55,7 @@ Public Class DrBrdTests
         StringAssert.StartsWith("terminate", notes.Last)
         StringAssert.Contains("FormTrasp", notes.Last)
         StringAssert.Contains("FormSave", notes.Last)
+        Assert.IsTrue(runExited)
     End Sub
 
     <Test>
@@ -130,7 +132,8 @@ Public Class DrBrdTests
             Dim psi As New ProcessStartInfo("mono", "DrBrd.exe """ & npg & """") With {.UseShellExecute = False, .WorkingDirectory = TestContext.CurrentContext.TestDirectory}
             psi.EnvironmentVariables("DRBRD_TEST_NOTES") = notes
             Using p As Process = Process.Start(psi)
-                If Not p.WaitForExit(60000) Then p.Kill()
+                runExited = p.WaitForExit(60000)
+                If Not runExited Then p.Kill()
             End Using
             runNotes = File.ReadAllLines(notes)
         End If

@@ -248,7 +248,8 @@ Public Class RuntimeServicesTests
     End Sub
 
     ''' <summary>
-    ''' Two threads wrap their work in turn tickets, as the applications wrap each SQL call; then
+    ''' Two threads wrap their work in turn tickets, served by the ticket thread that the runtime's
+    ''' start begins, as the applications wrap each SQL call; then
     ''' shared values, the stack of returns and the rules.
     ''' </summary>
     Public Class TicketsJob
@@ -258,7 +259,6 @@ Public Class RuntimeServicesTests
             TestDb.StartRuntime()
             Dim r As ClsReflection = ModGlobals.InternalReflection
             r.RT_TicketSetState(True)
-            ModStacker.StartThreadTicket()
             Dim passi As New List(Of String)
             Dim lavoro = Sub(nome As String)
                              r.RT_WaitForMyTurnTicketStacker(2)

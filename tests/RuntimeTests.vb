@@ -54,6 +54,27 @@ Public Class RuntimeTestRecord
     Public Property Nome As String
 End Class
 
+''' <summary>
+''' An application as RTM6.exe loads it (RTM6.exe Tests.dll DemoLimitApp): its form runs twelve
+''' statements and notes each on the console.
+''' </summary>
+Public Class DemoLimitApp
+    Public InternalReflection As Object
+
+    Public WriteOnly Property EntryMain As Object
+        Set(ByVal value As Object)
+            Dim f As New Form
+            AddHandler f.Shown, Sub()
+                                    For i As Integer = 1 To 12
+                                        InternalReflection.ExecuteNonQuery("DB", New SqlClient.SqlCommand())
+                                        Console.WriteLine("statement " & i)
+                                    Next
+                                End Sub
+            f.ShowDialog()
+        End Set
+    End Property
+End Class
+
 <TestFixture>
 Public Class RuntimeTests
     <SetUp>
@@ -96,6 +117,22 @@ Public Class RuntimeTests
         r.Let_Value_Record(destinazione, origine)
         Assert.AreEqual({"A1", "Anna"}, {destinazione.Codice, destinazione.Nome})
         Assert.IsTrue(r.HasProperty(destinazione, "__Fields"))
+    End Sub
+
+    ''' <summary>
+    ''' The eleventh statement ends the application and the RTM6 process, so it runs in its own.
+    ''' </summary>
+    <Test>
+    Public Sub DemoLimitEndsTheApplicationAndTheProcess()
+        Dim psi As New ProcessStartInfo("mono", "RTM6.exe Tests.dll DemoLimitApp") With {.UseShellExecute = False, .WorkingDirectory = TestContext.CurrentContext.TestDirectory, .RedirectStandardOutput = True}
+        Using p As Process = Process.Start(psi)
+            Dim uscita = p.StandardOutput.ReadToEndAsync()
+            Dim finito As Boolean = p.WaitForExit(60000)
+            If Not finito Then p.Kill()
+            Assert.IsTrue(finito)
+            StringAssert.Contains("statement 10" & Environment.NewLine & "Demo mode", uscita.Result)
+            StringAssert.DoesNotContain("statement 11", uscita.Result)
+        End Using
     End Sub
 
     <Test>

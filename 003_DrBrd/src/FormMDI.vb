@@ -11,6 +11,7 @@ Public Class FormMDI
 
     Private Sub FormMDI_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         BoardTerminate()
+        BrdInternalReflection.ApplicationTerminate()
     End Sub
     Sub TimerTick()
         mtimer.Enabled = False

@@ -150,7 +150,7 @@ Public Class ClsDataBase
         If DemoMode = True Then
             If SqlCount > 10 And DemoMode Then
                 ConsWrite("Demo mode: max 10 Sql instructions. Generation aborted.", 0)
-                Application.Exit()
+                InternalReflection.ApplicationTerminate()
             End If
         End If
         DataBaseName = UCase(DataBaseName)

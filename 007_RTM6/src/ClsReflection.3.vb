@@ -425,13 +425,13 @@ Partial Public Class ClsReflection
 	End Sub
 
 	Public Function ExecuteNonQuery(dbname As String, cmd As Object) As Integer
-		' SqlCount is shared with ExecuteQuery, so the 11th statement of either kind triggers the
-		' abort. Application.Exit returns to this method, so the statement still runs.
+		' SqlCount is shared with ExecuteQuery, so the 11th statement of either kind ends the
+		' application before it runs.
 		If DemoMode Then
 			SqlCount += 1
 			If SqlCount > 10 And DemoMode Then
 				ConsWrite("Demo mode: max 10 Sql instructions. Generation aborted.", 0)
-				Application.Exit()
+				ApplicationTerminate()
 			End If
 		End If
 		' There is no Try here, so a failing statement leaves the state True.
@@ -475,7 +475,7 @@ Partial Public Class ClsReflection
 			SqlCount += 1
 			If SqlCount > 10 And DemoMode Then
 				ConsWrite("Demo mode: max 10 Sql instructions. Generation aborted.", 0)
-				Application.Exit()
+				ApplicationTerminate()
 			End If
 		End If
 		SetSQLState(True)

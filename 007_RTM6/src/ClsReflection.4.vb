@@ -25,12 +25,12 @@ Partial Public Class ClsReflection
   ' **************************************************************************************************
   Public Function ExecuteScalar(ByVal dbname As String, ByVal cmd As Object, ByRef RowsAffected As Integer) As Object
 
-    ' In demo mode the eleventh SQL call asks the application to exit.
+    ' In demo mode the eleventh SQL call ends the application.
     If DemoMode Then
       SqlCount += 1
       If SqlCount > 10 And DemoMode Then
         ConsWrite("Demo mode: max 10 Sql instructions. Generation aborted.", 0)
-        System.Windows.Forms.Application.Exit()
+        ApplicationTerminate()
       End If
     End If
 

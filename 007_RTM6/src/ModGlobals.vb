@@ -78,14 +78,15 @@ Public Module ModGlobals
             Application.Run(New Form1)
         Else
             InternalReflection.LoadAssemblyRTM(args(0), If(args.Length > 1, args(1), Path.GetFileNameWithoutExtension(args(0))))
-            ' The application's EntryMain has returned: the runtime ends, auto-close threads too.
-            InternalReflection.ApplicationTerminate()
         End If
+        ' Form1 is closed or the application's EntryMain has returned: the runtime ends, its ticket
+        ' and auto-close threads too.
+        InternalReflection.ApplicationTerminate()
     End Sub
 
     ''' <summary>
-    ''' Sets the paths from the working folder and creates the runtime's reflection and form
-    ''' processor.
+    ''' Sets the paths from the working folder, creates the runtime's reflection and form
+    ''' processor and starts the ticket thread.
     ''' </summary>
     Public Sub InitRuntime()
         GLOBAL_PATH = Directory.GetCurrentDirectory
@@ -95,6 +96,7 @@ Public Module ModGlobals
         PATH_TMP = Path.GetTempPath
         InternalReflection = New ClsReflection
         InternalFormProcessor = New ClsFormProcessor
+        StartThreadTicket()
     End Sub
 
     ''' <summary>
