@@ -73,7 +73,7 @@ Public Class DrBrdTests
     Public Sub OpenProjectLoadsTheDllsAndOpensTheOpenWindowsAtTheirPlaces()
         Dim bin As String = TestContext.CurrentContext.TestDirectory
         Dim ricerca As New RifObject With {.ObjectID = 1, .BoardID = 2, .ContainerID = 1, .ProjectName = "test", .ObjectName = "Ricerca",
-            .DLLReference = Path.Combine(bin, "anagrafico.dll"), .DLLClass = "___9RecRicerca", .ImageFile = Path.Combine(bin, "imgs", "dbbrd.png"),
+            .DLLReference = Path.Combine(bin, "anagrafico.dll"), .DLLClass = "___9RecRicerca", .ImageFile = Path.Combine(bin, "data.png"),
             .WinIsOpen = True, .WinTop = 120, .WinLeft = 450, .WinWidth = 300, .WinHeight = 200}
         Dim closed As New RifObject With {.ObjectID = 2, .BoardID = 3, .ContainerID = 1, .ProjectName = "test", .ObjectName = "Closed"}
         mdi.open_project(WriteProject(Board(), ricerca, closed))

@@ -209,9 +209,10 @@ Public Class RuntimeServicesTests
         Dim lista As New BindingList(Of RuntimeTestRecord)
         r.AddRowsToRecordBinding(lista, csv)
         Assert.AreEqual({"A1", "Anna", "B;2", "Bruno"}, lista.SelectMany(Function(x) {x.Codice, x.Nome}))
-        File.WriteAllLines(csv, {"Codice;Nome", "C3;Carla", "", "D4;""Dario"""})
+        AddHandler lista.AddingNew, Sub(s, e) e.NewObject = New RuntimeTestRecord With {.__Fields = "Codice|Nome|Importo|Data"}
+        File.WriteAllLines(csv, {"Codice;Nome;Importo;Data", "C3;Carla;;", "", "D4;""Dario"";12;25/12/2023"})
         Assert.AreEqual(2, r.ReflectFileIntoRecordBinding(csv, lista, True))
-        Assert.AreEqual({"Carla", "Dario"}, lista.Skip(1).Select(Function(x) x.Nome))
+        Assert.AreEqual({"Carla 0 18000101", "Dario 12 20231225"}, lista.Skip(1).Select(Function(x) x.Nome & " " & x.Importo & " " & x.Data.ToString("yyyyMMdd")))
     End Sub
 
     <Test>
@@ -234,6 +235,7 @@ Public Class RuntimeServicesTests
         Assert.AreNotEqual(Color.Black.ToArgb, diff.GetPixel(7, 7).ToArgb)
         Assert.AreEqual(100D, r.ImagePercentDiff(bianco, bianco))
         Assert.Less(r.ImagePercentDiff(bianco, rosso), 50D)
+        Assert.That(r.ImagePercentDiff(bianco, rosso, False), [Is].EqualTo(75D).Within(2D))
 
         Using f As New RuntimeTestForm("Disegno")
             f.Build("FIELD FOGLIO TYPE PICTUREBOX & WIDTH 40 & HEIGHT 40 ;" & vbLf & "SCREEN ""Disegno"" {" & vbLf & "[FOGLIO]" & vbLf & "}" & vbLf)

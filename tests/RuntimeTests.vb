@@ -16,6 +16,7 @@ Public Class RuntimeTestForm
     Public MyFillNameCollection As New Collection
     Public SRV_STRINGRECEIVED As Object
     Public CLI_CONNECT As Object
+    Public ATTIVO_CLICK As Object
 
     Public Sub New(ByVal nome As String)
         MyParent = Me
@@ -52,6 +53,8 @@ Public Class RuntimeTestRecord
     Public __Fields As String = "Codice|Nome"
     Public Property Codice As String
     Public Property Nome As String
+    Public Property Importo As Integer
+    Public Property Data As Date
 End Class
 
 <TestFixture>
@@ -62,20 +65,27 @@ Public Class RuntimeTests
     End Sub
 
     <Test>
-    Public Sub NewFormPlacesEachFieldAtItsSlot()
+    Public Sub NewFormPlacesEachFieldAtItsSlotAndPassesASwitchClick()
         Using f As New RuntimeTestForm("Prova")
             f.Build("FIELD NOME TYPE TEXTBOX ;" & vbLf &
                     "FIELD CONFERMA TYPE BUTTON & TEXT ""Ok"" ;" & vbLf &
+                    "FIELD ATTIVO TYPE SWITCH ;" & vbLf &
                     "SCREEN ""Anagrafica"" {" & vbLf &
                     "Nome: [NOME      ]" & vbLf &
                     vbLf &
                     "   Salva [CONFERMA ]" & vbLf &
+                    "[ATTIVO]" & vbLf &
                     "}" & vbLf)
             Dim nome As Control = ModGlobals.FindControl(f, "Container_NOME")
             Dim conferma As Control = ModGlobals.FindControl(f, "Container_CONFERMA")
             Assert.AreEqual("Anagrafica", f.Text)
             Assert.AreEqual(New Rectangle(6 * 10 + 5, 0, 12 * 10, 25), nome.Bounds)
             Assert.AreEqual(New Point(9 * 10 + 5, 2 * 25), conferma.Location)
+            f.Show()
+            Dim attivo As RTMSwitch = ModGlobals.FindControl(f, "Container_ATTIVO")
+            Assert.IsNotNull(CType(ModGlobals.FindControl(f, "ATTIVO"), PictureBox).Image)
+            attivo.ChangeState()
+            Assert.AreEqual({attivo, True}, f.ATTIVO_CLICK)
         End Using
     End Sub
 

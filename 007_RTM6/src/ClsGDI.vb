@@ -7,7 +7,7 @@ Public Class ClsGDI
     Public Function GetIconFromImage(ImagePath As String) As Icon
         Dim res As Icon = Nothing
         Try
-            res = Icon.FromHandle(CType(InternalReflection.LoadImage(ImagePath), Bitmap).GetHicon)
+            res = Icon.FromHandle(New Bitmap(InternalReflection.LoadImage(ImagePath)).GetHicon)
         Catch ex As Exception
             StrLastError = "In GetIconFromImage: " + ex.Message.ToString
         End Try

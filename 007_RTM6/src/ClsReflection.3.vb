@@ -411,12 +411,12 @@ Partial Public Class ClsReflection
 		End If
 
 		' With Total 40000, BG 10000, Match 27000 and Diff 3000, ignoring background gives 90.
-		' Otherwise the result is 13000*100/40000 = 32.5.
+		' Otherwise the result is 37000*100/40000 = 92.5.
 		If IgnoreBackGround Then
 			Total = Total - BGCount
 			Return CDec((MatchCount * 100) / Total)
 		Else
-			Return CDec(((BGCount + DiffCount) * 100) / Total)
+			Return CDec(((BGCount + MatchCount) * 100) / Total)
 		End If
 	End Function
 

@@ -96,7 +96,7 @@ Partial Public Class ClsReflection
 
                 CType(recdest, IBindingList).AddNew()
 
-                Dim recfields() As Object = Split(rigalett, fieldsep)
+                Dim recfields() As Object = Split(rigalett, fieldsep).Cast(Of Object).ToArray
                 Dim keyindex As Integer = -1
 
                 ' Cells map to the names in __Fields by position. Extra cells are ignored and
@@ -126,7 +126,7 @@ Partial Public Class ClsReflection
 
                     Select Case UCase(First.Commons.Property.DynaAccessUtils.GetPropertyType(recdest(recdest.count - 1), campo).Name)
 
-                        Case UCase("DATE")
+                        Case UCase("DATETIME")
 
                             ' Empty dates fall back to DEFAULT_DATE before passing through
                             ' verify_date.

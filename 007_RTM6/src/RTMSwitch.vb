@@ -54,9 +54,9 @@ Public Class RTMSwitch
         End If
         If SwitchState Then
             ' The picture is loaded from disk on every call.
-            PictureBox1.Image = System.Drawing.Image.FromFile(PATH_IMG & "\imgs\btnon.png")
+            PictureBox1.Image = InternalReflection.LoadImage(PATH_IMG & "\imgs\btnon.png")
         Else
-            PictureBox1.Image = System.Drawing.Image.FromFile(PATH_IMG & "\imgs\btnoff.png")
+            PictureBox1.Image = InternalReflection.LoadImage(PATH_IMG & "\imgs\btnoff.png")
         End If
     End Sub
 
