@@ -61,16 +61,23 @@ Public Class ServersideTests
         Assert.IsFalse(File.Exists(Path.Combine(Archive.FileStorage, CStr(cliente), "5", CStr(id))))
     End Sub
 
+    ''' <summary>
+    ''' Also for a customer with no documents, hence no folder in STORAGE: its job is answered too.
+    ''' </summary>
     <Test>
     Public Sub DeleteAllRemovesEveryDocumentOfTheCustomer()
         Dim cliente As Integer = Archive.Customer("DeleteAll srl")
         Archive.Document(cliente, 6, "a.txt", "a")
         Archive.Document(cliente, 7, "b.txt", "b")
+        Dim senza As Integer = Archive.Customer("DeleteAll senza documenti srl")
+        If Directory.Exists(Path.Combine(Archive.FileStorage, CStr(senza))) Then Directory.Delete(Path.Combine(Archive.FileStorage, CStr(senza)), True)
         File.WriteAllText(Path.Combine(Archive.FileIn, "4.job"), cliente & vbCrLf & "DELETEALL")
+        File.WriteAllText(Path.Combine(Archive.FileIn, "5.job"), senza & vbCrLf & "DELETEALL")
         Using s As New ServerProcess()
-            Assert.IsTrue(Archive.WaitFor(Function() File.Exists(Path.Combine(Archive.FileIn, "4.job.done"))), s.Output.ToString())
+            Assert.IsTrue(Archive.WaitFor(Function() File.Exists(Path.Combine(Archive.FileIn, "4.job.done")) AndAlso File.Exists(Path.Combine(Archive.FileIn, "5.job.done"))), s.Output.ToString())
         End Using
         Assert.AreEqual({"DELETED ALL", CStr(cliente)}, File.ReadAllLines(Path.Combine(Archive.FileIn, "4.job.done")))
+        Assert.AreEqual({"DELETED ALL", CStr(senza)}, File.ReadAllLines(Path.Combine(Archive.FileIn, "5.job.done")))
         Assert.AreEqual(0, Archive.Sql("select count( *) from TabDocumenti where IDAnagrafico= @Par1 ", cliente))
         Assert.IsFalse(Directory.Exists(Path.Combine(Archive.FileStorage, CStr(cliente))))
     End Sub

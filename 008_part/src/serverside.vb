@@ -306,9 +306,9 @@ Public Class serverside
 
                 Console.WriteLine("Deleting (ALL): " & RecINI.StorageFolder & "\" & xData(0))
 
-                ' This deletes recursively. If the owner has no folder it throws, and then the
-                ' rows below stay and the job file is left in place.
-                System.IO.Directory.Delete(RecINI.StorageFolder & "\" & xData(0), True)
+                ' This deletes recursively, if the owner has a folder. One with no documents has
+                ' none, and its rows are deleted and its job answered all the same.
+                If System.IO.Directory.Exists(RecINI.StorageFolder & "\" & xData(0)) Then System.IO.Directory.Delete(RecINI.StorageFolder & "\" & xData(0), True)
                 Call InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                 If True Then
                     InternalReflection.AutoCloseNewSql("DB")
