@@ -16,6 +16,7 @@ Public Class RuntimeTestForm
     Public MyFillNameCollection As New Collection
     Public SRV_STRINGRECEIVED As Object
     Public CLI_CONNECT As Object
+    Public CLI_DATARECEIVED As Object
 
     Public Sub New(ByVal nome As String)
         MyParent = Me
@@ -113,6 +114,13 @@ Public Class RuntimeTests
             CType(ModGlobals.FindControl(f, "CLI"), TCPControl).Client.SendString(7, "ciao")
             Assert.IsTrue(f.WaitFor(Function() f.SRV_STRINGRECEIVED IsNot Nothing))
             Assert.AreEqual({7, "ciao"}, {f.SRV_STRINGRECEIVED(1), f.SRV_STRINGRECEIVED(2)})
+            ' A file sent by the server into the client's folder dalserver\ is written there.
+            Dim documento As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".txt")
+            File.WriteAllText(documento, "dal server")
+            Directory.CreateDirectory("dalserver")
+            CType(f.SRV_STRINGRECEIVED(0), tcpConnection).SendFile(8, documento, "dalserver\")
+            Assert.IsTrue(f.WaitFor(Function() f.CLI_DATARECEIVED IsNot Nothing))
+            Assert.AreEqual("dal server", File.ReadAllText(Path.Combine("dalserver", Path.GetFileName(documento))))
         End Using
     End Sub
 End Class

@@ -189,9 +189,9 @@ Partial Public Class TCPControl
                 root = root & IO.Path.DirectorySeparatorChar
             End If
         Else
-            root = IO.Path.GetFullPath(baseFolder)
+            root = IO.Path.GetFullPath(baseFolder.Replace("\", IO.Path.DirectorySeparatorChar))
         End If
-        Dim full As String = IO.Path.GetFullPath(target)
+        Dim full As String = IO.Path.GetFullPath(target.Replace("\", IO.Path.DirectorySeparatorChar))
         Return full.Length > root.Length AndAlso full.StartsWith(root, StringComparison.OrdinalIgnoreCase)
     End Function
 
