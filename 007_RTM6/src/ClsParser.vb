@@ -64,7 +64,7 @@ Public Class ClsParser
             ' Characters below code 14, such as tab, CR and LF, are left out of the instruction
             ' text.
             If Asc(SrcChar) < 14 Then
-                If SrcChar = vbCr Then contaCRLF += 1
+                If SrcChar = vbLf Then contaCRLF += 1
             Else
                 If SrcChar = "*" And InRemark Then SlashStar = True
                 If SrcChar = "/" And SlashStar And InRemark Then
@@ -202,9 +202,9 @@ Public Class ClsParser
         Dim Xptr As Integer = 0
         For Xptr = 1 To Len(StrCodice)
             Dim StrChar = Mid(StrCodice, Xptr, 1)
-            ' CR is counted before it becomes a space, so each word's position is the number of
-            ' CRs seen before it.
-            If StrChar = vbCr Then contaCRII += 1
+            ' LF is counted before it becomes a space, so each word's position is the number of
+            ' LFs seen before it.
+            If StrChar = vbLf Then contaCRII += 1
             If Asc(StrChar) < 14 Then StrChar = " "
 
             If InRemark And StrChar <> "*" And StrChar <> "/" Then Continue For
@@ -214,7 +214,7 @@ Public Class ClsParser
                         If InRemark Then
                             If StrChar = "*" And Mid(StrCodice, Xptr + 1, 1) = "/" Then
                                 InRemark = False
-                                Xptr += 2
+                                Xptr += 1
                             End If
                             Continue For
                         End If

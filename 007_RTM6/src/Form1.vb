@@ -254,7 +254,7 @@ Public Class Form1
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Restores the script saved by the last Button1 click. Without the file, TextBox1 stays as
         ' the designer left it.
-        If System.IO.File.Exists("C:\rtm\rtm6\Testparser\prova.rtm") Then
+        If System.IO.File.Exists(System.IO.Path.GetFullPath("C:\rtm\rtm6\Testparser\prova.rtm")) Then
             Me.TextBox1.Text = System.IO.File.ReadAllText("C:\rtm\rtm6\Testparser\prova.rtm")
         End If
     End Sub
