@@ -290,8 +290,8 @@ Public Class DocumentalJob
     End Function
 
     ''' <summary>
-    ''' Ticks every document of the customer, retrieves them into the folder, then deletes them;
-    ''' returns the number of rows the grid showed.
+    ''' Ticks every document of the customer with a click on its SiNo box, retrieves them into the
+    ''' folder, then deletes them; returns the number of rows the grid showed.
     ''' </summary>
     Public Function RetrieveAndDeleteMany(ByVal cliente As Integer, ByVal cartella As String) As Integer
         Dim righe As Integer = 0
@@ -303,8 +303,14 @@ Public Class DocumentalJob
                                  End Sub)
                 OnForm("fGesMultiDoc", Sub(f)
                                            righe = Grid(f, "GRIGLIA").RowsCount
-                                           For Each r As Object In CObj(f).RecDocumenti
-                                               r.SiNo = True
+                                           Dim tabella As DataGridView = Grid(f, "GRIGLIA").Controls.OfType(Of DataGridView).First()
+                                           For r As Integer = 0 To righe - 1
+                                               ' Button down and up on the box, as the message loop hands them over.
+                                               Dim box As Rectangle = tabella.GetCellDisplayRectangle(0, r, False)
+                                               Dim punto As New IntPtr((box.Y + box.Height \ 2) << 16 Or (box.X + box.Width \ 2))
+                                               For Each messaggio As Integer In {&H201, &H202}
+                                                   tabella.GetType().GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tabella, {Message.Create(tabella.Handle, messaggio, New IntPtr(1), punto)})
+                                               Next
                                            Next
                                            Grid(f, "GRIGLIA").Set_Selected_Index("TO", New Object() {0})
                                            Click(f, "BRICHIAMA")

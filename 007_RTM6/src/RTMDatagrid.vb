@@ -237,7 +237,8 @@ Partial Public Class RTMDatagrid
         If Not Me.DataGridView1.ReadOnly Then
             ' Only an editable grid goes back into edit mode, with the cell's text selected.
             Me.DataGridView1.BeginEdit(True)
-            Me.DataGridView1.RefreshEdit()
+            ' A check-box cell edits with no editing control, which Mono's RefreshEdit requires.
+            If Not IsNothing(Me.DataGridView1.EditingControl) Then Me.DataGridView1.RefreshEdit()
         End If
         Me.in_refresh = False
     End Sub
