@@ -50,4 +50,19 @@ Public Class DatabaseTests
         Assert.AreEqual(1, CInt(r.ExecuteScalar("DBDEMO", cnt, affected)))
         db.Close()
     End Sub
+
+    ''' <summary>
+    ''' A statement that fails gives no DataSet, as an unknown database name does, once its error
+    ''' is shown.
+    ''' </summary>
+    <Test>
+    Public Sub CursorSQLGivesNothingWhenTheStatementFails()
+        TestDb.StartDatabases("DBDEMO")
+        Dim db As New ClsDataBase
+        db.Open("MSSQL", "DBDEMO", TestDb.ConnectionString("DBDEMO"), "Microsoft")
+        Dim ds As DataSet = Nothing, mostrato As Boolean = False
+        DrBrdTests.AnswerMessageBox(DialogResult.OK, Sub() mostrato = True)
+        db.CursorSQL("DBDEMO", "select * from Nessuna", ds)
+        Assert.AreEqual({True, True}, {mostrato, IsNothing(ds)})
+    End Sub
 End Class

@@ -77,4 +77,13 @@ Public Class InterpreterTests
             "' line 17", "End Set",
             "End Property"}) & vbCrLf, classe)
     End Sub
+
+    ''' <summary>
+    ''' A tab or a line end between two words of an instruction keeps them apart.
+    ''' </summary>
+    <Test>
+    Public Sub InstructionsKeepWordsSeparatedByATabOrALineEnd()
+        Dim parser As New ClsParser("Dim" & vbTab & "x;" & vbLf & "x" & vbLf & "= 1;", 1)
+        Assert.AreEqual({"Dim x", " x = 1"}, parser.CollInstructions.Cast(Of ParserInstruction).Select(Function(p) p.SourceLine).ToArray())
+    End Sub
 End Class

@@ -111,6 +111,20 @@ Public Class RuntimeTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A definition passed as text is built as a file is; a button keeps the font its FONT gives.
+    ''' </summary>
+    <Test>
+    Public Sub NewFormBuildsADefinitionGivenAsTextAndAButtonKeepsItsFont()
+        Using f As New RuntimeTestForm("Testo")
+            ModGlobals.InternalFormProcessor.NewForm("FIELD CONFERMA TYPE BUTTON & TEXT ""Ok"" & FONT ""Arial"" 12 REGULAR ;" & vbLf &
+                                                     "SCREEN ""Testo"" {" & vbLf & "   [CONFERMA ]" & vbLf & "}" & vbLf, f)
+            Assert.AreEqual(New Point(3 * 10 + 5, 0), ModGlobals.FindControl(f, "Container_CONFERMA").Location)
+            Dim bottone As Control = ModGlobals.FindControl(f, "CONFERMA")
+            Assert.AreEqual({12.0F, False}, {bottone.Font.Size, bottone.Font.Bold})
+        End Using
+    End Sub
+
     <Test>
     Public Sub EvalComputesAFormulaWithAnAddedVariable()
         Dim r As ClsReflection = ModGlobals.InternalReflection

@@ -183,9 +183,9 @@ Public Class ClsDataBase
                         ioConn.Close()
                     End If
                 Catch exsql As Exception
-                    ' Errors are shown to the user, not returned. miods may already hold the new
-                    ' DataSet created before Fill.
+                    ' Errors are shown to the user, and miods is Nothing as for an unknown name.
                     MsgBox(exsql.Message.ToString)
+                    miods = Nothing
                     Exit Sub
                 End Try
             Case ClsConnection.DbTypes.OleDb
@@ -207,6 +207,7 @@ Public Class ClsDataBase
                     End If
                 Catch exsql As Exception
                     MsgBox(exsql.Message.ToString)
+                    miods = Nothing
                     Exit Sub
                 End Try
             Case ClsConnection.DbTypes.Odbc
@@ -226,6 +227,7 @@ Public Class ClsDataBase
                     End If
                 Catch exsql As Exception
                     MsgBox(exsql.Message.ToString)
+                    miods = Nothing
                     Exit Sub
                 End Try
 

@@ -327,7 +327,7 @@ Public Class ClsFormProcessor
                 End If
 
 
-                Ps.IIParse(File.ReadAllText(GLOBAL_PATH & "\" & altPath))
+                Ps.IIParse(File.ReadAllText(FormPath))
 
             End If
         Else
@@ -1009,7 +1009,7 @@ Public Class ClsFormProcessor
         Dim CopySt As Boolean = False
         Dim RowLine As String = ""
 
-        For Each ln As String In IO.File.ReadAllLines(FormPath.Replace("""", ""))
+        For Each ln As String In If(InStr(FormPath, "{") = 0, IO.File.ReadAllLines(FormPath.Replace("""", "")), Split(Replace(FormPath, vbCr, ""), vbLf))
 
             If InStr(ln, "{") > 0 Then
 
@@ -1456,7 +1456,7 @@ Public Class ClsFormProcessor
                             MainPanel.Width = MaxWidth
                             MainPanel.Height = MaxHeight
 
-                            FButton.Button1.Font = New Font("Arial New", 8, FontStyle.Bold)
+                            If IsNothing(Ctrl.FontType) Then FButton.Button1.Font = New Font("Arial New", 8, FontStyle.Bold)
 
                             ' With an image and no text, the image is centred; with both, the
                             ' image sits above and the text below.

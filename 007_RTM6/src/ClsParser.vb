@@ -61,10 +61,11 @@ Public Class ClsParser
 
         For ShadowPointer = 1 To Len(OriginalSource)
             Dim SrcChar As String = Mid(OriginalSource, ShadowPointer, 1)
-            ' Characters below code 14, such as tab, CR and LF, are left out of the instruction
-            ' text.
+            ' Characters below code 14, such as tab, CR and LF, stand as a space in the instruction
+            ' text (after a held "/"), so the words on either side stay apart.
             If Asc(SrcChar) < 14 Then
                 If SrcChar = vbLf Then contaCRLF += 1
+                If Not InRemark Then CharBuffer += If(SlashStar, "/ ", " ") : SlashStar = False
             Else
                 If SrcChar = "*" And InRemark Then SlashStar = True
                 If SrcChar = "/" And SlashStar And InRemark Then
