@@ -63,13 +63,16 @@ Partial Public Class ClsReflection
 
             For Each ctr As Object In f.Controls
                 'se è un pannello
+                ' Conditions from different panels and pages are joined with " And " as well.
                 If TypeOf (ctr) Is Panel Then
-                    strq = strq & " " & Me.GetQbePanel(formname, DirectCast(ctr, Panel), lCommand, dbname)
+                    Dim qp As String = Me.GetQbePanel(formname, DirectCast(ctr, Panel), lCommand, dbname)
+                    If qp <> "" Then strq = strq & IIf(strq = "", " ", " And ") & qp
                 End If
                 If TypeOf (ctr) Is TabControl Then
                     For Each tb As TabPage In DirectCast(ctr, TabControl).TabPages
                         ' Each TabPage's first control must be a Panel, or DirectCast throws.
-                        strq = strq & " " & Me.GetQbePanel(formname, DirectCast(tb.Controls.Item(0), Panel), lCommand, dbname)
+                        Dim qp As String = Me.GetQbePanel(formname, DirectCast(tb.Controls.Item(0), Panel), lCommand, dbname)
+                        If qp <> "" Then strq = strq & IIf(strq = "", " ", " And ") & qp
                     Next
                 End If
             Next
@@ -306,6 +309,7 @@ Partial Public Class ClsReflection
             'se è un pannello
             If TypeOf (ctr) Is Panel Then
                 valid = Me.IsValidFields(formname, ctr)
+                If Not valid Then Exit For
             End If
             If TypeOf (ctr) Is TabControl Then
                 Dim activetab As TabPage = CType(ctr, TabControl).SelectedTab
@@ -358,11 +362,11 @@ Partial Public Class ClsReflection
         For Each ctr As Object In f.Controls
             'se è un pannello
             If TypeOf (ctr) Is Panel Then
-                qbeFound = Me.IsQBEFields(formname, ctr)
+                qbeFound = qbeFound OrElse Me.IsQBEFields(formname, ctr)
             End If
             If TypeOf (ctr) Is TabControl Then
                 For Each tb As TabPage In DirectCast(ctr, TabControl).TabPages
-                    qbeFound = Me.IsQBEFields(formname, tb.Controls(0))
+                    qbeFound = qbeFound OrElse Me.IsQBEFields(formname, tb.Controls(0))
                     ' The search stops at the first tab page that contains a QBE field.
                     If qbeFound Then Exit For
                 Next
@@ -390,17 +394,17 @@ Partial Public Class ClsReflection
         For Each ctr As Object In f.Controls
             'se è un pannello
             If TypeOf (ctr) Is Panel Then
-                valid = Me.IsModifiedFields(formname, ctr)
+                valid = valid OrElse Me.IsModifiedFields(formname, ctr)
             End If
             If TypeOf (ctr) Is TabControl Then
                 Dim activetab As TabPage = CType(ctr, TabControl).SelectedTab
                 For Each tb As TabPage In DirectCast(ctr, TabControl).TabPages
                     CType(ctr, TabControl).SelectedTab = tb
-                    valid = Me.IsModifiedFields(formname, tb.Controls(0))
-                    If Not valid Then
+                    valid = valid OrElse Me.IsModifiedFields(formname, tb.Controls(0))
+                    ' The first edited page ends the search: the form is modified.
+                    If valid Then
                         CType(ctr, TabControl).SelectedTab = activetab
-                        valid = False
-                        Exit Function
+                        Return True
                     End If
                 Next
                 CType(ctr, TabControl).SelectedTab = activetab

@@ -229,7 +229,8 @@ Partial Public Class ClsReflection
 			percorso = GetRelativePath(percorso)
 			If Not UCase$(percorso).EndsWith("DCM") Then
 				Dim fs As New FileStream(percorso, FileMode.Open, FileAccess.Read)
-				LoadUnlockedImage = Image.FromStream(fs)
+				' The image is read from a copy in memory, so closing the file leaves it whole.
+				LoadUnlockedImage = Image.FromStream(New MemoryStream(New BinaryReader(fs).ReadBytes(CInt(fs.Length))))
 				' The stream is closed only while inaddparameter is False.
 				If Not inaddparameter Then
 					fs.Close()

@@ -27,11 +27,11 @@ Partial Public Class ClsReflection
             [Property].DynaAccessUtils.SetProperty(oggetto, proprieta, New Object() {elDoc.Name, elDoc.DocumentData})
         Else
             If TypeOf valore Is Byte() Then
-                Using ms As New System.IO.MemoryStream(DirectCast(valore, Byte()))
-                    ' Byte arrays are turned into an Image before assignment, so the target
-                    ' property has to accept an image.
-                    valore = Image.FromStream(ms)
-                End Using
+                ' The stream stays open, as the image reads from it for its whole lifetime.
+                Dim ms As New System.IO.MemoryStream(DirectCast(valore, Byte()))
+                ' Byte arrays are turned into an Image before assignment, so the target
+                ' property has to accept an image.
+                valore = Image.FromStream(ms)
             End If
             If [Property].DynaAccessUtils.HasProperty(oggetto, proprieta) Then
                 [Property].DynaAccessUtils.SetProperty(oggetto, proprieta, AccentStringFilter(valore))
@@ -62,9 +62,8 @@ Partial Public Class ClsReflection
                 If valore.length = 8 Then
                     valore = "0x" & Replace(BitConverter.ToString(valore), "-", "")
                 Else
-                    Using ms As New System.IO.MemoryStream(DirectCast(valore, Byte()))
-                        valore = Image.FromStream(ms)
-                    End Using
+                    ' The stream stays open, as the image reads from it for its whole lifetime.
+                    valore = Image.FromStream(New System.IO.MemoryStream(DirectCast(valore, Byte())))
                 End If
             End If
             Return valore
@@ -333,15 +332,15 @@ Partial Public Class ClsReflection
 
     Public Sub SetCiloci()
         ' If DATEFORMAT starts with "d", formulas use "." for decimals and "," between arguments;
-        ' otherwise the two are swapped.
+        ' otherwise "," for decimals and ";" between arguments, as "." also names members.
         If Mid(DATEFORMAT, 1, 1) = "d" Then
             'if decimal separator is a dot, then the function argument separator is a comma
             ExprContext.ParserOptions.DecimalSeparator = "."c
             ExprContext.ParserOptions.FunctionArgumentSeparator = ","c
         Else
-            'if it's a comma, the argument separator is a dot
+            'if it's a comma, the argument separator is a semicolon
             ExprContext.ParserOptions.DecimalSeparator = ","c
-            ExprContext.ParserOptions.FunctionArgumentSeparator = "."c
+            ExprContext.ParserOptions.FunctionArgumentSeparator = ";"c
         End If
         ' Changed parser options only take effect after the parser is recreated, so this must
         ' follow the separator settings.

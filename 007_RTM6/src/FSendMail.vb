@@ -37,7 +37,10 @@ Public Class FSendMail
                 tbBCC.Text &= mm
             Next
         End If
-        ListBox1.DataSource = Me.MailAttach
+        ' The list box holds its own items, so the add and remove buttons can change them.
+        For Each ma In Me.MailAttach
+            ListBox1.Items.Add(ma)
+        Next
         tbSubject.Text = Me.MailObject
         tbBody.Text = Me.MailBody
     End Sub
