@@ -157,22 +157,30 @@ Public Class RuntimeServicesTests
 
     <Test>
     Public Sub SendMailThroughTheDialogSendsWhatItConfirms()
-        Dim allegato As String = Path.Combine(cartella, "allegato.txt")
+        Dim allegato As String = Path.Combine(cartella, "allegato.txt"), tolto As String = Path.Combine(cartella, "tolto.txt")
         File.WriteAllText(allegato, "contenuto")
+        File.WriteAllText(tolto, "contenuto")
         Dim server As Task(Of String) = SmtpServer()
         Dim mostrati As String() = Nothing
         WhenShown(Function(f) TypeOf f Is FSendMail,
                   Sub(m)
                       mostrati = {Find(Of TextBox)(m, "tbA").Text, Find(Of ListBox)(m, "ListBox1").Items(0)}
                       Find(Of TextBox)(m, "tbA").Text = "carla@example.org"
+                      ' The second attachment is removed with the remove button.
+                      Try
+                          Find(Of ListBox)(m, "ListBox1").SelectedIndex = 1
+                          Find(Of Button)(m, "Button3").PerformClick()
+                      Catch
+                      End Try
                       Find(Of Button)(m, "Button1").PerformClick()
                   End Sub)
-        Assert.AreEqual("", r.SendMail("rtm@example.org", {"anna@example.org", "bruno@example.org"}, {}, {}, {allegato}, "Prova", "Testo", False, "127.0.0.1", "", "", True))
+        Assert.AreEqual("", r.SendMail("rtm@example.org", {"anna@example.org", "bruno@example.org"}, {}, {}, {allegato, tolto}, "Prova", "Testo", False, "127.0.0.1", "", "", True))
         Assert.AreEqual({"anna@example.org;bruno@example.org", allegato}, mostrati)
         Assert.IsTrue(server.Wait(5000))
         StringAssert.Contains("RCPT TO:<carla@example.org>", server.Result)
         StringAssert.DoesNotContain("anna@example.org", server.Result)
         StringAssert.Contains("allegato.txt", server.Result)
+        StringAssert.DoesNotContain("tolto.txt", server.Result)
     End Sub
 
     <Test>

@@ -117,6 +117,16 @@ Public Class RuntimeTests
         Assert.IsTrue(r.AddVariable("prezzo", 12.5))
         Assert.AreEqual(27.5, r.Eval("prezzo * 2 + 2.5"))
         r.RemoveVariable("prezzo")
+        ' A date format that does not start with d gives a comma decimal separator.
+        Dim formato As String = ModGlobals.DATEFORMAT
+        ModGlobals.DATEFORMAT = "MM/dd/yyyy"
+        Try
+            Dim virgola As New ClsReflection()
+            virgola.AddVariable("testo", "abc")
+            Assert.AreEqual(3.5, virgola.ExprContext.CompileDynamic("Max(testo.Length; 3,5)").Evaluate())
+        Finally
+            ModGlobals.DATEFORMAT = formato
+        End Try
     End Sub
 
     <Test>
@@ -128,6 +138,36 @@ Public Class RuntimeTests
         r.Let_Value_Record(destinazione, origine)
         Assert.AreEqual({"A1", "Anna"}, {destinazione.Codice, destinazione.Nome})
         Assert.IsTrue(r.HasProperty(destinazione, "__Fields"))
+    End Sub
+
+    ''' <summary>
+    ''' A form of a panel (screen Uno) and a tab control (screens Due and Tre), built by two NewForm calls:
+    ''' the form checks and the query by example take every panel and page into account.
+    ''' </summary>
+    <Test>
+    Public Sub FormChecksAndQbeTakeEveryPanelAndPage()
+        Dim r As ClsReflection = ModGlobals.InternalReflection
+        Dim rec As New RuntimeTestRecord With {.Codice = "", .Nome = "Anna"}
+        Using f As New RuntimeTestForm("Schede")
+            For Each campo As String In {"Codice", "Nome"}
+                f.MyFillCollection.Add(rec, UCase(campo))
+                f.MyFillNameCollection.Add(campo, UCase(campo))
+            Next
+            f.Build("FIELD CODICE TYPE TEXTBOX & QBE & NOTEMPTY ;" & vbLf & "SCREEN ""Uno"" {" & vbLf & "[CODICE  ]" & vbLf & "}" & vbLf)
+            f.Build("FIELD NOME TYPE TEXTBOX & QBE ;" & vbLf & "FIELD NOTE TYPE TEXTBOX ;" & vbLf &
+                    "SCREEN ""Due"" {" & vbLf & "[NOME    ]" & vbLf & "}" & vbLf & "SCREEN ""Tre"" {" & vbLf & "[NOTE    ]" & vbLf & "}" & vbLf)
+            f.Show()
+            Dim codice As RTMTextBox = ModGlobals.FindControl(f, "Container_CODICE"), nome As RTMTextBox = ModGlobals.FindControl(f, "Container_NOME")
+            Assert.IsFalse(r.IsFormValid("Schede"))
+            ModGlobals.FindControl(f, "Container_NOTE").Controls.OfType(Of TextBox).First.Modified = True
+            Assert.IsTrue(r.IsFormModified("Schede"))
+            codice.HideShowQbe()
+            Assert.IsTrue(r.IsQBE("Schede"))
+            nome.HideShowQbe()
+            r.AddRemoveDatabase("QBEDB", "", "MSSQL|1")
+            Dim cmd As Object = New SqlClient.SqlCommand
+            Assert.AreEqual(" CODICE = @Schede_CODICE And NOME = @Schede_NOME", r.GetQbe("Schede", cmd, "QBEDB"))
+        End Using
     End Sub
 
     ''' <summary>
