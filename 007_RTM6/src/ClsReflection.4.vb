@@ -180,8 +180,8 @@ Partial Public Class ClsReflection
 
     Try
 
-      ' Same rules as rollback: a missing key or a failed Commit is logged, and a failed Commit
-      ' leaves the entry in place.
+      ' A missing key or a failed Commit is logged and thrown to the caller; a failed Commit
+      ' leaves the entry in place for RollBackTransaction.
       If TypeOf dbase Is SqlConnection Then
         DirectCast(TransactionMSSQL(dbname), SqlTransaction).Commit()
         TransactionMSSQL.Remove(dbname)
@@ -200,6 +200,8 @@ Partial Public Class ClsReflection
     Catch err As Exception
 
       ConsWrite("CommitTransaction: " & err.Message.ToString, 0)
+      Call SetSQLState(False)
+      Throw
 
     End Try
 
@@ -282,7 +284,7 @@ Partial Public Class ClsReflection
   Public Sub RefreshFromClass(ByVal oggetto As Object)
     If IsNothing(oggetto) = False Then
       For Each myelement As Object In oggetto
-        If TypeOf oggetto Is clsDocuments Then Continue For
+        If TypeOf myelement Is clsDocuments Then Continue For
         RefreshForm(myelement.name, 1, 2)
       Next
     End If

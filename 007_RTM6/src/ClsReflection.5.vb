@@ -141,7 +141,7 @@ Partial Public Class ClsReflection
             f.MailTo = MailTo
             f.MailCC = MailCC
             f.MailBCC = MailBCC
-            For Each f2 In MailAttach
+            For Each f2 In If(MailAttach, New Object() {})
                 f.MailAttach.Add(f2)
             Next
             f.MailObject = MailObject

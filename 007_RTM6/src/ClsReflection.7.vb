@@ -171,9 +171,9 @@ ByVal m_color As Pen)
                         Case "SUMOF"
                             ret += fodd
                         Case "MINOF"
-                            If fodd < ret Then ret = fodd
+                            If fodd < ret Or cont = 0 Then ret = fodd
                         Case "MAXOF"
-                            If fodd > ret Then ret = fodd
+                            If fodd > ret Or cont = 0 Then ret = fodd
                         Case "AVGOF"
                             bb = 0
                             ' ee is set only here, so with no rows it stays 0 and the divisor
@@ -207,7 +207,7 @@ ByVal m_color As Pen)
             Case "MINOF"
                 Try
                     For i As Integer = bb To ee
-                        If DynaAccessUtils.GetProperty(objarray(i), nomecampo) < ret Then ret = DynaAccessUtils.GetProperty(objarray(i), nomecampo)
+                        If i = bb OrElse DynaAccessUtils.GetProperty(objarray(i), nomecampo) < ret Then ret = DynaAccessUtils.GetProperty(objarray(i), nomecampo)
                     Next
                 Catch
                     MsgBox("ERROR in LIST OPS")
@@ -215,7 +215,7 @@ ByVal m_color As Pen)
             Case "MAXOF"
                 Try
                     For i As Integer = bb To ee
-                        If DynaAccessUtils.GetProperty(objarray(i), nomecampo) > ret Then ret = DynaAccessUtils.GetProperty(objarray(i), nomecampo)
+                        If i = bb OrElse DynaAccessUtils.GetProperty(objarray(i), nomecampo) > ret Then ret = DynaAccessUtils.GetProperty(objarray(i), nomecampo)
                     Next
                 Catch
                     MsgBox("ERROR in LIST OPS")
@@ -241,8 +241,8 @@ ByVal m_color As Pen)
         If file1 = file2 Then
             Return True
         End If
-        Dim fs1 As New System.IO.FileStream(file1, System.IO.FileMode.Open)
-        Dim fs2 As New System.IO.FileStream(file2, System.IO.FileMode.Open)
+        Dim fs1 As New System.IO.FileStream(file1, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite)
+        Dim fs2 As New System.IO.FileStream(file2, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite)
         ' Files of different length are rejected before any byte is read.
         If fs1.Length <> fs2.Length Then
             fs1.Close()

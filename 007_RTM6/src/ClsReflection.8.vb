@@ -62,10 +62,10 @@ Partial Public Class ClsReflection
     End Function
     Public Function DecodeUTF8(ByVal str As String) As String
 
-        ' ASCII encoding replaces each non-ASCII character with "?", so "è" comes back as "?".
-        Dim bytesUTF = New System.Text.ASCIIEncoding().GetBytes(str)
+        ' Like EncodeUTF8, a UTF-8 round trip, so "è" comes back as "è".
+        Dim bytesUTF = New System.Text.UTF8Encoding().GetBytes(str)
 
-        Dim utfstr As String = New System.Text.ASCIIEncoding().GetString(bytesUTF)
+        Dim utfstr As String = New System.Text.UTF8Encoding().GetString(bytesUTF)
 
         Return utfstr
 
@@ -117,8 +117,8 @@ Partial Public Class ClsReflection
                     End If
 
                     ' The header check applies only while the list holds one record. A first line
-                    ' that repeats field names skips those cells, and one is later subtracted from
-                    ' the count, but the header record itself stays in the list.
+                    ' that repeats field names skips those cells, and its record is removed at the
+                    ' end.
                     If TypeOf recfields(keyindex) Is String AndAlso
                         (UCase(recfields(keyindex).trim) = UCase(campo.trim) And
                         recdest.count = 1) Then nrfielderror = 1 : Continue For
@@ -170,8 +170,9 @@ Partial Public Class ClsReflection
 
             Next
 
-            ' For example, a header plus three data lines leaves four records and returns 3.
-            Return recdest.count - nrfielderror
+            ' For example, a header plus three data lines leaves three records and returns 3.
+            If nrfielderror = 1 Then recdest.RemoveAt(0)
+            Return recdest.count
 
         End If
 
@@ -191,9 +192,9 @@ Partial Public Class ClsReflection
                 If TypeOf First.Commons.Property.DynaAccessUtils.GetProperty(Cosa, campo) Is Date Then If First.Commons.Property.DynaAccessUtils.GetProperty(Cosa, campo) = #1/1/1800# Then Continue For
                 If TypeOf First.Commons.Property.DynaAccessUtils.GetProperty(Cosa, campo) Is String Then If First.Commons.Property.DynaAccessUtils.GetProperty(Cosa, campo) = "" Then Continue For
                 Try
-                    ' Val of text that does not start with a number is 0, so such strings are
-                    ' dropped as keys too. If Val throws, the field is kept as a key.
-                    If Val(First.Commons.Property.DynaAccessUtils.GetProperty(Cosa, campo)) = 0 Then Continue For
+                    ' Values other than strings whose Val is 0 are dropped as keys; a non-empty
+                    ' string is kept, e.g. a code "AB12". If Val throws, the field is kept as a key.
+                    If Not TypeOf First.Commons.Property.DynaAccessUtils.GetProperty(Cosa, campo) Is String AndAlso Val(First.Commons.Property.DynaAccessUtils.GetProperty(Cosa, campo)) = 0 Then Continue For
                 Catch
                 End Try
                 UseBy.Add(campo)

@@ -38,17 +38,18 @@ Partial Public Class ClsReflection
             End Try
         End If
         Try
-            ' A new counter file is written with 0 and the function returns 0. valore is not
-            ' stored in this case.
+            ' A new counter file is written with valore (0 when it is -1) and returns it. If it
+            ' cannot be created, -1 is returned instead of waiting for a lock.
             If Not System.IO.File.Exists(FolderCounters & "\" & CounterName) Then
                 Try
                     FileOpen(99, FolderCounters & "\" & CounterName, OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
                     ' In Binary mode, position 1 holds a 4-byte Int32. This is the same slot
                     ' GetNextNumber reads and writes.
-                    FilePut(99, 0, 1)
+                    FilePut(99, Math.Max(valore, 0), 1)
                     FileClose(99)
-                    Return 0
+                    Return Math.Max(valore, 0)
                 Catch ex As Exception
+                    If Not System.IO.File.Exists(FolderCounters & "\" & CounterName) Then Return esito
                 End Try
             Else
                 ' With -1 the file is tried once, without waiting. The result is 0 if the lock was
