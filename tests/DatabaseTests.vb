@@ -48,6 +48,8 @@ Public Class DatabaseTests
         r.AddParameter(cnt, "@Par1", "DB1", "Microsoft")
         Dim affected As Integer
         Assert.AreEqual(1, CInt(r.ExecuteScalar("DBDEMO", cnt, affected)))
+        ' A commit with no transaction begun reaches the caller.
+        Assert.Catch(Sub() r.CommitTransaction("DBDEMO", db))
         db.Close()
     End Sub
 End Class

@@ -176,6 +176,12 @@ Public Class RuntimeServicesTests
     End Sub
 
     <Test>
+    Public Sub SendMailDialogWithNoAttachmentsOpensAndCloses()
+        WhenShown(Function(f) TypeOf f Is FSendMail, Sub(m) m.Close())
+        Assert.AreEqual("[ABORT]", r.SendMail("rtm@example.org", {"anna@example.org"}, Nothing, Nothing, Nothing, "Prova", "Testo", ShowIF:=True))
+    End Sub
+
+    <Test>
     Public Sub FileServicesLogCountCompareLockAndImport()
         Dim log As String = Path.Combine(cartella, "prova.log")
         r.WriteLog(log, "primo")
@@ -191,6 +197,10 @@ Public Class RuntimeServicesTests
         r.CounterPath(cartella)
         Try
             Assert.AreEqual({0, 1, 41, 42}, {r.InitCounter("fatture"), r.GetNextNumber("fatture"), r.InitCounter("fatture", 41), r.GetNextNumber("fatture")})
+            Assert.AreEqual({5, 6}, {r.InitCounter("ordini", 5), r.GetNextNumber("ordini")})
+            Dim senzaCartella As Task(Of Integer) = Task.Run(Function() r.InitCounter("manca\ordini", 5))
+            Assert.IsTrue(senzaCartella.Wait(5000))
+            Assert.AreEqual(-1, senzaCartella.Result)
         Finally
             ModGlobals.FolderCounters = contatori
         End Try
@@ -199,6 +209,9 @@ Public Class RuntimeServicesTests
         File.WriteAllLines(csv, {"A1;Anna", """B;2"";Bruno"})
         File.Copy(csv, csv & ".copia")
         Assert.IsTrue(r.FileCompare(csv, csv & ".copia"))
+        Using letto As New FileStream(csv, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Assert.IsTrue(r.FileCompare(csv, csv & ".copia"))
+        End Using
         File.AppendAllText(csv & ".copia", "C3;Carla")
         Assert.IsFalse(r.FileCompare(csv, csv & ".copia"))
         Using aperto As New FileStream(csv, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
@@ -212,7 +225,17 @@ Public Class RuntimeServicesTests
         AddHandler lista.AddingNew, Sub(s, e) e.NewObject = New RuntimeTestRecord With {.__Fields = "Codice|Nome|Importo|Data"}
         File.WriteAllLines(csv, {"Codice;Nome;Importo;Data", "C3;Carla;;", "", "D4;""Dario"";12;25/12/2023"})
         Assert.AreEqual(2, r.ReflectFileIntoRecordBinding(csv, lista, True))
-        Assert.AreEqual({"Carla 0 18000101", "Dario 12 20231225"}, lista.Skip(1).Select(Function(x) x.Nome & " " & x.Importo & " " & x.Data.ToString("yyyyMMdd")))
+        Assert.AreEqual({"Carla 0 18000101", "Dario 12 20231225"}, lista.Select(Function(x) x.Nome & " " & x.Importo & " " & x.Data.ToString("yyyyMMdd")))
+    End Sub
+
+    <Test>
+    Public Sub ArrayOpsMinAndMaxOfAListAndADataSet()
+        Dim piu = {New RuntimeTestRecord With {.Importo = 5}, New RuntimeTestRecord With {.Importo = 3}}
+        Dim meno = {New RuntimeTestRecord With {.Importo = -5}, New RuntimeTestRecord With {.Importo = -3}}
+        Dim ds As New DataSet, t As DataTable = ds.Tables.Add()
+        t.Columns.Add("Piu", GetType(Integer)) : t.Columns.Add("Meno", GetType(Integer))
+        t.Rows.Add(5, -5) : t.Rows.Add(3, -3)
+        Assert.AreEqual({3, -3, 3, -3}, {r.Array_OPS(piu, "Importo", "MINOF"), r.Array_OPS(meno, "Importo", "MAXOF"), r.Array_OPS(ds, "Piu", "MINOF"), r.Array_OPS(ds, "Meno", "MAXOF")})
     End Sub
 
     <Test>

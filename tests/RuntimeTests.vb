@@ -130,6 +130,21 @@ Public Class RuntimeTests
         Assert.IsTrue(r.HasProperty(destinazione, "__Fields"))
     End Sub
 
+    <Test>
+    Public Sub FillUsingCopiesTheRowOfATextKey()
+        Dim ds As New DataSet, t As DataTable = ds.Tables.Add()
+        t.Columns.Add("Codice") : t.Columns.Add("Nome")
+        t.Rows.Add("A1", "Anna") : t.Rows.Add("B2", "Bruno")
+        Dim rec As Object = New RuntimeTestRecord With {.Codice = "B2"}
+        ModGlobals.InternalReflection.FillUsing(rec, ds)
+        Assert.AreEqual("Bruno", rec.Nome)
+    End Sub
+
+    <Test>
+    Public Sub DecodeUtf8KeepsAccentedLetters()
+        Assert.AreEqual("città è", ModGlobals.InternalReflection.DecodeUTF8("città è"))
+    End Sub
+
     ''' <summary>
     ''' The eleventh statement ends the application and the RTM6 process, so it runs in its own.
     ''' </summary>
