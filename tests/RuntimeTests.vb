@@ -141,6 +141,18 @@ Public Class RuntimeTests
     End Sub
 
     <Test>
+    Public Sub RefreshFromClassSkipsDocuments()
+        Using f As New RuntimeTestForm("Scheda")
+            f.Build("FIELD NOME TYPE TEXTBOX ;" & vbLf & "SCREEN ""Scheda"" {" & vbLf & "[NOME]" & vbLf & "}" & vbLf)
+            f.Show()
+            Dim nome As TextBox = ModGlobals.FindControl(f, "Container_NOME").Controls.OfType(Of TextBox)().First()
+            nome.Modified = True
+            ModGlobals.InternalReflection.RefreshFromClass(New Collection From {New clsDocuments With {.Name = "Scheda"}})
+            Assert.IsTrue(nome.Modified)
+        End Using
+    End Sub
+
+    <Test>
     Public Sub DecodeUtf8KeepsAccentedLetters()
         Assert.AreEqual("città è", ModGlobals.InternalReflection.DecodeUTF8("città è"))
     End Sub
