@@ -154,6 +154,33 @@ Public Class RuntimeTests
         Assert.IsTrue(r.HasProperty(destinazione, "__Fields"))
     End Sub
 
+    <Test>
+    Public Sub FillUsingCopiesTheRowOfATextKey()
+        Dim ds As New DataSet, t As DataTable = ds.Tables.Add()
+        t.Columns.Add("Codice") : t.Columns.Add("Nome")
+        t.Rows.Add("A1", "Anna") : t.Rows.Add("B2", "Bruno")
+        Dim rec As Object = New RuntimeTestRecord With {.Codice = "B2"}
+        ModGlobals.InternalReflection.FillUsing(rec, ds)
+        Assert.AreEqual("Bruno", rec.Nome)
+    End Sub
+
+    <Test>
+    Public Sub RefreshFromClassSkipsDocuments()
+        Using f As New RuntimeTestForm("Scheda")
+            f.Build("FIELD NOME TYPE TEXTBOX ;" & vbLf & "SCREEN ""Scheda"" {" & vbLf & "[NOME]" & vbLf & "}" & vbLf)
+            f.Show()
+            Dim nome As TextBox = ModGlobals.FindControl(f, "Container_NOME").Controls.OfType(Of TextBox)().First()
+            nome.Modified = True
+            ModGlobals.InternalReflection.RefreshFromClass(New Collection From {New clsDocuments With {.Name = "Scheda"}})
+            Assert.IsTrue(nome.Modified)
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub DecodeUtf8KeepsAccentedLetters()
+        Assert.AreEqual("città è", ModGlobals.InternalReflection.DecodeUTF8("città è"))
+    End Sub
+
     ''' <summary>
     ''' A form of a panel (screen Uno) and a tab control (screens Due and Tre), built by two NewForm calls:
     ''' the form checks and the query by example take every panel and page into account.
