@@ -19,7 +19,7 @@ Public Class AnagraficoTests
     Public Sub RegisterSavesRefusesADuplicateLoadsUpdatesAndDeletes()
         Dim code As String = NewCode("A")
         Dim notes As String() = TestDb.InFreshRuntime(Of AnagraficoJobs)("DBDEMO").Register(code)
-        Assert.AreEqual({"box", "after duplicate: ''", "loaded: Rossi Anna 17/05/1980 True, code enabled False"}, notes)
+        Assert.AreEqual({"turn after a new code: True", "box", "after duplicate: ''", "loaded: Rossi Anna 17/05/1980 True, code enabled False"}, notes)
         Assert.AreEqual("Maria", Query("select Nome from TabAnagrafica where Codice= @Par1 ", code))
         notes = TestDb.InFreshRuntime(Of AnagraficoJobs)("DBDEMO").DeleteRegistered(code)
         Assert.AreEqual({"box", "cleared: '' code enabled True"}, notes)
@@ -30,7 +30,7 @@ Public Class AnagraficoTests
     Public Sub MovementTypesSaveRefuseADuplicateLoadAndDelete()
         Dim code As String = NewCode("M")
         Dim notes As String() = TestDb.InFreshRuntime(Of AnagraficoJobs)("DBDEMO").MovementTypes(code)
-        Assert.AreEqual({"saved: Carico|+", "box", "after duplicate: ''", "loaded: Carico +", "box"}, notes)
+        Assert.AreEqual({"turn after a new code: True", "saved: Carico|+", "box", "after duplicate: ''", "loaded: Carico +", "box"}, notes)
         Assert.IsNull(Query("select CodiceMov from TabTipoMovimenti where CodiceMov= @Par1 ", code))
     End Sub
 
@@ -96,6 +96,7 @@ Public Class AnagraficoJobs
                                                  Dim rec As Object = f.cTabAnagrafica
                                                  rec.Codice = code : rec.Cognome = "Rossi" : rec.Nome = "Anna"
                                                  rec.DataNasc = New Date(1980, 5, 17) : rec.Valido = True
+                                                 notes.Add("turn after a new code: " & TurnAfter(f, "CODICE_LEAVE"))
                                                  Raise(f, "BSALVA_CLICK")
                                                  rec.Codice = code
                                                  Raise(f, "CODICE_LEAVE")
@@ -120,6 +121,7 @@ Public Class AnagraficoJobs
         Return Run("Tipi Movimento", "FormTipoMov", Sub(f)
                                                         Dim rec As Object = f.cTabTipoMovimenti
                                                         rec.CodiceMov = code : rec.DesMovimento = "Carico" : rec.TipoMov = "+"
+                                                        notes.Add("turn after a new code: " & TurnAfter(f, "CODICEMOV_LEAVE"))
                                                         Raise(f, "BSALVA_CLICK")
                                                         Dim grid As Object = Container(f, "griglia")
                                                         notes.Add("saved: " & grid.Get_SelectedItem("DesMovimento") & "|" & grid.Get_SelectedItem("TipoMov"))
@@ -185,6 +187,21 @@ Public Class AnagraficoJobs
         grid.Set_Selected_Index("WHERE", {column, value})
         Raise(f, "GRIGLIA_CELLDOUBLECLICK")
     End Sub
+
+    ''' <summary>
+    ''' Runs the handler with turn tickets on, then tells whether a further turn of ticket 2 comes
+    ''' within five seconds; tickets are off again afterwards.
+    ''' </summary>
+    Private Shared Function TurnAfter(ByVal f As Object, ByVal handler As String) As Boolean
+        Dim r As ClsReflection = ModGlobals.InternalReflection
+        r.RT_TicketSetState(True)
+        Raise(f, handler)
+        Dim turn As New Threading.Thread(Sub() r.RT_WaitForMyTurnTicketStacker(2)) With {.IsBackground = True}
+        turn.Start()
+        TurnAfter = turn.Join(5000)
+        r.RT_TurnTicketStackerCompleted(2)
+        r.RT_TicketSetState(False)
+    End Function
 
     Private Shared Function Container(ByVal f As Form, ByVal field As String) As Object
         Return ModGlobals.InternalReflection.GetObjectContainer(f.Name & "." & field)

@@ -183,6 +183,7 @@ Partial Public Class anagrafico
 
         End Try
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         ' A database null, no row, or a failed query (its exception is swallowed above) gives a
         ' default by type name, compared without regard to case: 0 for INTEGER or DECIMAL, 1 Jan
         ' 1800 for DATE or DATETIME, "" for STRING, and Nothing for anything else.
@@ -199,9 +200,6 @@ Partial Public Class anagrafico
                 Case Else
                     __SqlOperator1 = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
-
         End If
 
         Return __SqlOperator1

@@ -48,6 +48,7 @@ Partial Public Class anagrafico
         ' This is reached on both success and failure, because the Catch swallows the error. The
         ' True set above is always reset.
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         ' VarType covers DBNull from the database and IsNothing covers no result. Both lead to the
         ' same defaults.
         If VarType(__SqlTemp) = VariantType.Null OrElse IsNothing(__SqlTemp) Then
@@ -68,10 +69,6 @@ Partial Public Class anagrafico
                 Case Else
                     __SqlTemp = Nothing
             End Select
-        Else
-
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
-
         End If
         Return __SqlTemp
 
@@ -126,6 +123,7 @@ Partial Public Class anagrafico
         End Try
 
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         If VarType(__SqlTemp) = VariantType.Null OrElse IsNothing(__SqlTemp) Then
             Select Case UCase(__SqlType)
                 Case "INTEGER", "DECIMAL"
@@ -139,10 +137,6 @@ Partial Public Class anagrafico
                 Case Else
                     __SqlTemp = Nothing
             End Select
-        Else
-
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
-
         End If
         Return __SqlTemp
 
@@ -188,6 +182,7 @@ Partial Public Class anagrafico
         End Try
 
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         If VarType(__SqlTemp) = VariantType.Null OrElse IsNothing(__SqlTemp) Then
             Select Case UCase(__SqlType)
                 Case "INTEGER", "DECIMAL"
@@ -201,10 +196,6 @@ Partial Public Class anagrafico
                 Case Else
                     __SqlTemp = Nothing
             End Select
-        Else
-
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
-
         End If
         Return __SqlTemp
 
@@ -250,6 +241,7 @@ Partial Public Class anagrafico
         End Try
 
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         If VarType(__SqlTemp) = VariantType.Null OrElse IsNothing(__SqlTemp) Then
             Select Case UCase(__SqlType)
                 Case "INTEGER", "DECIMAL"
@@ -263,10 +255,6 @@ Partial Public Class anagrafico
                 Case Else
                     __SqlTemp = Nothing
             End Select
-        Else
-
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
-
         End If
         Return __SqlTemp
 

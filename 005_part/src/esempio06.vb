@@ -163,6 +163,7 @@ __Result = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("TESTAC
         End Try
 
 InternalReflection.SetSQLState(False)
+InternalReflection.RT_TurnTicketStackerCompleted(2)
 
         ' A Null result is turned into a default chosen by __SqlType, e.g. "INTEGER" gives 0 and
         ' "DATE" gives 1 Jan 1800; any other type, including "", gives Nothing.
@@ -179,8 +180,6 @@ InternalReflection.SetSQLState(False)
                 Case Else
                     __Result = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return __Result
 End Function
@@ -217,6 +216,7 @@ __RowsAffected = InternalReflection.ExecuteQuery("TESTACCESS",_aCom,__Result)
         End Try
 
 InternalReflection.SetSQLState(False)
+InternalReflection.RT_TurnTicketStackerCompleted(2)
 
         ' Same defaults as __ISqlOperator1; a "DATASET" request with a Null result gives Nothing.
         If VarType(__Result) = VariantType.Null Then
@@ -232,8 +232,6 @@ InternalReflection.SetSQLState(False)
                 Case Else
                     __Result = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return __Result
 End Function
