@@ -22,7 +22,7 @@ Public Class AnagraficoTests
         Assert.AreEqual({"turn after a new code: True", "box", "after duplicate: ''", "loaded: Rossi Anna 17/05/1980 True, code enabled False"}, notes)
         Assert.AreEqual("Maria", Query("select Nome from TabAnagrafica where Codice= @Par1 ", code))
         notes = TestDb.InFreshRuntime(Of AnagraficoJobs)("DBDEMO").DeleteRegistered(code)
-        Assert.AreEqual({"box", "cleared: '' code enabled True"}, notes)
+        Assert.AreEqual({"box", "kept: Bianchi", "box", "box", "kept: Carla, code enabled False", "box", "cleared: '' code enabled True"}, notes)
         Assert.IsNull(Query("select Codice from TabAnagrafica where Codice= @Par1 ", code))
     End Sub
 
@@ -30,7 +30,7 @@ Public Class AnagraficoTests
     Public Sub MovementTypesSaveRefuseADuplicateLoadAndDelete()
         Dim code As String = NewCode("M")
         Dim notes As String() = TestDb.InFreshRuntime(Of AnagraficoJobs)("DBDEMO").MovementTypes(code)
-        Assert.AreEqual({"turn after a new code: True", "saved: Carico|+", "box", "after duplicate: ''", "loaded: Carico +", "box"}, notes)
+        Assert.AreEqual({"saved: Carico|+", "box", "kept: Scarico", "box", "after duplicate: ''", "loaded: Carico +", "box"}, notes)
         Assert.IsNull(Query("select CodiceMov from TabTipoMovimenti where CodiceMov= @Par1 ", code))
     End Sub
 
@@ -38,8 +38,8 @@ Public Class AnagraficoTests
     Public Sub MovementsLookUpTheCodeSaveANumberedRowLoadAndDelete()
         Dim person As String = AddPerson("Verdi", "Luca")
         Dim type As String = AddType("Scarico")
-        Dim notes As String() = TestDb.InFreshRuntime(Of AnagraficoJobs)("DBDEMO").Movements(person, type, 41)
-        Assert.AreEqual({"looked up: Verdi Luca", "42", "loaded: 42 " & person & " Verdi Luca " & type & " Scarico 7", "box"}, notes)
+        Dim notes As String() = TestDb.InFreshRuntime(Of AnagraficoJobs)("DBDEMO").Movements(person, type, 40)
+        Assert.AreEqual({"looked up: Verdi Luca", "box", "kept: 0 7", "42", "loaded: 42 " & person & " Verdi Luca " & type & " Scarico 7", "box"}, notes)
         Assert.IsNull(Query("select Codice from TabMovimenti where Progressivo= @Par1 ", 42))
     End Sub
 
@@ -111,7 +111,14 @@ Public Class AnagraficoJobs
 
     Public Function DeleteRegistered(ByVal code As String) As String()
         Return Run("Anagrafico", "FormAnag", Sub(f)
+                                                 Dim rec As Object = f.cTabAnagrafica
+                                                 rec.Codice = code : rec.Cognome = "Bianchi" : rec.DataNasc = New Date(1990, 1, 1)
+                                                 Raise(f, "BSALVA_CLICK")
+                                                 notes.Add("kept: " & rec.Cognome)
                                                  Load(f, "Codice", code)
+                                                 rec.Nome = "Carla"
+                                                 Offline(f, "BSALVA_CLICK")
+                                                 notes.Add("kept: " & rec.Nome & ", code enabled " & Container(f, "Codice").Enabled)
                                                  Raise(f, "BCANCELLA_CLICK")
                                                  notes.Add("cleared: '" & f.cTabAnagrafica.Codice & "' code enabled " & Container(f, "Codice").Enabled)
                                              End Sub)
@@ -121,10 +128,12 @@ Public Class AnagraficoJobs
         Return Run("Tipi Movimento", "FormTipoMov", Sub(f)
                                                         Dim rec As Object = f.cTabTipoMovimenti
                                                         rec.CodiceMov = code : rec.DesMovimento = "Carico" : rec.TipoMov = "+"
-                                                        notes.Add("turn after a new code: " & TurnAfter(f, "CODICEMOV_LEAVE"))
                                                         Raise(f, "BSALVA_CLICK")
                                                         Dim grid As Object = Container(f, "griglia")
                                                         notes.Add("saved: " & grid.Get_SelectedItem("DesMovimento") & "|" & grid.Get_SelectedItem("TipoMov"))
+                                                        rec.CodiceMov = code : rec.DesMovimento = "Scarico"
+                                                        Raise(f, "BSALVA_CLICK")
+                                                        notes.Add("kept: " & rec.DesMovimento)
                                                         rec.CodiceMov = code
                                                         Raise(f, "CODICEMOV_LEAVE")
                                                         notes.Add("after duplicate: '" & rec.CodiceMov & "'")
@@ -148,6 +157,8 @@ Public Class AnagraficoJobs
                                                      Raise(f, "CODICE_LEAVE")
                                                      notes.Add("looked up: " & rec.DesAnagrafico)
                                                      rec.CodiceMov = type : rec.Qta = "7"
+                                                     Offline(f, "BSALVA_CLICK")
+                                                     notes.Add("kept: " & rec.Progressivo & " " & rec.Qta)
                                                      Raise(f, "BSALVA_CLICK")
                                                      Dim progressivo As Object = Container(f, "griglia").Get_SelectedItem("Progressivo")
                                                      notes.Add(progressivo)
@@ -202,6 +213,18 @@ Public Class AnagraficoJobs
         r.RT_TurnTicketStackerCompleted(2)
         r.RT_TicketSetState(False)
     End Function
+
+    ''' <summary>
+    ''' Runs the handler with DBDEMO closed and pointed at a port where no server listens, as when
+    ''' the server is gone; then DBDEMO is pointed back at the stand-in.
+    ''' </summary>
+    Private Shared Sub Offline(ByVal f As Object, ByVal handler As String)
+        Dim db As Object = f.GetType().DeclaringType.GetField("DBDEMO").GetValue(Nothing)
+        db.Close()
+        db.ConnectionString = "Data Source=127.0.0.1,1;Initial Catalog=DBDEMO;User ID=sa;Password=x"
+        Raise(f, handler)
+        db.ConnectionString = TestDb.ConnectionString("DBDEMO")
+    End Sub
 
     Private Shared Function Container(ByVal f As Form, ByVal field As String) As Object
         Return ModGlobals.InternalReflection.GetObjectContainer(f.Name & "." & field)

@@ -24,6 +24,7 @@ Partial Public Class anagrafico
                 Dim _OP_Result_Of_SQLOP_High As Integer
                 Dim _MyORAReadConnectionOpen As Boolean
                 Dim _MySqlCommand As Object
+                Dim _Salvataggio_Fallito As Boolean = False
 
                 MyRtStartTime = Value(0)
                 _Codice_Originale_of_updated_Elemet = Value(1)
@@ -74,9 +75,10 @@ Partial Public Class anagrafico
 
                         Catch ex As Exception
 
-                            ' Only the message is shown. The grid is still refreshed and the form
-                            ' cleared afterwards.
+                            ' The message is shown, and the grid refresh and the clearing below
+                            ' are skipped, so the user's input stays on the form.
                             MsgBox(ex.Message.ToString)
+                            _Salvataggio_Fallito = True
 
                         End Try
 
@@ -130,18 +132,21 @@ Partial Public Class anagrafico
                         Catch ex As Exception
 
                             MsgBox(ex.Message.ToString)
+                            _Salvataggio_Fallito = True
 
                         End Try
 
                         Call InternalReflection.SetSQLState(False)
                         Call InternalReflection.RT_TurnTicketStackerCompleted(2)
                     End If
+                    If _Salvataggio_Fallito Then GoTo Fine_SALVA
                     ' The grid is refreshed first, so the saved row is there to be selected.
                     AggiornaGriglia(5, 0)
                     InternalReflection.GetObjectContainer("FormTipoMov.griglia").Set_Selected_Index("WHERE", New Object(){"CodiceMov", cTabTipoMovimenti.CodiceMov})
                     ' The form is cleared last, after the selection has read CodiceMov from
                     ' cTabTipoMovimenti.
                     BPULISCI_CLICK = New Object() {Nothing, Nothing, Nothing}
+Fine_SALVA:
                 End If
                 Call InternalReflection.RT_TurnTicketStackerCompleted(1)
             End Set

@@ -13,6 +13,7 @@ Partial Public Class anagrafico
             Set(ByVal u As Object)
                 Dim da_salvare_sempre As Object = u(0)
                 Dim da_salvare = u(1)
+                Dim salvataggio_fallito As Boolean = False
 
                 ' Ticket 1 covers the whole save and is released at the end, even when the form is
                 ' invalid.
@@ -65,9 +66,11 @@ Partial Public Class anagrafico
 
 
                         Catch ex As Exception
-                            ' Errors are shown but not rethrown, so the grid refresh and form
-                            ' clearing still run after a failed save.
+                            ' The error is shown, the movement is marked as not stored again and
+                            ' the grid refresh and form clearing are skipped, so the input stays.
                             MsgBox(ex.Message.ToString, 0 + 0, Nothing)
+                            cTabMovimenti.Progressivo = 0
+                            salvataggio_fallito = True
                         End Try
 
                         InternalReflection.SetSQLState(False)
@@ -108,12 +111,14 @@ Partial Public Class anagrafico
 
                         Catch ex As Exception
                             MsgBox(ex.Message.ToString, 0 + 0, Nothing)
+                            salvataggio_fallito = True
                         End Try
 
                         InternalReflection.SetSQLState(False)
                         InternalReflection.RT_TurnTicketStackerCompleted(2)
 
                     End If
+                    If salvataggio_fallito Then GoTo Fine_SALVA
                     ' salvo
                     AggiornaGriglia(7, 0)
                     ' This must run after AggiornaGriglia, so the saved row can be selected in the
@@ -123,6 +128,7 @@ Partial Public Class anagrafico
                     ' Clearing comes last because the selection above reads
                     ' cTabMovimenti.Progressivo.
                     BPULISCI_CLICK = New Object() {Nothing, Nothing, Nothing}
+Fine_SALVA:
                 End If
 
                 InternalReflection.RT_TurnTicketStackerCompleted(1)

@@ -13,6 +13,7 @@ Partial Public Class _FormAnag3
         End Get
         Set(ByVal Value)
             Dim m1, m2 As Object
+            Dim fallito As Boolean = False
 
             m1 = Value(0)
             m2 = Value(1)
@@ -68,9 +69,10 @@ Partial Public Class _FormAnag3
                         If Not wasAlreadyOpen Then DBDEMO.Close()
 
                     Catch ex As Exception
-                        ' The error is only shown and not rethrown, so the list refresh,
-                        ' reselection and clearing below still run after a failed write.
+                        ' The error is shown and the list refresh, reselection and clearing
+                        ' below are skipped, so the user's input stays on the form.
                         MsgBox(ex.Message.ToString)
+                        fallito = True
                     End Try
 
                     ' This also runs after a caught error, because the catch block does not leave
@@ -121,12 +123,14 @@ Partial Public Class _FormAnag3
 
                     Catch ex As Exception
                         MsgBox(ex.Message.ToString)
+                        fallito = True
                     End Try
 
                     Call InternalReflection.SetSQLState(False)
 
                     InternalReflection.RT_TurnTicketStackerCompleted(2)
                 End If
+                If fallito Then GoTo Fine_SALVA
 
                 Call AggiornaGriglia(3, 0)
 
@@ -137,7 +141,7 @@ Partial Public Class _FormAnag3
                 ' Assigning to BPULISCI_CLICK runs the clear handler the same way this save
                 ' handler is run.
                 BPULISCI_CLICK = New Object() {Nothing, Nothing, Nothing}
-
+Fine_SALVA:
             End If
 
             InternalReflection.RT_TurnTicketStackerCompleted(1)

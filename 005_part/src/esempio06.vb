@@ -506,6 +506,7 @@ Public Property BOK_CLICK() as Object
         Dim _Source as Object = Value(0)
 
         Dim _EventArgs as Object = Value(1)
+        Dim __SaveFailed as Boolean = False
 
     
     
@@ -547,6 +548,7 @@ __RowsAffected = InternalReflection.ExecuteNonQuery ("TESTACCESS",_aCom)
              End If
         Catch ex As Exception
            MsgBox(ex.Message.tostring)
+           __SaveFailed = True
         End Try
 
 INternalReflection.SetSQLState(False)
@@ -591,16 +593,20 @@ __RowsAffected = InternalReflection.ExecuteNonQuery ("TESTACCESS",_aCom)
              End If
         Catch ex As Exception
            MsgBox(ex.Message.tostring)
+           __SaveFailed = True
         End Try
 
 INternalReflection.SetSQLState(False)
 
         InternalReflection.RT_TurnTicketStackerCompleted(2)
   End If
+        ' A failed save keeps the entry on the form, with no reload and no reset.
+        If __SaveFailed Then GoTo __Fine_OK
     AggiornaGriglia(ArrAnagrafica)
         ' Resetting the entry after saving sets ID back to 0, so the next OK inserts instead of
         ' updating the record just saved.
         Me.BPULISCI_CLICK = New Object() {Nothing, Nothing, Nothing}
+__Fine_OK:
         End If
         InternalReflection.RT_TurnTicketStackerCompleted(1)
 End Set
