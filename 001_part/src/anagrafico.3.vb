@@ -262,7 +262,8 @@ Partial Public Class anagrafico
 
 
     ''' <summary>
-    ''' Main window. Its two FormClosing handlers both run on every close attempt.
+    ''' Main window. Its FormClosing handler asks before closing; its threads are aborted only once
+    ''' it has closed, so a declined close leaves them running.
     ''' </summary>
     Public Class _MyDesktop1
         Inherits System.Windows.Forms.Form
@@ -295,7 +296,7 @@ Partial Public Class anagrafico
             AddHandler __MyTimer.Tick, AddressOf __MyInterval
         End Sub
 
-        Private Sub Auto_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        Private Sub Auto_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
             'On Exit Close All Threads Which Were Not Closed
             Dim MyThreadObject As Object
             For Each MyThreadObject In MyThreadsToKill

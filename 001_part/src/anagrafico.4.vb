@@ -72,7 +72,7 @@ Partial Public Class anagrafico
 #End Region
 #Region "_DO"
 #Region "_FORM"
-        Private Sub Auto_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+        Private Sub Auto_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
             ' Each abort has its own Try, so one thread that fails to abort does not stop the rest
             ' from being aborted.
             For Each t In MyThreadsToKill
@@ -245,7 +245,7 @@ Fine_ELIMINA:
 #End Region
 #Region "_DO"
 #Region "_FORM"
-        Private Sub Auto_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+        Private Sub Auto_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
             For Each t In MyThreadsToKill
                 Try
                     t.Abort()

@@ -110,10 +110,10 @@ Partial Public Class anagrafico
             __MyTimer.Interval = 1000
             AddHandler __MyTimer.Tick, AddressOf __MyInterval
         End Sub
-        Private Sub Auto_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        Private Sub Auto_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
             Dim myObject
-            ' Abort errors are swallowed so that one failing thread cannot stop the form from
-            ' closing.
+            ' Abort errors are swallowed so that one failing thread cannot stop the others from
+            ' being aborted.
             For Each myObject In MyThreadsToKill
                 Try
                     myObject.Abort()

@@ -29,10 +29,10 @@ Partial Public Class _FormMovimenti5
         AddHandler __MyTimer.Tick, AddressOf __MyInterval
     End Sub
     ''' <summary>
-    ''' Every thread in MyThreadsToKill is aborted on close. Errors from threads that cannot be
-    ''' aborted are ignored, so closing goes on.
+    ''' Every thread in MyThreadsToKill is aborted once the form has closed. Errors from threads that
+    ''' cannot be aborted are ignored, so the rest are still aborted.
     ''' </summary>
-    Private Sub Auto_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub Auto_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Dim myThread
         For Each myThread In MyThreadsToKill
             Try
