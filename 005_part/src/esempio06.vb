@@ -163,6 +163,7 @@ __Result = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("TESTAC
         End Try
 
 InternalReflection.SetSQLState(False)
+InternalReflection.RT_TurnTicketStackerCompleted(2)
 
         ' A Null result is turned into a default chosen by __SqlType, e.g. "INTEGER" gives 0 and
         ' "DATE" gives 1 Jan 1800; any other type, including "", gives Nothing.
@@ -179,8 +180,6 @@ InternalReflection.SetSQLState(False)
                 Case Else
                     __Result = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return __Result
 End Function
@@ -217,6 +216,7 @@ __RowsAffected = InternalReflection.ExecuteQuery("TESTACCESS",_aCom,__Result)
         End Try
 
 InternalReflection.SetSQLState(False)
+InternalReflection.RT_TurnTicketStackerCompleted(2)
 
         ' Same defaults as __ISqlOperator1; a "DATASET" request with a Null result gives Nothing.
         If VarType(__Result) = VariantType.Null Then
@@ -232,8 +232,6 @@ InternalReflection.SetSQLState(False)
                 Case Else
                     __Result = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return __Result
 End Function
@@ -508,6 +506,7 @@ Public Property BOK_CLICK() as Object
         Dim _Source as Object = Value(0)
 
         Dim _EventArgs as Object = Value(1)
+        Dim __SaveFailed as Boolean = False
 
     
     
@@ -549,6 +548,7 @@ __RowsAffected = InternalReflection.ExecuteNonQuery ("TESTACCESS",_aCom)
              End If
         Catch ex As Exception
            MsgBox(ex.Message.tostring)
+           __SaveFailed = True
         End Try
 
 INternalReflection.SetSQLState(False)
@@ -593,16 +593,20 @@ __RowsAffected = InternalReflection.ExecuteNonQuery ("TESTACCESS",_aCom)
              End If
         Catch ex As Exception
            MsgBox(ex.Message.tostring)
+           __SaveFailed = True
         End Try
 
 INternalReflection.SetSQLState(False)
 
         InternalReflection.RT_TurnTicketStackerCompleted(2)
   End If
+        ' A failed save keeps the entry on the form, with no reload and no reset.
+        If __SaveFailed Then GoTo __Fine_OK
     AggiornaGriglia(ArrAnagrafica)
         ' Resetting the entry after saving sets ID back to 0, so the next OK inserts instead of
         ' updating the record just saved.
         Me.BPULISCI_CLICK = New Object() {Nothing, Nothing, Nothing}
+__Fine_OK:
         End If
         InternalReflection.RT_TurnTicketStackerCompleted(1)
 End Set
