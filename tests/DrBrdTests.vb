@@ -39,6 +39,7 @@ Public Class DrBrdTests
         Dim notes As String() = RunDrBrd()
         StringAssert.Contains("FormInI", notes(0))
         Assert.That(notes, Has.Some.Matches(Of String)(Function(n) n.StartsWith("poll") AndAlso Not n.Contains("FormInI") AndAlso n.Contains("visible=True")))
+        Assert.That(notes.Where(Function(n) n.StartsWith("poll")), Has.All.Contains("ui=True"))
     End Sub
 
     <Test>
@@ -89,6 +90,45 @@ Public Class DrBrdTests
         Assert.IsTrue(icons.LargeImageList.Images.ContainsKey("O1"))
     End Sub
 
+    ''' <summary>
+    ''' The project opened again, now with a window to open beside the board window already open.
+    ''' </summary>
+    <Test>
+    Public Sub ReopenedProjectLoadsItsObjectsAgainAndOpensTheirWindows()
+        mdi.open_project(WriteProject(Board(), TestObject(1)))
+        Dim first As Object = DLLReferences("O1")
+        Dim opened As RifObject = TestObject(2)
+        opened.WinIsOpen = True
+        Dim shown As Boolean = False
+        Using AnswerMessageBox(DialogResult.OK, Sub() shown = True)
+            mdi.open_project(WriteProject(Board(), TestObject(1), opened))
+        End Using
+        Assert.IsFalse(shown)
+        Assert.AreNotSame(first, DLLReferences("O1"))
+        Assert.IsNotNull(Application.OpenForms("F2"))
+        Assert.IsFalse(InLoad)
+    End Sub
+
+    ''' <summary>
+    ''' The splash closes also when the load ends after its fade-in.
+    ''' </summary>
+    <Test>
+    Public Sub SplashClosesWhenTheLoadEndsLate()
+        Dim splash As New FormInI
+        splash.Show()
+        Dim pump As Action(Of Integer) = Sub(ms)
+                                             Dim fine As Date = Now.AddMilliseconds(ms)
+                                             While Now < fine
+                                                 Application.DoEvents()
+                                                 Threading.Thread.Sleep(20)
+                                             End While
+                                         End Sub
+        pump(3500)
+        splash.okclose = True
+        pump(1000)
+        Assert.IsTrue(splash.IsDisposed)
+    End Sub
+
     <Test>
     Public Sub TimerTickAnswersTheObjectsRequests()
         mdi.open_project(WriteProject(Board(), TestObject(1)))
@@ -108,9 +148,10 @@ Public Class DrBrdTests
     End Sub
 
     ''' <summary>
-    ''' Answers the next modal box shown on this thread, once its loop runs.
+    ''' Answers the next modal box shown on this thread, once its loop runs; disposing the timer
+    ''' stops waiting for it.
     ''' </summary>
-    Public Shared Sub AnswerMessageBox(ByVal answer As DialogResult, ByVal shown As Action)
+    Public Shared Function AnswerMessageBox(ByVal answer As DialogResult, ByVal shown As Action) As Timer
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
                                Dim box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal)
@@ -120,7 +161,8 @@ Public Class DrBrdTests
                                box.DialogResult = answer
                            End Sub
         t.Start()
-    End Sub
+        Return t
+    End Function
 
     ''' <summary>
     ''' Runs DrBrd.exe on a project of the board and a DrBrdTestObject once, and gives its notes.
@@ -214,7 +256,7 @@ Public Class DrBrdTestObject
         If notes = "" Then Return False
         File.AppendAllText(notes, what & " forms=" & String.Join(",", Application.OpenForms.Cast(Of Form).Select(Function(f) f.Name)) &
             " visible=" & mdi.Visible & " menu=" & mdi.MainMenuStrip.Visible & " border=" & mdi.FormBorderStyle.ToString() &
-            " exit=" & mdi.ContextMenuStrip?.Items(0).Text & vbLf)
+            " exit=" & mdi.ContextMenuStrip?.Items(0).Text & " ui=" & (Not mdi.InvokeRequired) & vbLf)
         Return True
     End Function
 End Class

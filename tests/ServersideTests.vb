@@ -82,10 +82,98 @@ Public Class ServersideTests
         Assert.IsFalse(Directory.Exists(Path.Combine(Archive.FileStorage, CStr(cliente))))
     End Sub
 
+    ''' <summary>
+    ''' A statement the database refuses (here by a trigger): the job stays for the next poll, with
+    ''' no stored file overwritten and no DELETED answer.
+    ''' </summary>
+    <Test>
+    Public Sub RefusedStatementLeavesTheJobForTheNextPoll()
+        Archive.Sql("create trigger if not exists Rifiuta before insert on TabDocumenti when NEW.Titolo= 'rifiutato.txt' begin select raise( ABORT, 'rifiutato') ; end")
+        Archive.Sql("create trigger if not exists Trattieni before delete on TabDocumenti when OLD.Titolo= 'trattenuto.txt' begin select raise( ABORT, 'trattenuto') ; end")
+        Dim cliente As Integer = Archive.Customer("Rifiuti srl")
+        Dim id As Integer = Archive.Document(cliente, 3, "trattenuto.txt", "vecchio")
+        File.WriteAllText(Path.Combine(Archive.FileIn, "rifiutato.txt"), "nuovo")
+        Dim jobs As String() = {Path.Combine(Archive.FileIn, "6.job"), Path.Combine(Archive.FileOut, "7.job"), Path.Combine(Archive.FileIn, "8.job")}
+        File.WriteAllText(jobs(0), String.Join(vbCrLf, {"0", "rifiutato.txt", "/tmp/rifiutato.txt", "1", "15/12/2024", "nota", CStr(cliente), "3"}))
+        File.WriteAllText(jobs(1), id & vbCrLf & "DELETE")
+        File.WriteAllText(jobs(2), cliente & vbCrLf & "DELETEALL")
+        StringAssert.Contains("rifiutato", TestDb.InFreshRuntime(Of ServersideJob)("DB").Process(jobs(0)))
+        Assert.AreEqual("vecchio", File.ReadAllText(Path.Combine(Archive.FileStorage, CStr(cliente), "3", CStr(id))))
+        StringAssert.Contains("trattenuto", TestDb.InFreshRuntime(Of ServersideJob)("DB").Process(jobs(1)))
+        StringAssert.Contains("trattenuto", TestDb.InFreshRuntime(Of ServersideJob)("DB").Process(jobs(2)))
+        Assert.IsTrue(jobs.All(AddressOf File.Exists))
+    End Sub
+
+    ''' <summary>
+    ''' A null result and an error of the scalar query, each with turn tickets on: the turn ends, and
+    ''' the error reaches the caller.
+    ''' </summary>
+    <Test>
+    Public Sub ScalarQueryEndsItsTurnAndRaisesItsError()
+        Assert.AreEqual({Nothing, "False"}, TestDb.InFreshRuntime(Of ServersideJob)("DB").Scalar("select max( ID) from TabDocumenti where ID= 0"))
+        Dim esito As String() = TestDb.InFreshRuntime(Of ServersideJob)("DB").Scalar("select max( ID) from TabNessuna")
+        StringAssert.Contains("TabNessuna", esito(0))
+        Assert.AreEqual("False", esito(1))
+    End Sub
+
     <Test>
     Public Sub StopEndsTheServer()
         Dim s As New ServerProcess()
         Assert.IsTrue(s.Stop(), s.Output.ToString())
         Assert.IsFalse(File.Exists(Path.Combine(Archive.FileIn, "stop.job")))
     End Sub
+End Class
+
+''' <summary>
+''' serverside.dll in a fresh runtime, set up as its EntryMain sets it up (the runtime, the database
+''' DB, the archive's folders) but without its polling; a message box it shows is answered OK.
+''' </summary>
+Public Class ServersideJob
+    Inherits MarshalByRefObject
+    Private ReadOnly server As Type
+
+    Public Sub New()
+        TestDb.StartDatabases("DB")
+        Dim dll As Reflection.Assembly = Reflection.Assembly.LoadFrom(Path.Combine(RTM6.ModGlobals.PATH_EXE, "serverside.dll"))
+        server = dll.GetType("serverside")
+        server.GetField("InternalReflection").SetValue(Nothing, RTM6.ModGlobals.InternalReflection)
+        server.GetField("DB").SetValue(Nothing, New SqlClient.SqlConnection(TestDb.ConnectionString("DB")))
+        dll.GetType("Globals_documental").GetField("gInternalReflection").SetValue(Nothing, RTM6.ModGlobals.InternalReflection)
+        Dim ini As Object = dll.GetType("Globals_documental").GetField("RecINI").GetValue(Nothing)
+        ini.FileIn = Archive.FileIn : ini.FileOut = Archive.FileOut : ini.StorageFolder = Archive.FileStorage
+    End Sub
+
+    ''' <summary>
+    ''' ProcessJob on the job file, as the FILEIN watcher calls it; the error it raises, if any.
+    ''' </summary>
+    Public Function Process(ByVal job As String) As String
+        Return Run("ProcessJob", {"SAVE", job, 1, 0})
+    End Function
+
+    ''' <summary>
+    ''' __ISqlOperator1 on the query with turn tickets on: its result or error, and whether a turn is
+    ''' still held.
+    ''' </summary>
+    Public Function Scalar(ByVal sql As String) As String()
+        RTM6.ModGlobals.InternalReflection.RT_TicketSetState(True)
+        Return {Run("__ISqlOperator1", {"", sql, New Object() {}}), CStr(RTM6.ModGlobals.InternalReflection.RT_IsLockActive())}
+    End Function
+
+    Private Function Run(ByVal metodo As String, ByVal argomenti As Object()) As String
+        Dim t As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each box As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).Where(Function(f) f.Modal).ToArray()
+                                   box.DialogResult = Windows.Forms.DialogResult.OK
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            Return CStr(server.GetMethod(metodo).Invoke(Nothing, argomenti))
+        Catch ex As Reflection.TargetInvocationException
+            Return ex.InnerException.Message
+        Finally
+            t.Dispose()
+            RTM6.ModStacker.StopThreadTicket()
+        End Try
+    End Function
 End Class

@@ -16,8 +16,8 @@ Public Class FormInI
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
-        ' 0.05 plus eight 0.1 steps gives 0.85 after 2.4 s; closing also needs okclose.
-        If conta = 8 AndAlso okclose Then
+        ' 0.05 plus eight 0.1 steps gives 0.85 after 2.4 s; closing also needs okclose, set then or later.
+        If conta >= 8 AndAlso okclose Then
             Timer1.Enabled = False
             Me.Close()
             Exit Sub

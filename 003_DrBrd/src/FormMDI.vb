@@ -57,6 +57,7 @@ Public Class FormMDI
         MDI_MAIN = Me
         Control.CheckForIllegalCrossThreadCalls = False
         AddHandler mtimer.Elapsed, AddressOf TimerTick
+        mtimer.SynchronizingObject = Me
         mtimer.Interval = 3000
         mtimer.Enabled = True
         If Environment.GetCommandLineArgs().Count > 1 Then
@@ -85,6 +86,7 @@ Public Class FormMDI
                 Dim rOb As RifObject = Objects.Item(k)
                 If UCase(rOb.ProjectName) = Replace(UCase(myFile.Name), ".NPG", "") Then
                     Objects.Remove(k)
+                    If DLLReferences.Contains("O" & rOb.ObjectID) Then DLLReferences.Remove("O" & rOb.ObjectID)
                 End If
             Next
 
@@ -135,7 +137,9 @@ Public Class FormMDI
                     dlg = System.Windows.Forms.Application.OpenForms("F" & rOb.ObjectID)
                     If Not IsNothing(dlg) Then
                         dlg.BringToFront()
-                        Return
+                        NewFrm.Dispose()
+                        ModGlobals.InLoad = False
+                        Continue For
                     End If
 
                     NewFrm.Text = rOb.ObjectName

@@ -90,11 +90,13 @@ Public Class serverside
                             If Not AlreadyOpen Then DB.Close()
                         Catch e As Exception
                             MsgBox(e.Message.ToString)
+                            Throw
+                        Finally
+                            Call InternalReflection.SetSQLState(False)
+                            ' The turn is completed before the max(ID) query because __ISqlOperator1
+                            ' waits for its own turn with the same argument 2.
+                            Call InternalReflection.RT_TurnTicketStackerCompleted(2)
                         End Try
-                        Call InternalReflection.SetSQLState(False)
-                        ' The turn is completed before the max(ID) query because __ISqlOperator1
-                        ' waits for its own turn with the same argument 2.
-                        Call InternalReflection.RT_TurnTicketStackerCompleted(2)
                         'get id
                         xData(0) = __ISqlOperator1("", "select max( ID) from TabDocumenti", New Object() {})
 
@@ -169,9 +171,11 @@ Public Class serverside
                         If Not AlreadyOpen Then DB.Close()
                     Catch e As Exception
                         MsgBox(e.Message.ToString)
+                        Throw
+                    Finally
+                        Call InternalReflection.SetSQLState(False)
+                        Call InternalReflection.RT_TurnTicketStackerCompleted(2)
                     End Try
-                    Call InternalReflection.SetSQLState(False)
-                    Call InternalReflection.RT_TurnTicketStackerCompleted(2)
 
                     If iRowsAffected > 0 Then
 
@@ -239,9 +243,11 @@ Public Class serverside
                         If Not AlreadyOpen Then DB.Close()
                     Catch e As Exception
                         MsgBox(e.Message.ToString)
+                        Throw
+                    Finally
+                        Call InternalReflection.SetSQLState(False)
+                        Call InternalReflection.RT_TurnTicketStackerCompleted(2)
                     End Try
-                    Call InternalReflection.SetSQLState(False)
-                    Call InternalReflection.RT_TurnTicketStackerCompleted(2)
 
                     If iRowsAffected > 0 Then
                         If Not IsInsideFolder(RecINI.StorageFolder, RecINI.StorageFolder & "\" & Ticket.IDAnagrafico & "\" & Ticket.IDCategoria & "\" & Ticket.ID) Then
@@ -282,9 +288,11 @@ Public Class serverside
                                 If Not AlreadyOpen Then DB.Close()
                             Catch e As Exception
                                 MsgBox(e.Message.ToString)
+                                Throw
+                            Finally
+                                Call InternalReflection.SetSQLState(False)
+                                Call InternalReflection.RT_TurnTicketStackerCompleted(2)
                             End Try
-                            Call InternalReflection.SetSQLState(False)
-                            Call InternalReflection.RT_TurnTicketStackerCompleted(2)
                         End If
                     End If
 
@@ -336,9 +344,11 @@ Public Class serverside
                         If Not AlreadyOpen Then DB.Close()
                     Catch e As Exception
                         MsgBox(e.Message.ToString)
+                        Throw
+                    Finally
+                        Call InternalReflection.SetSQLState(False)
+                        Call InternalReflection.RT_TurnTicketStackerCompleted(2)
                     End Try
-                    Call InternalReflection.SetSQLState(False)
-                    Call InternalReflection.RT_TurnTicketStackerCompleted(2)
                 End If
 
 
@@ -459,8 +469,9 @@ Public Class serverside
     End Property
 
     ''' <summary>
-    ''' This runs a scalar query. ParamsValues is not bound to the command. A null or Nothing result
-    ''' becomes a default chosen by __SqlType, and "" falls to Case Else, which gives Nothing.
+    ''' This runs a scalar query. ParamsValues is not bound to the command. A null result becomes a
+    ''' default chosen by __SqlType, and "" falls to Case Else, which gives Nothing. An error, also
+    ''' a query that gives no row, reaches the caller, with the turn completed.
     ''' </summary>
     Public Shared Function __ISqlOperator1(ByVal __SqlType As String, ByVal __SqlInstr As String, ByVal ParamsValues() As Object) As Object
 
@@ -491,9 +502,10 @@ Public Class serverside
             __ISqlOperator1 = InternalReflection.Get_Value( _
                InternalReflection.ExecuteScalar("DB", GroupCommand, RowsAffected))
             If Not AlreadyOpen Then DB.Close()
-        Catch e As Exception
+        Finally
+            Call InternalReflection.SetSQLState(False)
+            Call InternalReflection.RT_TurnTicketStackerCompleted(2)
         End Try
-        Call InternalReflection.SetSQLState(False)
         '-------- Store result
         If VarType(__ISqlOperator1) = VariantType.Null OrElse IsNothing(__ISqlOperator1) Then
             Select Case UCase(__SqlType)
@@ -509,8 +521,6 @@ Public Class serverside
                 Case Else
                     __ISqlOperator1 = Nothing
             End Select
-        Else
-            Call InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
 
     End Function
