@@ -83,8 +83,8 @@ Public Class ServersideTests
     End Sub
 
     ''' <summary>
-    ''' A statement the database refuses (here by a trigger): the job stays for the next poll, with
-    ''' no stored file overwritten and no DELETED answer.
+    ''' A statement the database refuses (here by a trigger), or a database out of reach: the job
+    ''' stays for the next poll, with no stored file overwritten and no answer.
     ''' </summary>
     <Test>
     Public Sub RefusedStatementLeavesTheJobForTheNextPoll()
@@ -93,14 +93,21 @@ Public Class ServersideTests
         Dim cliente As Integer = Archive.Customer("Rifiuti srl")
         Dim id As Integer = Archive.Document(cliente, 3, "trattenuto.txt", "vecchio")
         File.WriteAllText(Path.Combine(Archive.FileIn, "rifiutato.txt"), "nuovo")
-        Dim jobs As String() = {Path.Combine(Archive.FileIn, "6.job"), Path.Combine(Archive.FileOut, "7.job"), Path.Combine(Archive.FileIn, "8.job")}
+        Dim jobs As String() = {Path.Combine(Archive.FileIn, "6.job"), Path.Combine(Archive.FileOut, "7.job"), Path.Combine(Archive.FileIn, "8.job"), Path.Combine(Archive.FileOut, "9.job"), Path.Combine(Archive.FileOut, "10.job")}
         File.WriteAllText(jobs(0), String.Join(vbCrLf, {"0", "rifiutato.txt", "/tmp/rifiutato.txt", "1", "15/12/2024", "nota", CStr(cliente), "3"}))
         File.WriteAllText(jobs(1), id & vbCrLf & "DELETE")
         File.WriteAllText(jobs(2), cliente & vbCrLf & "DELETEALL")
+        File.WriteAllText(jobs(3), CStr(id))
+        File.WriteAllText(jobs(4), id & vbCrLf & "DELETE")
         StringAssert.Contains("rifiutato", TestDb.InFreshRuntime(Of ServersideJob)("DB").Process(jobs(0)))
         Assert.AreEqual("vecchio", File.ReadAllText(Path.Combine(Archive.FileStorage, CStr(cliente), "3", CStr(id))))
         StringAssert.Contains("trattenuto", TestDb.InFreshRuntime(Of ServersideJob)("DB").Process(jobs(1)))
         StringAssert.Contains("trattenuto", TestDb.InFreshRuntime(Of ServersideJob)("DB").Process(jobs(2)))
+        For Each job As String In jobs.Skip(3)
+            Dim fuori As ServersideJob = TestDb.InFreshRuntime(Of ServersideJob)("DB")
+            fuori.Unreachable()
+            fuori.Process(job)
+        Next
         Assert.IsTrue(jobs.All(AddressOf File.Exists))
     End Sub
 
@@ -144,10 +151,17 @@ Public Class ServersideJob
     End Sub
 
     ''' <summary>
-    ''' ProcessJob on the job file, as the FILEIN watcher calls it; the error it raises, if any.
+    ''' DB on a port where no server listens.
+    ''' </summary>
+    Public Sub Unreachable()
+        server.GetField("DB").SetValue(Nothing, New SqlClient.SqlConnection("Data Source=127.0.0.1,1;Initial Catalog=DB;User ID=sa;Password=x"))
+    End Sub
+
+    ''' <summary>
+    ''' ProcessJob on the job file, as the watcher of its folder calls it; the error it raises, if any.
     ''' </summary>
     Public Function Process(ByVal job As String) As String
-        Return Run("ProcessJob", {"SAVE", job, 1, 0})
+        Return Run("ProcessJob", {If(job.StartsWith(Archive.FileOut), "LOAD", "SAVE"), job, 1, 0})
     End Function
 
     ''' <summary>
