@@ -79,6 +79,28 @@ Public Class DemoLimitApp
     End Property
 End Class
 
+''' <summary>
+''' A shown form holding a grid G with the given columns, taking some of its events in
+''' public members.
+''' </summary>
+Public Class GridTestForm
+    Inherits RuntimeTestForm
+    Public G_MOVE As Object
+    Public G_B_CELLVALUENEEDED As Object
+    Public Griglia As New RTMDatagrid
+    Public Vista As DataGridView = Griglia.Controls(0)
+
+    Public Sub New(ByVal ParamArray colonne() As String)
+        MyBase.New("Griglia")
+        Vista.Name = "G"
+        For Each c As String In colonne
+            Vista.Columns.Add(c, c)
+        Next
+        Controls.Add(Griglia)
+        Show()
+    End Sub
+End Class
+
 <TestFixture>
 Public Class RuntimeTests
     <SetUp>
@@ -169,5 +191,124 @@ Public Class RuntimeTests
             Assert.IsTrue(f.WaitFor(Function() f.CLI_DATARECEIVED IsNot Nothing))
             Assert.AreEqual("dal server", File.ReadAllText(Path.Combine("dalserver", Path.GetFileName(documento))))
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Runs a control's private member, as its event hands over to it.
+    ''' </summary>
+    Private Shared Sub Run(ByVal o As Object, ByVal metodo As String, ByVal ParamArray args() As Object)
+        o.GetType().GetMethod(metodo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(o, args)
+    End Sub
+
+    <Test>
+    Public Sub EmptyGridRefreshesCountsATableAndSkipsTheFocusTimer()
+        Using f As New GridTestForm()
+            f.Griglia.RefreshAllGrid()
+            Assert.IsFalse(f.Griglia.in_refresh)
+            Run(f.Griglia, "Timer1_Tick", Nothing, EventArgs.Empty)
+            Dim t As New DataTable
+            t.Columns.Add("A")
+            t.Rows.Add("x")
+            t.Rows.Add("y")
+            Assert.AreEqual(2, f.Griglia.ReColumns(t))
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub UnboundGridIsTrimmedAtEveryReplace()
+        Using f As New GridTestForm("A")
+            f.Vista.Rows.Add(" a ")
+            f.Vista.Rows(0).Cells(0).ValueType = GetType(String)
+            f.Griglia.ReplaceDataGrid(f.Vista)
+            f.Vista.Rows(0).Cells(0).Value = " b "
+            f.Griglia.ReplaceDataGrid(f.Vista)
+            Assert.AreEqual("b", f.Vista.Rows(0).Cells(0).Value)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Only cells (1,1) and (1,2) of a 3x3 grid are editable: from the read-only (0,1) the search
+    ''' goes forward, from (2,1) backward, each across a row end.
+    ''' </summary>
+    <Test>
+    Public Sub GridSearchWrapsToTheNextOrPreviousRow()
+        Using f As New GridTestForm("A", "B", "C")
+            For i As Integer = 0 To 2
+                f.Vista.Rows(f.Vista.Rows.Add()).ReadOnly = True
+            Next
+            f.Vista.Rows(1).ReadOnly = False
+            f.Vista.Rows(1).Cells(0).ReadOnly = True
+            For Each prova In {({0, 1, 0, 1, 1}), ({2, 1, 2, 1, 2})}
+                f.Vista.CurrentCell = f.Vista.Rows(prova(0)).Cells(prova(1))
+                f.Griglia.lastcol = prova(2)
+                f.Griglia.cercaprimalibera(prova(0), prova(1))
+                Assert.AreEqual({prova(3), prova(4)}, {f.Vista.CurrentCell.RowIndex, f.Vista.CurrentCell.ColumnIndex})
+            Next
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub GridPassesPeriodKeyValueNeededAndMoveToTheirHandlers()
+        Using f As New GridTestForm("A", "B")
+            f.Vista.Rows.Add()
+            f.Griglia.collCells.Add(New ClsFormProcessor.FieldAttributes With {.Name = "G§A", .Allowed = "0123456789."})
+            f.Vista.CurrentCell = f.Vista.Rows(0).Cells(0)
+            Dim tasto As New KeyEventArgs(Keys.OemPeriod)
+            Run(f.Griglia, "Cell_KeyDown", Nothing, tasto)
+            Assert.IsFalse(tasto.SuppressKeyPress)
+            f.Vista.Left += 5
+            Assert.IsNotNull(f.G_MOVE)
+            f.Vista.VirtualMode = True
+            Dim valore As Object = f.Vista.Rows(0).Cells(1).Value
+            Assert.IsNotNull(f.G_B_CELLVALUENEEDED)
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub ListViewRendersAgainWithNullTextAndImage()
+        Using f As New RuntimeTestForm("Lista")
+            Dim lv As New RTMListView With {.TextField = "Titolo", .ImageField = "Icona"}
+            f.Controls.Add(lv)
+            lv.Initialize(200, 200)
+            lv.CollKeys.Add("ID")
+            Dim ds As New DataSet
+            ds.Tables.Add().Columns.Add("ID", GetType(Integer))
+            ds.Tables(0).Columns.Add("Titolo")
+            ds.Tables(0).Columns.Add("Icona")
+            ds.Tables(0).Rows.Add(1, "Uno", DBNull.Value)
+            ds.Tables(0).Rows.Add(2, DBNull.Value, "")
+            lv.RefreshDataSource(ds)
+            lv.RefreshDataSource(ds)
+            Assert.AreEqual(2, lv.GetKeys().Count)
+            Assert.AreEqual("", CType(lv.Controls(0), ListView).Items(1).Text)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' An icon under an only child, before an iconless subtree, and after one.
+    ''' </summary>
+    <Test>
+    Public Sub TreeAutoIconFindsAnIconAnywhereAndKeepsTheList()
+        Dim t As New RTMTreeView
+        Dim il As New ImageList
+        il.Images.Add(New Bitmap(16, 16))
+        For Each radici In {({Nodo(-1, Nodo(0))}), ({Nodo(-1, Nodo(-1), Nodo(0)), Nodo(-1, Nodo(-1), Nodo(-1))}), ({Nodo(-1, Nodo(-1), Nodo(-1)), Nodo(0)})}
+            t.ClearNodes()
+            t.ImgList(il)
+            For Each n As TreeNode In radici
+                t.AddNode(n)
+            Next
+            Assert.IsTrue(t.AutoIcon(Nothing))
+            Assert.AreSame(il, CType(t.Controls(0), TreeView).ImageList)
+        Next
+    End Sub
+
+    Private Shared Function Nodo(ByVal icona As Integer, ByVal ParamArray figli() As TreeNode) As TreeNode
+        Return New TreeNode("n", figli) With {.ImageIndex = icona}
+    End Function
+
+    <Test>
+    Public Sub DocumentOfTextCountsItsLength()
+        Assert.AreEqual(12, New clsDocuments({"nota", "testo libero"}).BytesLength())
     End Sub
 End Class

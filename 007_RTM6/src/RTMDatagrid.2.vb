@@ -42,13 +42,14 @@ Partial Public Class RTMDatagrid
         Else
             DataGridView1.DataSource = ds
             Try
-                ' This needs Length for arrays or Count for lists. A DataTable taken from the fill
-                ' collection has neither, so kx keeps the row count set above.
+                ' This needs Length for arrays or Count for lists. A DataTable has neither, so its
+                ' row count is read instead.
                 kx = ds.length
             Catch ex As Exception
                 Try
                     kx = ds.count
                 Catch exx As Exception
+                    If TypeOf (ds) Is DataTable Then kx = ds.rows.count
                 End Try
             End Try
         End If

@@ -50,9 +50,9 @@ Partial Public Class RTMDatagrid
             DynaAccessUtils.SetProperty(MyParent, DataGridView1.Name & "_CELLVALUENEEDED", New Object() {sender, e})
         End If
 
-        ' Column chosen by lastcol, the same as in CellValidating.
-        If DynaAccessUtils.HasProperty(MyParent, DataGridView1.Name & "_" & UCase(DataGridView1.Columns(lastcol).Name) & "_CELLVALUENEEDED") Then
-            DynaAccessUtils.SetProperty(MyParent, DataGridView1.Name & "_" & UCase(DataGridView1.Columns(lastcol).Name) & "_CELLVALUENEEDED", New Object() {sender, e})
+        ' Column chosen by the cell whose value is needed, e.ColumnIndex.
+        If DynaAccessUtils.HasProperty(MyParent, DataGridView1.Name & "_" & UCase(DataGridView1.Columns(e.ColumnIndex).Name) & "_CELLVALUENEEDED") Then
+            DynaAccessUtils.SetProperty(MyParent, DataGridView1.Name & "_" & UCase(DataGridView1.Columns(e.ColumnIndex).Name) & "_CELLVALUENEEDED", New Object() {sender, e})
         End If
 
     End Sub

@@ -89,7 +89,7 @@ Partial Public Class RTMDatagrid
                 Dim kReal As String = UCase(Chr(e.KeyCode))
                 Select Case e.KeyCode
                     Case Keys.OemMinus : kReal = "-"
-                    Case Keys.OemPeriod : kReal = ":"
+                    Case Keys.OemPeriod : kReal = "."
                     Case Keys.Oemcomma : kReal = ","
                     ' Numpad key codes start at 96, e.g. NumPad5 = 101, so Chr would give a letter
                     ' instead of "5".
@@ -359,8 +359,8 @@ Partial Public Class RTMDatagrid
     End Sub
 
     Private Sub DataGridView1_Move(ByVal sender As Object, ByVal e As System.EventArgs) Handles DataGridView1.Move
-        If HasProperty(MyParent, Me.DataGridView1.Name & "_MOUSEMOVE") Then
-            SetProperty(MyParent, Me.DataGridView1.Name & "_MOUSEMOVE", New Object() {sender, e})
+        If HasProperty(MyParent, Me.DataGridView1.Name & "_MOVE") Then
+            SetProperty(MyParent, Me.DataGridView1.Name & "_MOVE", New Object() {sender, e})
         End If
     End Sub
 

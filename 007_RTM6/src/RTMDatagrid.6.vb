@@ -358,9 +358,9 @@ Partial Public Class RTMDatagrid
         ' Disabled before the call so that a throwing or slow call does not lead to repeated
         ' ticks.
         Timer1.Enabled = False
-        If AutoFocus = True Then
-            ' Starts from the current cell's row and column, so the grid must have a current cell
-            ' when the timer fires.
+        If AutoFocus = True AndAlso Not IsNothing(DataGridView1.CurrentCell) Then
+            ' Starts from the current cell's row and column. A grid with no current cell, such as
+            ' an empty one, is skipped.
             cercaprimalibera(DataGridView1.CurrentCell.RowIndex, DataGridView1.CurrentCell.ColumnIndex)
         End If
     End Sub

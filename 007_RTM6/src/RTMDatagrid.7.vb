@@ -28,6 +28,8 @@ Partial Public Class RTMDatagrid
                     If newcol > DataGridView1.ColumnCount - 1 Then
                         newrow = newrow + 1
                         newcol = 0
+                        ' The next step goes on from column 1 of the new row.
+                        cont = -colcurr
                     End If
                     If newrow > DataGridView1.Rows.Count - 1 Then
                         newrow = DataGridView1.Rows.Count - 1
@@ -40,7 +42,9 @@ Partial Public Class RTMDatagrid
                     newcol = colcurr + cont
                     If newcol < 0 Then
                         newrow = newrow - 1
-                        newcol = 0
+                        newcol = DataGridView1.ColumnCount - 1
+                        ' The next step goes on from the column before the last of the new row.
+                        cont = newcol - colcurr
                     End If
                     If newrow < 0 Then
                         newrow = 0
@@ -68,9 +72,9 @@ Partial Public Class RTMDatagrid
     End Sub
     Public Sub ReplaceDataGrid(ByVal quale As DataGridView)
         If mtr.IsAlive Then mtr.Abort()
-        ' The thread starts only when the grid has no data source, and it receives quale as its
-        ' argument.
-        If IsNothing(DataGridView1.DataSource) Then mtr.Start(quale)
+        ' The pass runs only when the grid has no data source, on the calling (UI) thread, so
+        ' it can run again on every refresh.
+        If IsNothing(DataGridView1.DataSource) Then drgrid(quale)
     End Sub
 
     Public Sub drgrid(ByVal griglia As DataGridView)

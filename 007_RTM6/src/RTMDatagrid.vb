@@ -247,7 +247,7 @@ Partial Public Class RTMDatagrid
         For Each riga As DataGridViewRow In Me.DataGridView1.Rows
             Me.DataGridView1.InvalidateRow(riga.Index)
         Next
-        Me.DataGridView1.InvalidateRow(Me.DataGridView1.CurrentRow.Index)
+        If Not IsNothing(Me.DataGridView1.CurrentRow) Then Me.DataGridView1.InvalidateRow(Me.DataGridView1.CurrentRow.Index)
         Me.DataGridView1.Update()
         Dim cur As Boolean = Me.DataGridView1.ReadOnly
         Me.in_refresh = False

@@ -98,7 +98,8 @@ Public Class RTMListView
             ' Reset Count MyCount
             MyCount = 0
 
-            ' Rows are appended to the items already shown. Only Initialize clears the list.
+            ' The rows replace the items already shown, so a new render does not repeat keys.
+            ListView1.Items.Clear()
             For Each row As DataRow In Data_source.tables(0).rows
 
                 ' Incrementa la variabile MyCount
@@ -137,13 +138,13 @@ Public Class RTMListView
                     If Not row.Table.Columns.Contains(ImageField) Then
                         MsgBox("Verify image in listview: " & ImageField)
                     End If
-                    myimage = CStr(row.Item(ImageField))
+                    myimage = row.Item(ImageField) & ""
                 End If
 
                 If Not row.Table.Columns.Contains(TextField) Then
                     MsgBox("Verify image in textfield: " & TextField)
                 End If
-                AddNew(MyCount, mykey, row.Item(TextField), myimage)
+                AddNew(MyCount, mykey, row.Item(TextField) & "", myimage)
             Next
 
         End If

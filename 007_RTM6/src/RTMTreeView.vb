@@ -43,7 +43,7 @@ Public Class RTMTreeView
     End Sub
     ''' <summary>
     ''' Passing Nothing starts from the root nodes. Returns True as soon as a node with an image
-    ''' index is found. When none is found, the image list is removed.
+    ''' index is found. When none is found in the whole tree, the image list is removed.
     ''' </summary>
     Public Function AutoIcon(ByVal nodi As System.Windows.Forms.TreeNodeCollection) As Boolean
         Dim retval As Boolean = False
@@ -53,10 +53,10 @@ Public Class RTMTreeView
                 retval = True
                 Exit For
             Else
-                If nodo.Nodes.Count > 1 Then retval = AutoIcon(nodo.Nodes)
+                If nodo.Nodes.Count > 0 AndAlso AutoIcon(nodo.Nodes) Then retval = True : Exit For
             End If
         Next
-        If retval = False Then Me.TreeView1.ImageList = Nothing
+        If retval = False And nodi Is Me.TreeView1.Nodes Then Me.TreeView1.ImageList = Nothing
         Return retval
     End Function
 End Class

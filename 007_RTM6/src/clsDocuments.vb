@@ -116,6 +116,8 @@ Public Class clsDocuments
         If IsNothing(_DocumentData) Then
             Return 0
         Else
+            ' Data stored as a string (not a file path) counts its characters.
+            If TypeOf _DocumentData Is String Then Return Len(_DocumentData)
             ' For example, a 10-byte array has UBound 9, so this returns 10; an empty array
             ' returns 0.
             Return UBound(DirectCast(_DocumentData, Byte())) + 1
