@@ -87,6 +87,7 @@ Public Class GridTestForm
     Inherits RuntimeTestForm
     Public G_MOVE As Object
     Public G_B_CELLVALUENEEDED As Object
+    Public G_B_CELLVALUEPUSHED As Object
     Public Griglia As New RTMDatagrid
     Public Vista As DataGridView = Griglia.Controls(0)
 
@@ -248,7 +249,7 @@ Public Class RuntimeTests
     End Sub
 
     <Test>
-    Public Sub GridPassesPeriodKeyValueNeededAndMoveToTheirHandlers()
+    Public Sub GridPassesPeriodKeyMoveAndCellValuesToTheirHandlers()
         Using f As New GridTestForm("A", "B")
             f.Vista.Rows.Add()
             f.Griglia.collCells.Add(New ClsFormProcessor.FieldAttributes With {.Name = "G§A", .Allowed = "0123456789."})
@@ -261,6 +262,8 @@ Public Class RuntimeTests
             f.Vista.VirtualMode = True
             Dim valore As Object = f.Vista.Rows(0).Cells(1).Value
             Assert.IsNotNull(f.G_B_CELLVALUENEEDED)
+            f.Vista.Rows(0).Cells(1).Value = "x"
+            Assert.IsNotNull(f.G_B_CELLVALUEPUSHED)
         End Using
     End Sub
 

@@ -66,9 +66,9 @@ Partial Public Class RTMDatagrid
             DynaAccessUtils.SetProperty(MyParent, DataGridView1.Name & "_CELLVALUEPUSHED", New Object() {sender, e})
         End If
 
-        ' Column chosen by lastcol, the same as in CellValidating.
-        If DynaAccessUtils.HasProperty(MyParent, DataGridView1.Name & "_" & UCase(DataGridView1.Columns(lastcol).Name) & "_CELLVALUEPUSHED") Then
-            DynaAccessUtils.SetProperty(MyParent, DataGridView1.Name & "_" & UCase(DataGridView1.Columns(lastcol).Name) & "_CELLVALUEPUSHED", New Object() {sender, e})
+        ' Column chosen by the cell whose value is pushed, e.ColumnIndex.
+        If DynaAccessUtils.HasProperty(MyParent, DataGridView1.Name & "_" & UCase(DataGridView1.Columns(e.ColumnIndex).Name) & "_CELLVALUEPUSHED") Then
+            DynaAccessUtils.SetProperty(MyParent, DataGridView1.Name & "_" & UCase(DataGridView1.Columns(e.ColumnIndex).Name) & "_CELLVALUEPUSHED", New Object() {sender, e})
         End If
 
     End Sub
