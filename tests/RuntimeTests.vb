@@ -86,6 +86,7 @@ End Class
 Public Class GridTestForm
     Inherits RuntimeTestForm
     Public G_MOVE As Object
+    Public G_ENTER As Object
     Public G_B_CELLVALUENEEDED As Object
     Public G_B_CELLVALUEPUSHED As Object
     Public Griglia As New RTMDatagrid
@@ -249,7 +250,7 @@ Public Class RuntimeTests
     End Sub
 
     <Test>
-    Public Sub GridPassesPeriodKeyMoveAndCellValuesToTheirHandlers()
+    Public Sub GridPassesPeriodKeyMoveEnterAndCellValuesToTheirHandlers()
         Using f As New GridTestForm("A", "B")
             f.Vista.Rows.Add()
             f.Griglia.collCells.Add(New ClsFormProcessor.FieldAttributes With {.Name = "G§A", .Allowed = "0123456789."})
@@ -259,6 +260,8 @@ Public Class RuntimeTests
             Assert.IsFalse(tasto.SuppressKeyPress)
             f.Vista.Left += 5
             Assert.IsNotNull(f.G_MOVE)
+            Run(f.Vista, "OnEnter", EventArgs.Empty)
+            Assert.IsNotNull(f.G_ENTER)
             f.Vista.VirtualMode = True
             Dim valore As Object = f.Vista.Rows(0).Cells(1).Value
             Assert.IsNotNull(f.G_B_CELLVALUENEEDED)

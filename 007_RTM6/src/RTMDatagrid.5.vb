@@ -180,8 +180,8 @@ Partial Public Class RTMDatagrid
     End Sub
 
     Private Sub DataGridView1_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles DataGridView1.Enter
-        If HasProperty(MyParent, Me.DataGridView1.Name & "_ENTERCHANGED") Then
-            SetProperty(MyParent, Me.DataGridView1.Name & "_ENTERCHANGED", New Object() {sender, e})
+        If HasProperty(MyParent, Me.DataGridView1.Name & "_ENTER") Then
+            SetProperty(MyParent, Me.DataGridView1.Name & "_ENTER", New Object() {sender, e})
         End If
     End Sub
 
