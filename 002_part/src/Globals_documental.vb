@@ -13,10 +13,10 @@ Module Globals_documental
     'tabella "Anagrafica"
     Public Class ___1TabAnagrafica
         ''' <summary>
-        ''' This class has no constructor. MyForms is created with the record, and DataNasc starts
-        ''' at 1 January 1800, the applications' empty date (SQL Server takes no earlier date);
-        ''' __Fields and the other _Default_ fields keep their type defaults (Nothing for strings, 0
-        ''' for ID) until a caller sets them, and Initialize only runs when a caller invokes it.
+        ''' This class has no constructor. MyForms and __Fields are created with the record, and
+        ''' DataNasc starts at 1 January 1800, the applications' empty date (SQL Server takes no
+        ''' earlier date); the other _Default_ fields keep their type defaults (Nothing for strings,
+        ''' 0 for ID) until a caller sets them, and Initialize only runs when a caller invokes it.
         ''' </summary>
         Public MyForms As New Collection 'dynamic linkage to the form that uses this record
         Public _Default_ID As Integer
@@ -60,10 +60,9 @@ Module Globals_documental
         Private _EMailPEC As String
         Private _Annotazioni As String
         ''' <summary>
-        ''' This class never assigns __Fields, so it is Nothing unless a caller fills it with the
-        ''' "|"-separated field names.
+        ''' The property names in declaration order, separated by "|".
         ''' </summary>
-        Public __Fields As String 'the list of edit or combo fields on a tableform in the form |-separated
+        Public __Fields As String = "ID|PersFisica|PartIVA|CodFisc|RagioneSociale|Cognome|Nome|Sex|DataNasc|Indirizzo|Cap|Paese|Citta|Tel1|Tel2|TelCell|Fax|EMail|EMailPEC|Annotazioni" 'the list of edit or combo fields on a tableform in the form |-separated
         'properties... you can use one-liners
         Property ID() As Integer
             Get
@@ -435,10 +434,11 @@ Module Globals_documental
     'tabella "Blocchi"
     Public Class ___3TabBlocchi
         ''' <summary>
-        ''' This class has no constructor. MyForms, __Fields and the _Default_ fields keep their
-        ''' type defaults (Nothing, 0, Date.MinValue for DataBlocco) until a caller sets them.
+        ''' This class has no constructor. MyForms and __Fields are created with the record; the
+        ''' _Default_ fields keep their type defaults (Nothing, 0, Date.MinValue for DataBlocco)
+        ''' until a caller sets them.
         ''' </summary>
-        Public MyForms As Collection 'dynamic linkage to the form that uses this record
+        Public MyForms As New Collection 'dynamic linkage to the form that uses this record
         Public _Default_ID As Integer
         Public _Default_IDUtente As Integer
         Public _Default_IDDocumento As Integer
@@ -449,7 +449,7 @@ Module Globals_documental
         Private _IDDocumento As Integer
         Private _DataBlocco As Date
         Private _CodiceBlocco As String
-        Public __Fields As String 'the list of edit or combo fields on a tableform in the form | separated
+        Public __Fields As String = "ID|IDUtente|IDDocumento|DataBlocco|CodiceBlocco" 'the list of edit or combo fields on a tableform in the form | separated
         'properties... you can use one-liners
         Property ID() As Integer
             Get

@@ -71,16 +71,23 @@ Partial Public Class documental
                     lTabDocumenti.IDCategoria = __ISqlOperator5("INTEGER", "select ID from TabCategorie where Categoria= @Par1 ", New Object() {lTabDocumenti.Categoria})
 
                     'Qui lavoro anche con i file originali
-                    System.IO.File.Copy(lTabDocumenti.PercorsoOriginale, RecINI.FileIn & "\" & lTabDocumenti.Titolo, True)
+                    Try
+                        System.IO.File.Copy(lTabDocumenti.PercorsoOriginale, RecINI.FileIn & "\" & lTabDocumenti.Titolo, True)
+                    Catch ex As Exception
+                        ' A missing or locked original is shown, and the form stays open with its input.
+                        MsgBox(ex.Message.ToString)
+                        InternalReflection.RT_TurnTicketStackerCompleted(1)
+                        Exit Property
+                    End Try
 
                     ' Positional descriptor, one field per line: "0", title, original path, user
-                    ' ID, date as dd/MM/yyyy, notes, IDAnagrafico, category ID. A line break
-                    ' inside the notes would shift every field after it.
+                    ' ID, date as dd/MM/yyyy, notes, IDAnagrafico, category ID. Line breaks in
+                    ' the notes become spaces, so no field after them shifts.
                     File.WriteAllText(RecINI.FileIn & "\" & GetFileName(3, 0), "0" & vbNewLine & lTabDocumenti.Titolo & vbNewLine & _
                     lTabDocumenti.PercorsoOriginale & vbNewLine & _
                     TabUtenti.ID & vbNewLine & _
                     Format(Now, "dd/MM/yyyy") & vbNewLine & _
-                    lTabDocumenti.Annotazioni & vbNewLine & _
+                    Replace(Replace(lTabDocumenti.Annotazioni, vbCr, ""), vbLf, " ") & vbNewLine & _
                     IDAnagrafico & vbNewLine & _
                     lTabDocumenti.IDCategoria)
 
@@ -89,7 +96,7 @@ Partial Public Class documental
                 End If
 
                 ' Reached on both the invalid and the saved path, so ticket 1 is always released
-                ' unless the file copy or write throws.
+                ' unless the descriptor write throws.
                 InternalReflection.RT_TurnTicketStackerCompleted(1)
             End Set
         End Property

@@ -252,14 +252,20 @@ Partial Public Class documental
                 InternalReflection.WaitForm(False, Nothing)
                 Exit Sub
             End If
-            If CopiaIn = "" Then
-                IO.File.Copy(RecINI.FileOut & "\" & Righe(1), "Temp\" & Righe(1), True)
-            Else
+            ' A failed copy (the target open elsewhere, its folder missing or not writable) is
+            ' shown, and the reply is still cleared and the wait form hidden.
+            Try
+                If CopiaIn = "" Then
+                    IO.File.Copy(RecINI.FileOut & "\" & Righe(1), "Temp\" & Righe(1), True)
+                Else
 
-                IO.File.Copy(RecINI.FileOut & "\" & Righe(1), CopiaIn & "\" & Righe(1), True)
+                    IO.File.Copy(RecINI.FileOut & "\" & Righe(1), CopiaIn & "\" & Righe(1), True)
 
-            End If
-            ' Both the delivered document and the reply are removed from FileOut once copied, so
+                End If
+            Catch ex As Exception
+                MsgBox(ex.Message.ToString)
+            End Try
+            ' Both the delivered document and the reply are removed from FileOut, copied or not, so
             ' the exchange folder does not accumulate files.
             IO.File.Delete(RecINI.FileOut & "\" & Righe(1))
             IO.File.Delete(RecINI.FileOut & "\" & NomeFile & ".done")

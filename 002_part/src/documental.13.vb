@@ -85,24 +85,32 @@ Partial Public Class documental
                         ' The copy is named after the title rather than the source file name, and
                         ' overwrite is on, so two documents with the same title leave only the
                         ' last one in the intake folder.
-                        File.Copy(ArrDocumenti(i).PercorsoOriginale, RecINI.FileIn & "\" & ArrDocumenti(i).Titolo, True)
+                        Try
+                            File.Copy(ArrDocumenti(i).PercorsoOriginale, RecINI.FileIn & "\" & ArrDocumenti(i).Titolo, True)
+                        Catch ex As Exception
+                            ' A missing or locked source is shown and skipped; the others are filed.
+                            MsgBox(ex.Message.ToString)
+                            Continue For
+                        End Try
                         Dim fts As String = RecINI.FileIn + "\" + GetFileName(3, 0)
 
                         ' Each record has eight lines in a fixed order: "0", title, source path,
-                        ' user ID, date as dd/MM/yyyy, notes, contact, category ID. The last line
-                        ' has no trailing newline, so any reader must rely on this order.
+                        ' user ID, date as dd/MM/yyyy, notes (line breaks as spaces), contact,
+                        ' category ID. The last line has no trailing newline, so any reader must
+                        ' rely on this order.
                         Dim sSomeText As Object = "0" & vbNewLine
                         sSomeText = sSomeText & ArrDocumenti(i).Titolo & vbNewLine
                         sSomeText = sSomeText & ArrDocumenti(i).PercorsoOriginale & vbNewLine
                         sSomeText = sSomeText & TabUtenti.ID & vbNewLine
                         sSomeText = sSomeText & Format(Now, "dd/MM/yyyy") & vbNewLine
-                        sSomeText = sSomeText & lTabDocumenti.Annotazioni & vbNewLine
+                        sSomeText = sSomeText & Replace(Replace(lTabDocumenti.Annotazioni, vbCr, ""), vbLf, " ") & vbNewLine
                         sSomeText = sSomeText & IDAnagrafico & vbNewLine
                         sSomeText = sSomeText & lTabDocumenti.IDCategoria
                         File.WriteAllText(fts, sSomeText)
                     Next
 
-                    ' The form closes only after every file is copied and its record written.
+                    ' The form closes after every file is copied (or its failure shown) and its
+                    ' record written.
                     InternalReflection.GetObjectContainer("fSalvaMultiDoc").Close()
 
                 End If

@@ -95,8 +95,8 @@ Partial Public Class documental
 		' throws.
 		InternalReflection.SetSQLState(True)
 
-		' Exceptions are swallowed, so _Return keeps whatever it held, usually Nothing, and gets
-		' the default below.
+		' Exceptions are shown and not rethrown, so _Return keeps whatever it held, usually Nothing,
+		' and gets the default below.
 		Try
 
 			Dim ConnectionIsOpen As Boolean = True
@@ -137,9 +137,13 @@ Partial Public Class documental
 
 		Catch ex As Exception
 
+			MsgBox(ex.Message.ToString)
+
 		End Try
 
 		InternalReflection.SetSQLState(False)
+
+		InternalReflection.RT_TurnTicketStackerCompleted(2)
 
 		' An empty result, a DBNull, or a command that threw all end up here, and become a typed
 		' default instead, so numeric, date and string callers never get Nothing.
@@ -174,12 +178,6 @@ Partial Public Class documental
 					_Return = Nothing
 
 			End Select
-
-		Else
-
-
-			InternalReflection.RT_TurnTicketStackerCompleted(2)
-
 		End If
 
 		Return _Return
@@ -244,9 +242,13 @@ Partial Public Class documental
 
 		Catch ex As Exception
 
+			MsgBox(ex.Message.ToString)
+
 		End Try
 
 		InternalReflection.SetSQLState(False)
+
+		InternalReflection.RT_TurnTicketStackerCompleted(2)
 
 		If VarType(_Return) = VariantType.Null OrElse IsNothing(_Return) Then
 
@@ -275,12 +277,6 @@ Partial Public Class documental
 					_Return = Nothing
 
 			End Select
-
-		Else
-
-
-			InternalReflection.RT_TurnTicketStackerCompleted(2)
-
 		End If
 
 		Return _Return
@@ -348,9 +344,13 @@ Partial Public Class documental
 
 		Catch ex As Exception
 
+			MsgBox(ex.Message.ToString)
+
 		End Try
 
 		InternalReflection.SetSQLState(False)
+
+		InternalReflection.RT_TurnTicketStackerCompleted(2)
 
 		If VarType(_Return) = VariantType.Null OrElse IsNothing(_Return) Then
 
@@ -379,12 +379,6 @@ Partial Public Class documental
 					_Return = Nothing
 
 			End Select
-
-		Else
-
-
-			InternalReflection.RT_TurnTicketStackerCompleted(2)
-
 		End If
 
 		Return _Return

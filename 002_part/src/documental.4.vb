@@ -26,16 +26,18 @@ Partial Public Class documental
             SqlComm.Connection = DB
             InternalReflection.Setinaddparameter(True)
             ' Only the first element is bound, as @Par1. An empty array throws here, and the Catch
-            ' below turns that into the default result.
+            ' below shows it and turns that into the default result.
             InternalReflection.AddParameter(SqlComm, "@Par1", ParamsValues(0), "Microsoft")
             InternalReflection.Setinaddparameter(False)
             SqlExecResult = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DB", SqlComm, FuncRetValue))
             If (wasOpened = False) Then DB.Close()
         Catch ex As Exception
+            MsgBox(ex.Message.ToString)
         End Try
-        ' This always runs, because the Catch swallows every exception. Any failure in the Try
-        ' ends up as the default value.
+        ' This always runs, because the Catch shows every exception and does not rethrow. Any
+        ' failure in the Try ends up as the default value; ticket 2 is released on every path.
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         ' VarType reports a database NULL as VariantType.Null, so a NULL column is treated like no
         ' result.
         If VarType(SqlExecResult) = VariantType.Null OrElse IsNothing(SqlExecResult) Then
@@ -53,8 +55,6 @@ Partial Public Class documental
                 Case Else
                     SqlExecResult = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return SqlExecResult
     End Function
@@ -85,8 +85,10 @@ Partial Public Class documental
             SqlExecResult = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DB", SqlComm, FuncRetValue))
             If (wasOpened = False) Then DB.Close()
         Catch ex As Exception
+            MsgBox(ex.Message.ToString)
         End Try
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         If VarType(SqlExecResult) = VariantType.Null OrElse IsNothing(SqlExecResult) Then
             Select Case UCase(__SqlType)
                 Case "INTEGER", "DECIMAL"
@@ -100,8 +102,6 @@ Partial Public Class documental
                 Case Else
                     SqlExecResult = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return SqlExecResult
     End Function
@@ -135,8 +135,10 @@ Partial Public Class documental
             FuncRetValue = InternalReflection.ExecuteQuery("DB", SqlComm, SqlExecResult)
             If (wasOpened = False) Then DB.Close()
         Catch ex As Exception
+            MsgBox(ex.Message.ToString)
         End Try
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         If VarType(SqlExecResult) = VariantType.Null OrElse IsNothing(SqlExecResult) Then
             Select Case UCase(__SqlType)
                 Case "INTEGER", "DECIMAL"
@@ -150,8 +152,6 @@ Partial Public Class documental
                 Case Else
                     SqlExecResult = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return SqlExecResult
     End Function

@@ -34,9 +34,11 @@ Partial Public Class documental
                 DB.Close()
             End If
         Catch exc As Exception
+            MsgBox(exc.Message.ToString)
         End Try
         ' This sits after the Try block, so the SQL state is cleared even when the query throws.
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         ' VarType reports DBNull as Null, so both a database NULL and Nothing take the default
         ' path.
         If VarType(r_Result) = VariantType.Null Or IsNothing(r_Result) Then
@@ -58,8 +60,6 @@ Partial Public Class documental
                 Case Else
                     r_Result = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return r_Result
     End Function
@@ -91,8 +91,10 @@ Partial Public Class documental
                 DB.Close()
             End If
         Catch exc As Exception
+            MsgBox(exc.Message.ToString)
         End Try
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         If VarType(r_Result) = VariantType.Null Or IsNothing(r_Result) Then
             Select Case UCase(__SqlType)
                 Case "INTEGER", "DECIMAL"
@@ -107,8 +109,6 @@ Partial Public Class documental
                 Case Else
                     r_Result = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return r_Result
     End Function
@@ -139,8 +139,10 @@ Partial Public Class documental
                 DB.Close()
             End If
         Catch exc As Exception
+            MsgBox(exc.Message.ToString)
         End Try
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         If VarType(r_Result) = VariantType.Null Or IsNothing(r_Result) Then
             Select Case UCase(__SqlType)
                 Case "INTEGER", "DECIMAL"
@@ -155,8 +157,6 @@ Partial Public Class documental
                 Case Else
                     r_Result = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return r_Result
     End Function

@@ -31,8 +31,8 @@ Partial Public Class documental
             Command.Connection = DB
 
             Call InternalReflection.Setinaddparameter(True)
-            ' Only the first value is bound. An empty array throws here, and the caller gets the
-            ' type default.
+            ' Only the first value is bound. An empty array throws here, the error is shown, and the
+            ' caller gets the type default.
             Call InternalReflection.AddParameter(Command, "@Par1", ParamsValues(0), "Microsoft")
 
             Call InternalReflection.Setinaddparameter(False)
@@ -41,11 +41,12 @@ Partial Public Class documental
 
             If Wasopen = False Then DB.Close() 'close connection
         Catch ex As Exception
-
+            MsgBox(ex.Message.ToString)
         End Try
-        ' The Catch swallows every error, so this line always runs and the SQL state set to True
+        ' The Catch shows every error and does not rethrow, so this line always runs and the SQL state set to True
         ' above is always cleared, even when the query throws.
         Call InternalReflection.SetSQLState(False)
+        Call InternalReflection.RT_TurnTicketStackerCompleted(2)
 
         ' VarType catches DBNull, and IsNothing catches a missing result. Either one gives the
         ' default.
@@ -80,9 +81,6 @@ Partial Public Class documental
                 Case Else
                     vResult = Nothing
             End Select
-        Else
-            Call InternalReflection.RT_TurnTicketStackerCompleted(2)
-
         End If
 
         Return vResult

@@ -160,7 +160,8 @@ Partial Public Class documental
             End Set
         End Property
 
-        Private Sub Auto_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles MyBase.FormClosing
+        ' On FormClosed, so that a closing refused in FormMenu_FormClosing leaves the threads running.
+        Private Sub Auto_FormClosing(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
             For Each ThreadToKill As Object In MyThreadsToKill
                 Try
                     ' Each Abort failure is swallowed so that one failing thread does not stop the

@@ -117,14 +117,15 @@ Partial Public Class documental
                             DB.Close()
                         End If
                     Catch ex As Exception
-                        ' The error is only shown to the user. Execution continues to reset the
-                        ' SQL state, release ticket 2, read the ID and close the form.
+                        ' The error is shown to the user. Execution continues to reset the SQL
+                        ' state and release tickets 2 and 1; the form stays open with its input.
                         MsgBox(ex.Message.ToString)
+                        UsaTrans = -1
                     End Try
                     InternalReflection.SetSQLState(False)
                     InternalReflection.RT_TurnTicketStackerCompleted(2)
-                    ' This runs after ticket 2 is released and whether or not the insert
-                    ' succeeded. It takes the highest ID as the new record's number. For example,
+                    If UsaTrans = -1 Then InternalReflection.RT_TurnTicketStackerCompleted(1) : Exit Property
+                    ' This runs after ticket 2 is released, once the insert succeeded. It takes the highest ID as the new record's number. For example,
                     ' with rows 1 to 41 present, a successful insert of 42 returns 42.
                     CallAnagrafica = __ISqlOperator2("", "select max( ID) from TabAnagrafica", New Object() {})
                 Else
@@ -197,15 +198,16 @@ Partial Public Class documental
                             DB.Close()
                         End If
                     Catch ex As Exception
-                        ' As in the insert branch, the error is shown and the save still goes on
-                        ' to close the form.
+                        ' As in the insert branch, the error is shown and the form stays open.
                         MsgBox(ex.Message.ToString)
+                        UsaTrans = -1
                     End Try
                     InternalReflection.SetSQLState(False)
                     InternalReflection.RT_TurnTicketStackerCompleted(2)
+                    If UsaTrans = -1 Then InternalReflection.RT_TurnTicketStackerCompleted(1) : Exit Property
                 End If
-                ' The form is closed in both branches and after a failed command too, so unsaved
-                ' input is not kept for a retry.
+                ' The form is closed in both branches once the command succeeded; after a failed
+                ' command the setter has already left, keeping the input for a retry.
                 InternalReflection.GetObjectContainer("fTabAnagrafica").Close()
                 InternalReflection.RT_TurnTicketStackerCompleted(1)
 

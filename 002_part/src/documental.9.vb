@@ -251,7 +251,8 @@ Partial Public Class documental
                 ' This runs after errors as well, so the folder opens even when some or all copies
                 ' failed.
                 ' Mono 6.8's Process.Start opens no folder or document (mono/mono#17204): on Linux
-                ' xdg-open opens them.
+                ' xdg-open opens them. Temp is made first, as no document may have created it.
+                Directory.CreateDirectory("Temp")
                 Dim ProcessObj As Process = If(Environment.OSVersion.Platform = PlatformID.Unix, Process.Start("xdg-open", "Temp"), Process.Start("Temp"))
                 InternalReflection.GetObjectContainer("fDocumenti").Close
                 InternalReflection.WaitForm(False, Nothing)
@@ -407,10 +408,14 @@ ExitProc:
                 ' C:\Doc\fattura.pdf gives Titolo "fattura.pdf".
                 lTabDocumenti.Titolo = ""
                 If lTabDocumenti.PercorsoOriginale <> "" Then
-                    ' FileInfo rejects paths with invalid characters by throwing, and that
-                    ' exception is not caught here.
-                    Dim AppoFileInfo As New FileInfo(lTabDocumenti.PercorsoOriginale)
-                    lTabDocumenti.Titolo = AppoFileInfo.Name
+                    ' FileInfo rejects paths with invalid characters by throwing: the error is
+                    ' shown and the title stays empty.
+                    Try
+                        Dim AppoFileInfo As New FileInfo(lTabDocumenti.PercorsoOriginale)
+                        lTabDocumenti.Titolo = AppoFileInfo.Name
+                    Catch ex As Exception
+                        MsgBox(ex.Message.ToString)
+                    End Try
                 End If
                 InternalReflection.RT_TurnTicketStackerCompleted(1)
             End Set
