@@ -83,16 +83,21 @@ Public Class DocumentalTests
         Assert.AreEqual(esito(3) & vbCrLf & "DELETEALL", esito(4))
     End Sub
 
+    ''' <summary>
+    ''' A first save from a file that is not there shows the error and keeps the form open; the
+    ''' second, from the file, stores it, its notes on one line of the job.
+    ''' </summary>
     <Test>
     Public Sub StoreOneDocumentInANewCategory()
         Dim utente As Integer = Archive.User()
         Dim cliente As Integer = Archive.Customer("Singolo srl")
         Dim categoria As String = "Cat " & Guid.NewGuid.ToString("N")
         Dim documento As String = Archive.NewFile("fattura.txt", "fattura 1")
-        Dim esito As String() = TestDb.InFreshRuntime(Of DocumentalJob)("DB").StoreOne(cliente, documento, categoria)
+        Dim esito As String() = TestDb.InFreshRuntime(Of DocumentalJob)("DB").StoreOne(cliente, documento, categoria, "prima riga" & vbLf & "seconda riga")
         Dim idcat As Object = Archive.Sql("select ID from TabCategorie where Categoria= @Par1 ", categoria)
         Assert.IsNotNull(idcat)
-        Assert.AreEqual({"0", "fattura.txt", documento, CStr(utente), Format(Now, "dd/MM/yyyy"), "", CStr(cliente), CStr(idcat)}, esito(0).Split({vbCrLf, vbLf}, StringSplitOptions.None))
+        Assert.AreEqual(1, esito.Length)
+        Assert.AreEqual({"0", "fattura.txt", documento, CStr(utente), Format(Now, "dd/MM/yyyy"), "prima riga seconda riga", CStr(cliente), CStr(idcat)}, esito(0).Split({vbCrLf, vbLf}, StringSplitOptions.None))
         Assert.AreEqual("fattura 1", File.ReadAllText(Path.Combine(Archive.FileIn, "fattura.txt")))
     End Sub
 
@@ -107,6 +112,35 @@ Public Class DocumentalTests
         Dim esito As String() = TestDb.InFreshRuntime(Of DocumentalJob)("DB").StoreMany(cliente, {a, b}, categoria)
         Assert.AreEqual({"a.txt|" & cliente & "|" & idcat, "b.txt|" & cliente & "|" & idcat}, esito)
         Assert.AreEqual({"A", "B"}, {File.ReadAllText(Path.Combine(Archive.FileIn, "a.txt")), File.ReadAllText(Path.Combine(Archive.FileIn, "b.txt"))})
+    End Sub
+
+    ''' <summary>
+    ''' With turn tickets on, each SQL operator gives its turn back after a statement that finds no
+    ''' value or fails, and shows the failure: whether a turn is held after each, and the boxes
+    ''' shown so far.
+    ''' </summary>
+    <Test>
+    Public Sub SqlOperatorsGiveTheirTurnBackAndShowTheirErrors()
+        Archive.User()
+        Assert.AreEqual({"False 0", "False 1", "False 2", "False 3"}, TestDb.InFreshRuntime(Of DocumentalJob)("DB").Operators())
+    End Sub
+
+    ''' <summary>
+    ''' The records TabAnagrafica and TabBlocchi: a record's fields copied to another by its field
+    ''' list, and a form linked to it.
+    ''' </summary>
+    <Test>
+    Public Sub RecordsCopyTheirFieldsAndLinkForms()
+        Assert.AreEqual({"Rossi srl", "B1", "1"}, TestDb.InFreshRuntime(Of DocumentalJob)().Records())
+    End Sub
+
+    ''' <summary>
+    ''' Closing the menu, then refusing the confirmation: the menu stays, and so do its threads.
+    ''' </summary>
+    <Test>
+    Public Sub RefusedClosingOfTheMenuKeepsItsThreads()
+        Archive.User()
+        Assert.AreEqual({"True", "True"}, TestDb.InFreshRuntime(Of DocumentalJob)("DB").RefuseClosing())
     End Sub
 
     ''' <summary>
@@ -161,6 +195,7 @@ Public Class DocumentalJob
     Inherits MarshalByRefObject
     Private Shared errore As Exception
     Private Shared uscita As Boolean
+    Private Shared mostrati As Integer
 
     Public Function LogOn() As String()
         Dim esito As String() = Nothing
@@ -186,6 +221,60 @@ Public Class DocumentalJob
                 Anagrafico(m)
             End Sub)
         Return esito.ToArray()
+    End Function
+
+    Public Function Operators() As String()
+        Dim esito As New List(Of String)
+        Run(Sub(m)
+                Dim r As ClsReflection = ModGlobals.InternalReflection
+                Dim doc As Type = AppDomain.CurrentDomain.GetAssemblies().Single(Function(a) a.GetName().Name = "documental").GetType("documental")
+                r.RT_TicketSetState(True)
+                For Each passo As String() In {"8|select ID", "1|select nessuna", "4|select nessuna", "10|select nessuna"}.Select(Function(p) p.Split("|"c))
+                    If passo(0) <> "8" Then Answer(DialogResult.OK)
+                    doc.GetMethod("__ISqlOperator" & passo(0)).Invoke(Nothing, {"INTEGER", passo(1) & " from TabUtenti where ID= @Par1 ", New Object() {-1}})
+                    esito.Add(r.RT_IsLockActive() & " " & mostrati)
+                    If r.RT_IsLockActive() Then r.RT_TurnTicketStackerCompleted(2)
+                Next
+                Quit()
+            End Sub)
+        Return esito.ToArray()
+    End Function
+
+    ''' <summary>
+    ''' RagioneSociale and CodiceBlocco copied by Let_Value_Record into new records, and the
+    ''' forms linked to TabBlocchi.
+    ''' </summary>
+    Public Function Records() As String()
+        TestDb.StartRuntime()
+        Dim r As ClsReflection = ModGlobals.InternalReflection
+        Dim moduli As Type = Assembly.LoadFrom(Path.Combine(Archive.Bin, "documental.dll")).GetType("Globals_documental")
+        moduli.GetField("gInternalReflection").SetValue(Nothing, r)
+        Dim anagrafica As Object = moduli.GetField("TabAnagrafica").GetValue(Nothing), blocchi As Object = moduli.GetField("TabBlocchi").GetValue(Nothing)
+        anagrafica.RagioneSociale = "Rossi srl"
+        blocchi.CodiceBlocco = "B1"
+        Dim copia As Object = Activator.CreateInstance(anagrafica.GetType()), copiab As Object = Activator.CreateInstance(blocchi.GetType())
+        r.Let_Value_Record(copia, anagrafica)
+        r.Let_Value_Record(copiab, blocchi)
+        r.AddFormToClass(blocchi, New Form)
+        Return {copia.RagioneSociale, copiab.CodiceBlocco, CStr(blocchi.MyForms.Count)}
+    End Function
+
+    ''' <summary>
+    ''' The menu's Visible and whether a thread of its MyThreadsToKill is alive, after a closing
+    ''' answered No.
+    ''' </summary>
+    Public Function RefuseClosing() As String()
+        Dim esito As String() = Nothing
+        Run(Sub(m)
+                Dim filo As New Threading.Thread(Sub() Threading.Thread.Sleep(Threading.Timeout.Infinite)) With {.IsBackground = True}
+                filo.Start()
+                m.GetType().GetField("MyThreadsToKill").GetValue(m).Add(filo)
+                Answer(DialogResult.No)
+                m.Close()
+                esito = {CStr(m.Visible), CStr(Not filo.Join(1000))}
+                Quit()
+            End Sub)
+        Return esito
     End Function
 
     ''' <summary>
@@ -224,14 +313,18 @@ Public Class DocumentalJob
     End Function
 
     ''' <summary>
-    ''' The job file that the store wrote into FILEIN.
+    ''' The job files that the store wrote into FILEIN, after a first save from a missing file.
     ''' </summary>
-    Public Function StoreOne(ByVal cliente As Integer, ByVal documento As String, ByVal categoria As String) As String()
+    Public Function StoreOne(ByVal cliente As Integer, ByVal documento As String, ByVal categoria As String, ByVal note As String) As String()
         Run(Sub(m)
                 OnForm("fGesDocumenti", Sub(d) Click(d, "BARCHIVIA"))
                 OnForm("fGesSingleDoc", Sub(s)
-                                            Fill(s, "PERCORSOORIGINALE", documento)
+                                            Fill(s, "PERCORSOORIGINALE", documento & ".manca")
                                             Fill(s, "CATEGORIA", categoria)
+                                            Fill(s, "ANNOTAZIONI", note)
+                                            Answer(DialogResult.OK)
+                                            Click(s, "BSALVA")
+                                            Fill(s, "PERCORSOORIGINALE", documento)
                                             Click(s, "BSALVA")
                                             Quit()
                                         End Sub)
@@ -418,6 +511,7 @@ Public Class DocumentalJob
                                Dim box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
                                If box Is Nothing Then Exit Sub
                                t.Stop()
+                               mostrati += 1
                                box.DialogResult = risposta
                            End Sub
         t.Start()
