@@ -87,6 +87,16 @@ Public Class DocumentalTests
     ''' A first save from a file that is not there shows the error and keeps the form open; the
     ''' second, from the file, stores it, its notes on one line of the job.
     ''' </summary>
+    ''' <summary>
+    ''' An insert the database refuses is shown, and the register's form stays open with its input.
+    ''' </summary>
+    <Test>
+    Public Sub RefusedInsertKeepsTheRegisterFormOpen()
+        Archive.User()
+        Archive.Sql("create trigger if not exists rifiuta before insert on TabAnagrafica when new.RagioneSociale = 'Rifiutata srl' begin select raise(abort, 'rifiutata'); end")
+        Assert.AreEqual({"1", "True", "Rifiutata srl"}, TestDb.InFreshRuntime(Of DocumentalJob)("DB").RefusedInsert("Rifiutata srl"))
+    End Sub
+
     <Test>
     Public Sub StoreOneDocumentInANewCategory()
         Dim utente As Integer = Archive.User()
@@ -184,6 +194,21 @@ Public Class DocumentalTests
         Assert.IsFalse(File.Exists(Path.Combine(Archive.FileStorage, CStr(cliente), "2", CStr(uno))))
         Assert.IsFalse(File.Exists(Path.Combine(Archive.FileStorage, CStr(cliente), "2", CStr(due))))
     End Sub
+
+    ''' <summary>
+    ''' A document retrieved into a folder that is not there: the error is shown, and the delete
+    ''' still runs.
+    ''' </summary>
+    <Test>
+    Public Sub RetrieveIntoAMissingFolderShowsTheError()
+        Archive.User()
+        Dim cliente As Integer = Archive.Customer("Cartella mancante srl")
+        Archive.Document(cliente, 3, "tre.txt", "tre")
+        Using New ServerProcess()
+            Assert.AreEqual(1, TestDb.InFreshRuntime(Of DocumentalJob)("DB").RetrieveAndDeleteMany(cliente, Path.Combine(Path.GetTempPath(), "manca_" & Guid.NewGuid.ToString("N"))))
+            Assert.IsTrue(Archive.WaitFor(Function() CInt(Archive.Sql("select count( *) from TabDocumenti where IDAnagrafico= @Par1 ", cliente)) = 0))
+        End Using
+    End Sub
 End Class
 
 ''' <summary>
@@ -273,6 +298,27 @@ Public Class DocumentalJob
                 m.Close()
                 esito = {CStr(m.Visible), CStr(Not filo.Join(1000))}
                 Quit()
+            End Sub)
+        Return esito
+    End Function
+
+    ''' <summary>
+    ''' The boxes shown, whether fTabAnagrafica still shows and its name, after a refused save.
+    ''' </summary>
+    Public Function RefusedInsert(ByVal nome As String) As String()
+        Dim esito As String() = Nothing
+        Run(Sub(m)
+                OnForm("fGesDocum", Sub(g)
+                                        OnForm("fTabAnagrafica", Sub(a)
+                                                                     Fill(a, "RAGIONESOCIALE", nome)
+                                                                     Answer(DialogResult.OK)
+                                                                     Click(a, "BSALVA")
+                                                                     esito = {CStr(mostrati), CStr(a.Visible), Inner(Of TextBox)(a, "RAGIONESOCIALE").Text}
+                                                                     Quit()
+                                                                 End Sub)
+                                        Click(g, "BNUOVO")
+                                    End Sub)
+                Anagrafico(m)
             End Sub)
         Return esito
     End Function
@@ -406,6 +452,7 @@ Public Class DocumentalJob
                                                Next
                                            Next
                                            Grid(f, "GRIGLIA").Set_Selected_Index("TO", New Object() {0})
+                                           If Not Directory.Exists(cartella) Then Answer(DialogResult.OK)
                                            Click(f, "BRICHIAMA")
                                            Answer(DialogResult.Yes)
                                            Click(f, "BELIMINA")
