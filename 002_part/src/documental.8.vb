@@ -119,14 +119,17 @@ Partial Public Class documental
                     Catch ex As Exception
                         ' The error is shown to the user. Execution continues to reset the SQL
                         ' state and release tickets 2 and 1; the form stays open with its input.
+                        ' -2 marks the failure: ExecuteNonQuery itself gives -1 when no rows are
+                        ' counted.
                         MsgBox(ex.Message.ToString)
-                        UsaTrans = -1
+                        UsaTrans = -2
                     End Try
                     InternalReflection.SetSQLState(False)
                     InternalReflection.RT_TurnTicketStackerCompleted(2)
-                    If UsaTrans = -1 Then InternalReflection.RT_TurnTicketStackerCompleted(1) : Exit Property
-                    ' This runs after ticket 2 is released, once the insert succeeded. It takes the highest ID as the new record's number. For example,
-                    ' with rows 1 to 41 present, a successful insert of 42 returns 42.
+                    If UsaTrans = -2 Then InternalReflection.RT_TurnTicketStackerCompleted(1) : Exit Property
+                    ' This runs after ticket 2 is released, once the insert succeeded. It takes
+                    ' the highest ID as the new record's number. For example, with rows 1 to 41
+                    ' present, a successful insert of 42 returns 42.
                     CallAnagrafica = __ISqlOperator2("", "select max( ID) from TabAnagrafica", New Object() {})
                 Else
                     InternalReflection.RT_WaitForMyTurnTicketStacker(2)
@@ -200,11 +203,11 @@ Partial Public Class documental
                     Catch ex As Exception
                         ' As in the insert branch, the error is shown and the form stays open.
                         MsgBox(ex.Message.ToString)
-                        UsaTrans = -1
+                        UsaTrans = -2
                     End Try
                     InternalReflection.SetSQLState(False)
                     InternalReflection.RT_TurnTicketStackerCompleted(2)
-                    If UsaTrans = -1 Then InternalReflection.RT_TurnTicketStackerCompleted(1) : Exit Property
+                    If UsaTrans = -2 Then InternalReflection.RT_TurnTicketStackerCompleted(1) : Exit Property
                 End If
                 ' The form is closed in both branches once the command succeeded; after a failed
                 ' command the setter has already left, keeping the input for a retry.
