@@ -95,8 +95,8 @@ Partial Public Class documental
 		' throws.
 		InternalReflection.SetSQLState(True)
 
-		' Exceptions are swallowed, so _Return keeps whatever it held, usually Nothing, and gets
-		' the default below.
+		' Exceptions are shown and not rethrown, so _Return keeps whatever it held, usually Nothing,
+		' and gets the default below.
 		Try
 
 			Dim ConnectionIsOpen As Boolean = True
@@ -137,9 +137,13 @@ Partial Public Class documental
 
 		Catch ex As Exception
 
+			MsgBox(ex.Message.ToString)
+
 		End Try
 
 		InternalReflection.SetSQLState(False)
+
+		InternalReflection.RT_TurnTicketStackerCompleted(2)
 
 		' An empty result, a DBNull, or a command that threw all end up here, and become a typed
 		' default instead, so numeric, date and string callers never get Nothing.
@@ -174,12 +178,6 @@ Partial Public Class documental
 					_Return = Nothing
 
 			End Select
-
-		Else
-
-
-			InternalReflection.RT_TurnTicketStackerCompleted(2)
-
 		End If
 
 		Return _Return
@@ -233,7 +231,11 @@ Partial Public Class documental
 
 			InternalReflection.SetInAddparameter(False)
 
-			_Return = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DB", CommandSql, iError))
+			_Return = InternalReflection.ExecuteScalar("DB", CommandSql, iError)
+
+			' No row gives Nothing, which Get_Value cannot read: it takes the default below.
+
+			If Not IsNothing(_Return) Then _Return = InternalReflection.Get_Value(_Return)
 
 			If Not ConnectionIsOpen Then
 
@@ -244,9 +246,13 @@ Partial Public Class documental
 
 		Catch ex As Exception
 
+			MsgBox(ex.Message.ToString)
+
 		End Try
 
 		InternalReflection.SetSQLState(False)
+
+		InternalReflection.RT_TurnTicketStackerCompleted(2)
 
 		If VarType(_Return) = VariantType.Null OrElse IsNothing(_Return) Then
 
@@ -275,12 +281,6 @@ Partial Public Class documental
 					_Return = Nothing
 
 			End Select
-
-		Else
-
-
-			InternalReflection.RT_TurnTicketStackerCompleted(2)
-
 		End If
 
 		Return _Return
@@ -348,9 +348,13 @@ Partial Public Class documental
 
 		Catch ex As Exception
 
+			MsgBox(ex.Message.ToString)
+
 		End Try
 
 		InternalReflection.SetSQLState(False)
+
+		InternalReflection.RT_TurnTicketStackerCompleted(2)
 
 		If VarType(_Return) = VariantType.Null OrElse IsNothing(_Return) Then
 
@@ -379,12 +383,6 @@ Partial Public Class documental
 					_Return = Nothing
 
 			End Select
-
-		Else
-
-
-			InternalReflection.RT_TurnTicketStackerCompleted(2)
-
 		End If
 
 		Return _Return

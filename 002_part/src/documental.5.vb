@@ -34,9 +34,11 @@ Partial Public Class documental
                 DB.Close()
             End If
         Catch exc As Exception
+            MsgBox(exc.Message.ToString)
         End Try
         ' This sits after the Try block, so the SQL state is cleared even when the query throws.
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         ' VarType reports DBNull as Null, so both a database NULL and Nothing take the default
         ' path.
         If VarType(r_Result) = VariantType.Null Or IsNothing(r_Result) Then
@@ -58,8 +60,6 @@ Partial Public Class documental
                 Case Else
                     r_Result = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return r_Result
     End Function
@@ -86,13 +86,17 @@ Partial Public Class documental
             InternalReflection.Setinaddparameter(True)
             InternalReflection.AddParameter(cmd_sql, "@Par1", ParamsValues(0), "Microsoft")
             InternalReflection.Setinaddparameter(False)
-            r_Result = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DB", cmd_sql, sql_result))
+            r_Result = InternalReflection.ExecuteScalar("DB", cmd_sql, sql_result)
+            ' No row gives Nothing, which Get_Value cannot read: it takes the default below.
+            If Not IsNothing(r_Result) Then r_Result = InternalReflection.Get_Value(r_Result)
             If Not b_open Then
                 DB.Close()
             End If
         Catch exc As Exception
+            MsgBox(exc.Message.ToString)
         End Try
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         If VarType(r_Result) = VariantType.Null Or IsNothing(r_Result) Then
             Select Case UCase(__SqlType)
                 Case "INTEGER", "DECIMAL"
@@ -107,8 +111,6 @@ Partial Public Class documental
                 Case Else
                     r_Result = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return r_Result
     End Function
@@ -134,13 +136,17 @@ Partial Public Class documental
             InternalReflection.Setinaddparameter(True)
             InternalReflection.AddParameter(cmd_sql, "@Par1", ParamsValues(0), "Microsoft")
             InternalReflection.Setinaddparameter(False)
-            r_Result = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DB", cmd_sql, sql_result))
+            r_Result = InternalReflection.ExecuteScalar("DB", cmd_sql, sql_result)
+            ' No row gives Nothing, which Get_Value cannot read: it takes the default below.
+            If Not IsNothing(r_Result) Then r_Result = InternalReflection.Get_Value(r_Result)
             If Not b_open Then
                 DB.Close()
             End If
         Catch exc As Exception
+            MsgBox(exc.Message.ToString)
         End Try
         InternalReflection.SetSQLState(False)
+        InternalReflection.RT_TurnTicketStackerCompleted(2)
         If VarType(r_Result) = VariantType.Null Or IsNothing(r_Result) Then
             Select Case UCase(__SqlType)
                 Case "INTEGER", "DECIMAL"
@@ -155,8 +161,6 @@ Partial Public Class documental
                 Case Else
                     r_Result = Nothing
             End Select
-        Else
-            InternalReflection.RT_TurnTicketStackerCompleted(2)
         End If
         Return r_Result
     End Function
