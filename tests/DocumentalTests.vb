@@ -93,7 +93,7 @@ Public Class DocumentalTests
     <Test>
     Public Sub RefusedInsertKeepsTheRegisterFormOpen()
         Archive.User()
-        Archive.Sql("create trigger if not exists rifiuta before insert on TabAnagrafica when new.RagioneSociale = 'Rifiutata srl' begin select raise(abort, 'rifiutata'); end")
+        Archive.Sql("create trigger if not exists RifiutaCliente before insert on TabAnagrafica when new.RagioneSociale = 'Rifiutata srl' begin select raise(abort, 'rifiutata'); end")
         Assert.AreEqual({"1", "True", "Rifiutata srl"}, TestDb.InFreshRuntime(Of DocumentalJob)("DB").RefusedInsert("Rifiutata srl"))
     End Sub
 
