@@ -231,11 +231,7 @@ Partial Public Class documental
 
 			InternalReflection.SetInAddparameter(False)
 
-			_Return = InternalReflection.ExecuteScalar("DB", CommandSql, iError)
-
-			' No row gives Nothing, which Get_Value cannot read: it takes the default below.
-
-			If Not IsNothing(_Return) Then _Return = InternalReflection.Get_Value(_Return)
+			_Return = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DB", CommandSql, iError))
 
 			If Not ConnectionIsOpen Then
 

@@ -29,9 +29,7 @@ Partial Public Class documental
             ' below shows it and turns that into the default result.
             InternalReflection.AddParameter(SqlComm, "@Par1", ParamsValues(0), "Microsoft")
             InternalReflection.Setinaddparameter(False)
-            SqlExecResult = InternalReflection.ExecuteScalar("DB", SqlComm, FuncRetValue)
-            ' No row gives Nothing, which Get_Value cannot read: it takes the default below.
-            If Not IsNothing(SqlExecResult) Then SqlExecResult = InternalReflection.Get_Value(SqlExecResult)
+            SqlExecResult = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DB", SqlComm, FuncRetValue))
             If (wasOpened = False) Then DB.Close()
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
@@ -84,9 +82,7 @@ Partial Public Class documental
             InternalReflection.Setinaddparameter(True)
             InternalReflection.AddParameter(SqlComm, "@Par1", ParamsValues(0), "Microsoft")
             InternalReflection.Setinaddparameter(False)
-            SqlExecResult = InternalReflection.ExecuteScalar("DB", SqlComm, FuncRetValue)
-            ' No row gives Nothing, which Get_Value cannot read: it takes the default below.
-            If Not IsNothing(SqlExecResult) Then SqlExecResult = InternalReflection.Get_Value(SqlExecResult)
+            SqlExecResult = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DB", SqlComm, FuncRetValue))
             If (wasOpened = False) Then DB.Close()
         Catch ex As Exception
             MsgBox(ex.Message.ToString)

@@ -86,9 +86,7 @@ Partial Public Class documental
             InternalReflection.Setinaddparameter(True)
             InternalReflection.AddParameter(cmd_sql, "@Par1", ParamsValues(0), "Microsoft")
             InternalReflection.Setinaddparameter(False)
-            r_Result = InternalReflection.ExecuteScalar("DB", cmd_sql, sql_result)
-            ' No row gives Nothing, which Get_Value cannot read: it takes the default below.
-            If Not IsNothing(r_Result) Then r_Result = InternalReflection.Get_Value(r_Result)
+            r_Result = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DB", cmd_sql, sql_result))
             If Not b_open Then
                 DB.Close()
             End If
@@ -136,9 +134,7 @@ Partial Public Class documental
             InternalReflection.Setinaddparameter(True)
             InternalReflection.AddParameter(cmd_sql, "@Par1", ParamsValues(0), "Microsoft")
             InternalReflection.Setinaddparameter(False)
-            r_Result = InternalReflection.ExecuteScalar("DB", cmd_sql, sql_result)
-            ' No row gives Nothing, which Get_Value cannot read: it takes the default below.
-            If Not IsNothing(r_Result) Then r_Result = InternalReflection.Get_Value(r_Result)
+            r_Result = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DB", cmd_sql, sql_result))
             If Not b_open Then
                 DB.Close()
             End If

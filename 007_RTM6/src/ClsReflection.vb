@@ -50,6 +50,8 @@ Partial Public Class ClsReflection
 
     Public Function Get_Value(valore) As Object
         'controlli particolari sul valore
+        ' A scalar query with no row gives Nothing, which stays Nothing.
+        If IsNothing(valore) Then Return Nothing
         If valore.ToString.StartsWith("?<?xml version=""1.0"" encoding=""utf-8""?><clsDocuments xmlns:xsi=") Or valore.ToString.StartsWith("<?xml version=""1.0"" encoding=""utf-8""?><clsDocuments xmlns:xsi=") Then
             If Mid(valore, 1, 1) = "?" Then
                 valore = Mid(valore, 2)

@@ -469,9 +469,9 @@ Public Class serverside
     End Property
 
     ''' <summary>
-    ''' This runs a scalar query. ParamsValues is not bound to the command. A null result becomes a
-    ''' default chosen by __SqlType, and "" falls to Case Else, which gives Nothing. An error, also
-    ''' a query that gives no row, reaches the caller, with the turn completed.
+    ''' This runs a scalar query. ParamsValues is not bound to the command. A null or Nothing result
+    ''' becomes a default chosen by __SqlType, and "" falls to Case Else, which gives Nothing. An
+    ''' error reaches the caller, with the turn completed.
     ''' </summary>
     Public Shared Function __ISqlOperator1(ByVal __SqlType As String, ByVal __SqlInstr As String, ByVal ParamsValues() As Object) As Object
 
