@@ -71,7 +71,6 @@ Partial Public Class RTMDatagrid
         Next
     End Sub
     Public Sub ReplaceDataGrid(ByVal quale As DataGridView)
-        If mtr.IsAlive Then mtr.Abort()
         ' The pass runs only when the grid has no data source, on the calling (UI) thread, so
         ' it can run again on every refresh.
         If IsNothing(DataGridView1.DataSource) Then drgrid(quale)

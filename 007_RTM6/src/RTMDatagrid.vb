@@ -11,8 +11,6 @@ Partial Public Class RTMDatagrid
     Friend WithEvents DataGridView1 As System.Windows.Forms.DataGridView
     Friend WithEvents Timer1 As System.Windows.Forms.Timer
     Private WithEvents TextGridEditController As New DataGridViewTextBoxEditingControl
-    Private pt As New ParameterizedThreadStart(AddressOf drgrid)
-    Private mtr As New Thread(pt)
     Public IdObject As Integer = 0
     Public MyParent As Object
     Public Comment As String = ""
