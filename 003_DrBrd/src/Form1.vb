@@ -27,15 +27,15 @@ Public Class Form1
             Panel1.Controls.Add(Main_Board)
             ' This entry, marked by ObjectID -1, stands for the board window itself; the window
             ' handlers find it by BoardID.
-            Dim sLog As RifObject = New RifObject
-            sLog.BoardID = MainBoardCounter
+            Dim boardEntry As RifObject = New RifObject
+            boardEntry.BoardID = MainBoardCounter
             Dim temp() As String
             ' The name is the last backslash-separated segment, e.g. "C:\a\b.prj" gives "b.prj".
             temp = Split(ProjectRif, "\")
-            sLog.ObjectName = temp(UBound(temp))
-            sLog.ProjectName = ProjectRif
-            sLog.ObjectID = -1
-            Objects.Add(sLog)
+            boardEntry.ObjectName = temp(UBound(temp))
+            boardEntry.ProjectName = ProjectRif
+            boardEntry.ObjectID = -1
+            Objects.Add(boardEntry)
             AggiornaIcone(MainBoardCounter)
         End If
     End Sub

@@ -19,16 +19,16 @@ Public Class FormMDI
             Try
                 Dim clRef As Object = DLLReferences("O" & rOb.ObjectID)
                 If clRef.RequestToHost = "" Then Continue For
-                Dim myarr() As String
-                myarr = Split(clRef.RequestToHost, "|")
-                Select Case UCase(myarr(0))
+                Dim request() As String
+                request = Split(clRef.RequestToHost, "|")
+                Select Case UCase(request(0))
                     Case "CHANGESTATUSREFRESH"
-                        If Val(myarr(1)) > 500 And Val(myarr(1)) < 1500 Then
+                        If Val(request(1)) > 500 And Val(request(1)) < 1500 Then
                             clRef.RequestToHost = ""
-                            clRef.ResponseFromHost = "OK|" & myarr(1)
+                            clRef.ResponseFromHost = "OK|" & request(1)
                         End If
                     Case "MESSAGE"
-                        MsgBox(myarr(1))
+                        MsgBox(request(1))
                         clRef.RequestToHost = ""
                         clRef.ResponseFromHost = ""
                 End Select
@@ -50,8 +50,8 @@ Public Class FormMDI
             Me.Icon = New Icon("imgs\minotaur.ico")
         Catch
         End Try
-        Dim qsp As FormInI = New FormInI()
-        qsp.Show()
+        Dim splash As FormInI = New FormInI()
+        splash.Show()
         Application.DoEvents()
         RTM6.ModGlobals.GLOBAL_PATH = System.IO.Directory.GetCurrentDirectory
         MDI_MAIN = Me
@@ -67,7 +67,7 @@ Public Class FormMDI
             Me.ContextMenuStrip = Me.ContextMenuStrip1
             open_project(Microsoft.VisualBasic.Command())
         End If
-        qsp.okclose = True
+        splash.okclose = True
     End Sub
 
     Private Sub NewToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles NewToolStripMenuItem.Click
@@ -108,7 +108,7 @@ Public Class FormMDI
                         Dim clRef As Object = ModGlobals.BrdInternalReflection.LoadAssemblyRTM(rOb.DLLReference, rOb.DLLClass)
                         ModGlobals.DLLReferences.Add(clRef, "O" & rOb.ObjectID)
                     Catch ex As Exception
-                        MsgBox(ex.Message.ToString)
+                        MsgBox(ex.Message)
                     End Try
                     Try
                         DLLReferences("O" & rOb.ObjectID).MDIMAIN = MDI_MAIN
@@ -166,12 +166,12 @@ Public Class FormMDI
     End Sub
 
     Sub BoardTerminate()
-        Dim mfrm As New FormTrasp
-        mfrm.TopMost = True
-        mfrm.Show()
-        Dim mfrm2 As New FormSave
-        mfrm2.TopMost = True
-        mfrm2.Show()
+        Dim overlay As New FormTrasp
+        overlay.TopMost = True
+        overlay.Show()
+        Dim waitScreen As New FormSave
+        waitScreen.TopMost = True
+        waitScreen.Show()
         Application.DoEvents()
 
         For Each rOb As RifObject In Objects
@@ -183,8 +183,8 @@ Public Class FormMDI
             End If
         Next
         Threading.Thread.Sleep(2000)
-        mfrm2.Close()
-        mfrm.Close()
+        waitScreen.Close()
+        overlay.Close()
 
     End Sub
 
