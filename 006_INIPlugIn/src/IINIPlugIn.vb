@@ -15,7 +15,7 @@ Public Class IINIPlugIn
         Dim load As Boolean = False
         ' Any non-empty text here tells getINI that ReadINI has run. Entries start at row 1.
         array_INI(0, 0) = "!"
-        Dim strLine, s1 As String
+        Dim strLine, section As String
         Dim cont, i As Integer
         Dim str() As String
         For cont = 1 To LEN_INI
@@ -30,7 +30,7 @@ Public Class IINIPlugIn
             Exit Function
         End Try
         strLine = ""
-        s1 = ""
+        section = ""
         cont = 0
         Do Until EOF(1) = True
             Try
@@ -41,7 +41,7 @@ Public Class IINIPlugIn
             If strLine.Trim = "" Then
             ElseIf Mid(strLine.Trim, 1, 1) = ";" Then
             ElseIf Mid(strLine.Trim, 1, 1) = "[" Then
-                s1 = Mid(strLine.Trim, 2, Len(strLine.Trim) - 2)
+                section = Mid(strLine.Trim, 2, Len(strLine.Trim) - 2)
             Else
                 ' Text after the first "=" is rejoined, so "a = b = c" stores name "a" and value
                 ' "b=c".
@@ -52,8 +52,8 @@ Public Class IINIPlugIn
                     MsgBox("ATTENZIONE: SUPERATA CAPACITA' .ini")
                     Exit Do
                 End If
-                array_INI(cont, 0) = Trim(s1)
-                array_INI(cont, 1) = Trim(Trim(str(0)))
+                array_INI(cont, 0) = Trim(section)
+                array_INI(cont, 1) = Trim(str(0))
                 For i = 1 To str.Length - 1
                     If array_INI(cont, 2) = "" Then
                         array_INI(cont, 2) = Trim(str(i))
