@@ -13,7 +13,7 @@ Partial Public Class RTMDatagrid
     ''' matching columns. Returns the row or item count, or 0 when it cannot be read.
     ''' </summary>
     Public Function ReColumns(ByVal ds As Object) As Integer
-        Dim kx = 0
+        Dim itemCount = 0
         If IsNothing(ds) Then ds = DataGridView1.DataSource
         ' Both sides of And are evaluated, so MyParent.MyParent must be set even when ds is passed
         ' in. This returns -1 when there is nothing bound and no fill entry is registered under
@@ -27,29 +27,29 @@ Partial Public Class RTMDatagrid
             ' other type leaves ds Nothing.
             If TypeOf (MyParent.MyParent.myFillCollection(UCase(DataGridView1.Name))) Is DataSet Then
                 ds = MyParent.MyParent.myFillCollection(UCase(DataGridView1.Name)).tables(0)
-                kx = ds.rows.count
+                itemCount = ds.rows.count
             End If
             If TypeOf (MyParent.MyParent.myFillCollection(UCase(DataGridView1.Name))) Is Array Then
                 ds = MyParent.MyParent.myFillCollection(UCase(DataGridView1.Name))
-                kx = ds.length
+                itemCount = ds.length
             End If
         End If
 
         ' A DataSet passed in directly is also bound through its first table only.
         If TypeOf (ds) Is DataSet Then
             DataGridView1.DataSource = ds.tables(0)
-            kx = ds.tables(0).rows.count
+            itemCount = ds.tables(0).rows.count
         Else
             DataGridView1.DataSource = ds
             Try
                 ' This needs Length for arrays or Count for lists. A DataTable has neither, so its
                 ' row count is read instead.
-                kx = ds.length
+                itemCount = ds.length
             Catch ex As Exception
                 Try
-                    kx = ds.count
+                    itemCount = ds.count
                 Catch exx As Exception
-                    If TypeOf (ds) Is DataTable Then kx = ds.rows.count
+                    If TypeOf (ds) Is DataTable Then itemCount = ds.rows.count
                 End Try
             End Try
         End If
@@ -63,30 +63,30 @@ Partial Public Class RTMDatagrid
                     ' compared case-insensitively. For example, grid dgOrders with column Qty
                     ' matches field DGORDERS§QTY.
                     If UCase(DataGridView1.Name & "§" & DataGridView1.Columns(nn).Name) = UCase(fld.Name) Then
-                        Dim jx As Object = DataGridView1.Columns(nn)
+                        Dim column As Object = DataGridView1.Columns(nn)
                         DataGridView1.Columns(nn).HeaderText = fld.Text
                         ' Read-only, hidden and width are only ever applied, never undone. A
                         ' column changed by an earlier call keeps that state.
                         If fld.IsReadOnly Or fld.IsDisabled Then
                             DataGridView1.Columns(nn).ReadOnly = True
                         End If
-                        ' jx is late-bound, so MaxInputLength is set only where the column type
+                        ' column is late-bound, so MaxInputLength is set only where the column type
                         ' has it.
-                        If TypeOf (jx) Is DataGridViewTextBoxColumn Then jx.MaxInputLength = fld.MaxLength
+                        If TypeOf (column) Is DataGridViewTextBoxColumn Then column.MaxInputLength = fld.MaxLength
                         ' A width of 0 or less keeps the current width.
-                        If fld.Width > 0 Then jx.Width = fld.Width
-                        If fld.IsVisible = False Then jx.Visible = False
+                        If fld.Width > 0 Then column.Width = fld.Width
+                        If fld.IsVisible = False Then column.Visible = False
                         If (fld.For_mat <> "") Then SetColumnFormat(nn, fld.For_mat)
-                        If TypeOf (jx) Is DataGridViewTextBoxColumn Then
+                        If TypeOf (column) Is DataGridViewTextBoxColumn Then
                             ' Codes 1 and 3 align right. Every other code aligns left.
                             If fld.Contains = 1 Or fld.Contains = 3 Then
-                                jx.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+                                column.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
                             Else
-                                jx.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
+                                column.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
                             End If
                             ' Code 2 makes a cleared cell write the date 1800-01-01 back to the
                             ' data source instead of DBNull.
-                            If fld.Contains = 2 Then CType(jx, DataGridViewTextBoxColumn).DefaultCellStyle.DataSourceNullValue = New Date(1800, 1, 1)
+                            If fld.Contains = 2 Then CType(column, DataGridViewTextBoxColumn).DefaultCellStyle.DataSourceNullValue = New Date(1800, 1, 1)
                         End If
                         ' Only the first matching column takes a field's settings.
                         Exit For
@@ -95,7 +95,7 @@ Partial Public Class RTMDatagrid
             Next
         End If
         DataGridView1.Visible = True
-        Return kx
+        Return itemCount
     End Function
 
     ''' <summary>
