@@ -53,7 +53,6 @@ Partial Public Class RTMDatagrid
                 End Try
             End Try
         End If
-        Dim ms As New DataSet
         ' collCells must not be Nothing, because Count is read before the loop.
         If collCells.Count > 0 Then
             For Each fld As FieldAttributes In collCells

@@ -247,7 +247,6 @@ Partial Public Class RTMDatagrid
         Next
         If Not IsNothing(Me.DataGridView1.CurrentRow) Then Me.DataGridView1.InvalidateRow(Me.DataGridView1.CurrentRow.Index)
         Me.DataGridView1.Update()
-        Dim cur As Boolean = Me.DataGridView1.ReadOnly
         Me.in_refresh = False
     End Sub
 
