@@ -104,17 +104,16 @@ Partial Public Class RTMDatagrid
     End Sub
 
     Public Function Get_SelectedIndex() As Integer
-        ' This local hides the public lastrow field, which stays unchanged. The result is -1 when
-        ' there is neither a selected row nor a current cell.
-        Dim lastrow As Integer = -1
+        ' The result is -1 when there is neither a selected row nor a current cell.
+        Dim selectedRow As Integer = -1
         If Me.DataGridView1.SelectedRows.Count > 0 Then
-            lastrow = Me.DataGridView1.SelectedRows(0).Index
+            selectedRow = Me.DataGridView1.SelectedRows(0).Index
         Else
-            If lastrow = -1 And Not IsNothing(Me.DataGridView1.CurrentCell) Then
-                lastrow = Me.DataGridView1.CurrentCell.RowIndex
+            If selectedRow = -1 And Not IsNothing(Me.DataGridView1.CurrentCell) Then
+                selectedRow = Me.DataGridView1.CurrentCell.RowIndex
             End If
         End If
-        Return lastrow
+        Return selectedRow
     End Function
     Public Function Get_Item(ByVal qualeidx As Integer, ByVal nomecolonna As String) As Object
         Return Me.DataGridView1.Rows(qualeidx).Cells(nomecolonna).Value
@@ -132,10 +131,10 @@ Partial Public Class RTMDatagrid
     ''' Returns -1 on an empty grid or an unknown option, with no change made.
     ''' </summary>
     Public Function Set_Selected_Index(ByVal opzione As String, args As Object) As Integer
-        Dim lastrow As Integer = -1
+        Dim selectedRow As Integer = -1
         If Me.DataGridView1.Rows.Count = 0 Then
-            lastrow = -1
-            Return lastrow
+            selectedRow = -1
+            Return selectedRow
         End If
 
         Select Case UCase(opzione)
@@ -157,7 +156,7 @@ Partial Public Class RTMDatagrid
                     Next
 
                 End If
-                lastrow = Get_SelectedIndex()
+                selectedRow = Get_SelectedIndex()
                 Exit Select
 
             Case "WHERE"
@@ -182,10 +181,10 @@ Partial Public Class RTMDatagrid
                     End If
 
                 Next
-                lastrow = Get_SelectedIndex()
+                selectedRow = Get_SelectedIndex()
         End Select
 
-        Return lastrow
+        Return selectedRow
 
     End Function
 
