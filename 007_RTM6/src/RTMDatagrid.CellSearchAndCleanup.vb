@@ -88,7 +88,7 @@ Partial Public Class RTMDatagrid
                                 If (InStr(UCase(griglia.Rows(i).Cells(iic).ValueType.ToString), "DATE") > 0) Then
                                     ' A date of 1 January 1800 counts as a placeholder and is
                                     ' shown blank.
-                                    If (griglia.Rows(i).Cells(iic).Value = New DateTime(1800, 1, 1)) Then griglia.Rows(i).Cells(iic).Value = ""
+                                    If (griglia.Rows(i).Cells(iic).Value = DEFAULT_DATE) Then griglia.Rows(i).Cells(iic).Value = ""
                                 End If
                             End If
                             If Not IsNothing(griglia.Rows(i).Cells(iic).Value) Then

@@ -85,7 +85,7 @@ Partial Public Class RTMDatagrid
                             End If
                             ' Code 2 makes a cleared cell write the date 1800-01-01 back to the
                             ' data source instead of DBNull.
-                            If fld.Contains = 2 Then CType(column, DataGridViewTextBoxColumn).DefaultCellStyle.DataSourceNullValue = New Date(1800, 1, 1)
+                            If fld.Contains = 2 Then CType(column, DataGridViewTextBoxColumn).DefaultCellStyle.DataSourceNullValue = DEFAULT_DATE
                         End If
                         ' Only the first matching column takes a field's settings.
                         Exit For
