@@ -14,16 +14,14 @@ Partial Public Class RTMDatagrid
 
         ' The whole-grid handler runs first, then the per-column one; both receive {sender, e}.
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLENDEDIT") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLENDEDIT", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLENDEDIT", {sender, e})
         End If
         ' The per-column key takes its column from lastcol, the column last left in CellLeave, not
         ' from e.ColumnIndex. For example, grid "DataGridView1" with last-left column "Qty" gives
         ' "DataGridView1_QTY_CELLENDEDIT". The grid name keeps its case and the column name is
         ' upper-cased. Every handler below builds its per-column key the same way.
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLENDEDIT") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLENDEDIT", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLENDEDIT", {sender, e})
         End If
     End Sub
 
@@ -34,13 +32,11 @@ Partial Public Class RTMDatagrid
     Private Sub DataGridView1_CellEnter(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView1.CellEnter
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLENTER") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLENTER", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLENTER", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLENTER") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLENTER", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLENTER", {sender, e})
         End If
         ''Hook for stopping pagedown key into readonly cell
         If Not Me.DataGridView1.ReadOnly And Me.DataGridView1.Rows(e.RowIndex).Cells(e.ColumnIndex).ReadOnly And e.ColumnIndex <> 0 Then
@@ -55,13 +51,11 @@ Partial Public Class RTMDatagrid
 
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLERRORTEXTCHANGED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLERRORTEXTCHANGED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLERRORTEXTCHANGED", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLERRORTEXTCHANGED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLERRORTEXTCHANGED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLERRORTEXTCHANGED", {sender, e})
         End If
 
 
@@ -72,13 +66,11 @@ Partial Public Class RTMDatagrid
 
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLERRORTEXTNEEDED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLERRORTEXTNEEDED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLERRORTEXTNEEDED", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLERRORTEXTNEEDED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLERRORTEXTNEEDED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLERRORTEXTNEEDED", {sender, e})
         End If
 
 
@@ -93,13 +85,11 @@ Partial Public Class RTMDatagrid
 
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLFORMATTING") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLFORMATTING", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLFORMATTING", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLFORMATTING") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLFORMATTING", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLFORMATTING", {sender, e})
         End If
 
 
@@ -144,13 +134,11 @@ Partial Public Class RTMDatagrid
             ' handlers receive three items while all others receive two.
             If Me.DataGridView1.Visible Then
                 If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLLEAVE") Then
-                    Dim EventArg() As Object = {sender, e, lastcell}
-                    SetProperty(MyParent, Me.DataGridView1.Name & "_CELLLEAVE", EventArg)
+                    SetProperty(MyParent, Me.DataGridView1.Name & "_CELLLEAVE", {sender, e, lastcell})
                 End If
 
                 If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLLEAVE") Then
-                    Dim EventArg() As Object = {sender, e, lastcell}
-                    SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLLEAVE", EventArg)
+                    SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLLEAVE", {sender, e, lastcell})
                 End If
             End If
             ' RefreshGrid runs whether or not the grid is visible.
@@ -161,13 +149,11 @@ Partial Public Class RTMDatagrid
     Private Sub DataGridView1_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridView1.CellMouseClick
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSECLICK") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSECLICK", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSECLICK", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSECLICK") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSECLICK", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSECLICK", {sender, e})
         End If
 
     End Sub
@@ -175,13 +161,11 @@ Partial Public Class RTMDatagrid
     Private Sub DataGridView1_CellMouseDoubleClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridView1.CellMouseDoubleClick
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEDOUBLECLICK") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEDOUBLECLICK", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEDOUBLECLICK", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEDOUBLECLICK") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEDOUBLECLICK", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEDOUBLECLICK", {sender, e})
         End If
 
     End Sub
@@ -189,13 +173,11 @@ Partial Public Class RTMDatagrid
     Private Sub DataGridView1_CellMouseDown(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridView1.CellMouseDown
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEDOWN") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEDOWN", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEDOWN", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEDOWN") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEDOWN", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEDOWN", {sender, e})
         End If
 
     End Sub
@@ -206,14 +188,12 @@ Partial Public Class RTMDatagrid
         ' CellMouseLeave and CellMouseMove. In the other handlers it reaches the grid.
         Try
             If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEENTER") Then
-                Dim EventArg() As Object = {sender, e}
-                SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEENTER", EventArg)
+                SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEENTER", {sender, e})
             End If
 
 
             If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEENTER") Then
-                Dim EventArg() As Object = {sender, e}
-                SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEENTER", EventArg)
+                SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEENTER", {sender, e})
             End If
 
         Catch
@@ -225,14 +205,12 @@ Partial Public Class RTMDatagrid
 
 
             If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSELEAVE") Then
-                Dim EventArg() As Object = {sender, e}
-                SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSELEAVE", EventArg)
+                SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSELEAVE", {sender, e})
             End If
 
 
             If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSELEAVE") Then
-                Dim EventArg() As Object = {sender, e}
-                SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSELEAVE", EventArg)
+                SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSELEAVE", {sender, e})
             End If
         Catch
         End Try
@@ -241,14 +219,12 @@ Partial Public Class RTMDatagrid
     Private Sub DataGridView1_CellMouseMove(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridView1.CellMouseMove
         Try
             If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEMOVE") Then
-                Dim EventArg() As Object = {sender, e}
-                SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEMOVE", EventArg)
+                SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEMOVE", {sender, e})
             End If
 
 
             If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEMOVE") Then
-                Dim EventArg() As Object = {sender, e}
-                SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEMOVE", EventArg)
+                SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEMOVE", {sender, e})
             End If
         Catch
         End Try
@@ -257,14 +233,12 @@ Partial Public Class RTMDatagrid
     Private Sub DataGridView1_CellMouseUp(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridView1.CellMouseUp
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEUP") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEUP", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLMOUSEUP", {sender, e})
         End If
 
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEUP") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEUP", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLMOUSEUP", {sender, e})
         End If
 
     End Sub
@@ -272,14 +246,12 @@ Partial Public Class RTMDatagrid
     Private Sub DataGridView1_CellPainting(sender As Object, e As DataGridViewCellPaintingEventArgs) Handles DataGridView1.CellPainting
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLPAINTING") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLPAINTING", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLPAINTING", {sender, e})
         End If
 
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLPAINTING") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLPAINTING", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLPAINTING", {sender, e})
         End If
 
     End Sub
@@ -288,13 +260,11 @@ Partial Public Class RTMDatagrid
 
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLPARSING") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLPARSING", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLPARSING", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLPARSING") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLPARSING", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLPARSING", {sender, e})
         End If
 
     End Sub
@@ -303,12 +273,10 @@ Partial Public Class RTMDatagrid
 
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLSTATECHANGED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLSTATECHANGED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLSTATECHANGED", {sender, e})
         End If
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLSTATECHANGED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLSTATECHANGED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLSTATECHANGED", {sender, e})
         End If
 
 
@@ -317,13 +285,11 @@ Partial Public Class RTMDatagrid
     Private Sub DataGridView1_CellStyleChanged(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView1.CellStyleChanged
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLSTYLECHANGED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLSTYLECHANGED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLSTYLECHANGED", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLSTYLECHANGED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLSTYLECHANGED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLSTYLECHANGED", {sender, e})
         End If
 
 
@@ -332,12 +298,10 @@ Partial Public Class RTMDatagrid
     Private Sub DataGridView1_CellStyleContentChanged(sender As Object, e As DataGridViewCellStyleContentChangedEventArgs) Handles DataGridView1.CellStyleContentChanged
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLSTYLECONTENTCHANGED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLSTYLECONTENTCHANGED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLSTYLECONTENTCHANGED", {sender, e})
         End If
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLSTYLECONTENTCHANGED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLSTYLECONTENTCHANGED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLSTYLECONTENTCHANGED", {sender, e})
         End If
 
 
@@ -346,13 +310,11 @@ Partial Public Class RTMDatagrid
     Private Sub DataGridView1_CellToolTipTextChanged(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView1.CellToolTipTextChanged
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLTOOLTIPTEXTCHANGED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLTOOLTIPTEXTCHANGED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLTOOLTIPTEXTCHANGED", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLTOOLTIPTEXTCHANGED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLTOOLTIPTEXTCHANGED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLTOOLTIPTEXTCHANGED", {sender, e})
         End If
 
 
@@ -360,13 +322,11 @@ Partial Public Class RTMDatagrid
 
     Private Sub DataGridView1_CellToolTipTextNeeded(sender As Object, e As DataGridViewCellToolTipTextNeededEventArgs) Handles DataGridView1.CellToolTipTextNeeded
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLTOOLTIPTEXTNEEDED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLTOOLTIPTEXTNEEDED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLTOOLTIPTEXTNEEDED", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLTOOLTIPTEXTNEEDED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLTOOLTIPTEXTNEEDED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLTOOLTIPTEXTNEEDED", {sender, e})
         End If
 
 
@@ -376,13 +336,11 @@ Partial Public Class RTMDatagrid
 
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_CELLVALIDATED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLVALIDATED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_CELLVALIDATED", {sender, e})
         End If
 
         If HasProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLVALIDATED") Then
-            Dim EventArg() As Object = {sender, e}
-            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLVALIDATED", EventArg)
+            SetProperty(MyParent, Me.DataGridView1.Name & "_" & UCase(Me.DataGridView1.Columns(lastcol).Name) & "_CELLVALIDATED", {sender, e})
         End If
 
 
