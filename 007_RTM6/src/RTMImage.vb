@@ -71,8 +71,7 @@ Public Class RTMImage
             If MyParent.MyParent.MyFillNameCollection.Contains(UCase(PictureBox1.Name)) Then
                 ' Reads the property named in MyFillNameCollection from the object held in
                 ' myFillCollection, both under the same key.
-                Dim image = DynaAccessUtils.GetProperty(MyParent.MyParent.myFillCollection(UCase(PictureBox1.Name)), MyParent.MyParent.MyFillNameCollection(UCase(PictureBox1.Name)))
-                PictureBox1.Image = image
+                PictureBox1.Image = DynaAccessUtils.GetProperty(MyParent.MyParent.myFillCollection(UCase(PictureBox1.Name)), MyParent.MyParent.MyFillNameCollection(UCase(PictureBox1.Name)))
             End If
 
         Catch ex As Exception
