@@ -38,8 +38,8 @@ Public Class RTMTreeView
         If HasProperty(MyParent, "Menu_" & UCase(MenuName)) Then SetProperty(MyParent, "Menu_" & UCase(MenuName), New Object() {sender, e})
     End Sub
 
-    Public Sub ImgList(ByVal imglist As System.Windows.Forms.ImageList)
-        Me.TreeView1.ImageList = imglist
+    Public Sub ImgList(ByVal images As System.Windows.Forms.ImageList)
+        Me.TreeView1.ImageList = images
     End Sub
     ''' <summary>
     ''' Passing Nothing starts from the root nodes. Returns True as soon as a node with an image
