@@ -151,7 +151,7 @@ Public Class RTMListView
 
     End Sub
 
-    Public Sub AddNew(MyCount As Integer, chiave As String, testo As String, imgpath As String)
+    Public Sub AddNew(itemNumber As Integer, chiave As String, testo As String, imgpath As String)
 
         ' Controlla il file immagine
         If imgpath = "" Then
@@ -177,7 +177,7 @@ Public Class RTMListView
         Dim itm As New ListViewItem
 
         ' Seleziona il primo elemento
-        If MyCount = 1 Then
+        If itemNumber = 1 Then
             itm.Selected = True
         End If
 
