@@ -259,7 +259,7 @@ Public Class RTMListView
 
         Dim selectedRows As ListViewItem() = DirectCast(e.Data.GetData("System.Windows.Forms.ListViewItem()"), ListViewItem())
 
-        Dim newrow As Integer = 0
+        Dim moved As Integer = 0
 
 
         ' controlla che con movimento di tutti selected items non si superi maxdropitems
@@ -308,12 +308,12 @@ Public Class RTMListView
 
             sel.ListView.Items.Remove(sel.ListView.SelectedItems(0))
 
-            newrow += 1
+            moved += 1
 
         Next
 
         ' Controlla se fare AUTOSORT
-        If AutoSort And newrow > 0 Then
+        If AutoSort And moved > 0 Then
             CType(sender, ListView).Sorting = Windows.Forms.SortOrder.Ascending
             sender.sort()
         End If
