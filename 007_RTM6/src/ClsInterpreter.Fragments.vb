@@ -3,16 +3,16 @@ Partial Public Class ClsInterpreter
     ''' Expands the fragment in a separate interpreter with comments always off. This instance's
     ''' StrCode and other fields are left untouched.
     ''' </summary>
-    Public Function ReAnalyze(cosa As String) As String
-        Dim tpars As New ClsParser
-        tpars.IIParse(cosa)
+    Public Function ReAnalyze(fragment As String) As String
+        Dim parser As New ClsParser
+        parser.IIParse(fragment)
 
-        Dim lninter As New ClsInterpreter
-        lninter.Parsed = tpars
-        lninter.GenerateComment = False
-        lninter.Analyze(0, False)
+        Dim interpreter As New ClsInterpreter
+        interpreter.Parsed = parser
+        interpreter.GenerateComment = False
+        interpreter.Analyze(0, False)
 
-        Return lninter.StrCode
+        Return interpreter.StrCode
 
     End Function
 
@@ -23,7 +23,7 @@ Partial Public Class ClsInterpreter
     ''' </summary>
     Public Function GetConstOrVariable(iparsed As ClsParser) As String
         Dim par As String
-        Dim schema As String = ""
+        Dim words As String = ""
         Dim parentpar As Integer = 0
 
         While Not iparsed.IsLastWord
@@ -42,11 +42,11 @@ Partial Public Class ClsInterpreter
                 End If
             End If
 
-            schema = schema + " " + par
+            words = words + " " + par
 
         End While
 
-        schema = Trim(ReAnalyze(schema))
-        Return schema
+        words = Trim(ReAnalyze(words))
+        Return words
     End Function
 End Class
