@@ -252,7 +252,7 @@ Public Class ClsFormProcessor
         ' no rounded border unless CurrentFormStyle is changed later.
         CurrentFormStyle = "NORNAL"
 
-        Dim HTCor As String = ""
+        Dim NameSuffix As String = ""
 
         StrLastError = ""
 
@@ -355,16 +355,16 @@ Public Class ClsFormProcessor
                     ' the first entry when the list is shorter. For example, {First, Second} with
                     ' CurrentTextPointer 2 yields Second.
                     If Ps.ViewNextWord = "{" Then
-                        Dim Asl As New Collection
+                        Dim Names As New Collection
                         Ps.GetNextWord()
                         While Ps.GetCurrentWord <> "}"
-                            Asl.Add(Ps.GetNextUntilWord(",|}", " "))
+                            Names.Add(Ps.GetNextUntilWord(",|}", " "))
                         End While
 
-                        If Asl.Count < CurrentTextPointer Then
-                            ScreenName_ = Asl(1)
+                        If Names.Count < CurrentTextPointer Then
+                            ScreenName_ = Names(1)
                         Else
-                            ScreenName_ = Asl(CurrentTextPointer)
+                            ScreenName_ = Names(CurrentTextPointer)
                         End If
 
                     Else
@@ -459,15 +459,15 @@ Public Class ClsFormProcessor
                             ' Attributes are separated by "&" and the field ends at ";"; most
                             ' values are read up to the next "&" or ";".
                             While Not Ps.IsLastWord
-                                Dim AkW As String = Ps.GetNextWord
-                                Select Case UCase(AkW)
+                                Dim Keyword As String = Ps.GetNextWord
+                                Select Case UCase(Keyword)
 
                                     Case "TYPE", "AS"
-                                        Dim Lktype As String = UCase(Ps.GetNextUntilWord(";|&", " "))
+                                        Dim TypeWord As String = UCase(Ps.GetNextUntilWord(";|&", " "))
 
-                                        If Verbose Then ConsWrite(Lktype, 0)
+                                        If Verbose Then ConsWrite(TypeWord, 0)
 
-                                        Select Case Lktype
+                                        Select Case TypeWord
                                             Case "OBJECT"
                                                 Fa.FieldType = ObjectType.IsAObject
                                             Case "LED"
@@ -516,7 +516,7 @@ Public Class ClsFormProcessor
                                             Case Else
                                                 ' An unknown type is reported and the field keeps
                                                 ' its default type, TextBox.
-                                                ConsWrite("Unkwnown type " & Lktype & ": TextBox selected.", 0)
+                                                ConsWrite("Unkwnown type " & TypeWord & ": TextBox selected.", 0)
 
                                         End Select
 
@@ -579,20 +579,20 @@ Public Class ClsFormProcessor
                                     ' evaluated and used as the character set itself.
                                     Case "ALLOWED"
 
-                                        Dim Lktype As String = Ps.GetNextWord
+                                        Dim Allowed As String = Ps.GetNextWord
 
-                                        Select Case UCase(Lktype)
+                                        Select Case UCase(Allowed)
 
                                             Case "LIMITS"
                                                 Fa.NumbLimits = InternalReflection.Eval(Ps.GetNextUntilWord(";|&", " "))
 
                                             Case "INTEGER"
-                                                Lktype = "-0123456789"
+                                                Allowed = "-0123456789"
                                                 Fa.Contains = 1
                                                 Ps.GetNextUntilWord(";|&", " ")
 
                                             Case "DECIMAL"
-                                                Lktype = "-0123456789.,"
+                                                Allowed = "-0123456789.,"
                                                 Fa.Contains = 3
 
                                                 Try
@@ -609,44 +609,44 @@ Public Class ClsFormProcessor
 
                                             Case "CHAR"
                                                 ' Letters are listed in upper case only.
-                                                Lktype = "ABCDEFGHIJKLMNOPQRSTUVWXYZ -_.,;:'!?()/=+*[{}*]^"
+                                                Allowed = "ABCDEFGHIJKLMNOPQRSTUVWXYZ -_.,;:'!?()/=+*[{}*]^"
                                                 Fa.Contains = 0
 
                                                 Ps.GetNextUntilWord(";|&", " ")
 
                                             Case "ALPHA"
-                                                Lktype = "ABCDEFGHIJKLMNOPQRSTUVWXYZ -_.,;:'!?()/=+*[{}*]^0123456789"
+                                                Allowed = "ABCDEFGHIJKLMNOPQRSTUVWXYZ -_.,;:'!?()/=+*[{}*]^0123456789"
                                                 Fa.Contains = 0
 
                                                 Ps.GetNextUntilWord(";|&", " ")
 
                                             Case "DATE"
-                                                Lktype = "0123456789 ./-"
+                                                Allowed = "0123456789 ./-"
                                                 Fa.Contains = 2
 
                                                 Ps.GetNextUntilWord(";|&", " ")
 
                                             Case "DIRECTORY"
-                                                Lktype = ""
+                                                Allowed = ""
                                                 Fa.Contains = 5
                                                 Ps.GetNextUntilWord(";|&", " ")
 
                                             Case "FILE"
-                                                Lktype = ""
+                                                Allowed = ""
                                                 Fa.Contains = 4
                                                 Fa.Filter = InternalReflection.Eval(Ps.GetNextUntilWord(";|&", " "))
 
                                             Case Else
-                                                Lktype = InternalReflection.Eval(Lktype)
+                                                Allowed = InternalReflection.Eval(Allowed)
                                                 Fa.Contains = 0
                                                 Ps.GetNextUntilWord(";|&", " ")
                                         End Select
 
-                                        If UCase(Lktype) = "LIMITS" Then
+                                        If UCase(Allowed) = "LIMITS" Then
                                             Exit Select
                                         End If
 
-                                        Fa.Allowed = Lktype
+                                        Fa.Allowed = Allowed
 
                                     Case "UPPER"
                                         Fa.Casing = 1
@@ -797,10 +797,10 @@ Public Class ClsFormProcessor
 
                                     Case "ALIGNMENT"
 
-                                        Dim Lktype As String = UCase(Ps.GetNextUntilWord("&|;", " "))
+                                        Dim AlignWord As String = UCase(Ps.GetNextUntilWord("&|;", " "))
 
                                         ' Any other word leaves the alignment at 0, left.
-                                        Select Case Lktype
+                                        Select Case AlignWord
 
                                             Case "CENTER"
                                                 Fa.Alignment = 1
@@ -888,9 +888,9 @@ Public Class ClsFormProcessor
                                         Dim FontName As String = InternalReflection.Eval(Ps.GetNextWord())
                                         Dim FontSize As Single = InternalReflection.Eval(Ps.GetNextWord())
 
-                                        Dim Lktype As String = UCase(Ps.GetNextUntilWord("&|;", " "))
+                                        Dim StyleWord As String = UCase(Ps.GetNextUntilWord("&|;", " "))
 
-                                        Select Case Lktype
+                                        Select Case StyleWord
 
                                             Case "REGULAR"
                                                 Fa.FontType = New Font(FontName, FontSize, FontStyle.Regular)
@@ -960,7 +960,7 @@ Public Class ClsFormProcessor
                                     Case "&"
 
                                     Case Else
-                                        ConsWrite("Unknown attribute: " & AkW, 0)
+                                        ConsWrite("Unknown attribute: " & Keyword, 0)
 
                                 End Select
 
@@ -1033,7 +1033,7 @@ Public Class ClsFormProcessor
 
         Dim CurCol As Integer = 0
         Dim CurLabel As String = ""
-        Dim RowCount As Integer = 0
+        Dim ScreenCount As Integer = 0
 
         ' Each field is placed where its bracketed name appears. RowAt is the 1-based line inside
         ' the block and ColumnAt the 1-based character column of "[". ColumnCount is the span
@@ -1041,10 +1041,10 @@ Public Class ClsFormProcessor
         ' ColumnCount 10.
         For Each line As String In ScreenRows
 
-            RowCount += 1
+            ScreenCount += 1
 
             CurCol = 0
-            Dim colcount As Integer = 0
+            Dim LineNumber As Integer = 0
             ' Line feeds and tabs are removed before columns are counted, so a tab never takes a
             ' column. A space does take a column but is never added to a label.
             line = Replace(line, vbLf, "")
@@ -1052,7 +1052,7 @@ Public Class ClsFormProcessor
 
             Try
                 For Each Ln As String In Split(line, vbCr)
-                    colcount += 1
+                    LineNumber += 1
                     For i As Integer = 1 To Len(Ln)
 
                         ' A "[" starts a new name; every character after it other than "]" or a
@@ -1079,9 +1079,9 @@ Public Class ClsFormProcessor
                                     ' A defined field never named keeps InScreen 0 and is skipped
                                     ' when panels are built.
                                     Dim FF As FieldAttributes = FieldDefinitions.Item(CurLabel)
-                                    FF.InScreen = RowCount
+                                    FF.InScreen = ScreenCount
                                     FF.ColumnCount = i - CurCol + 1
-                                    FF.RowAt = colcount
+                                    FF.RowAt = LineNumber
                                     FF.ColumnAt = CurCol
                                 End If
                                 CurCol = 0
@@ -1104,7 +1104,7 @@ Public Class ClsFormProcessor
 
         'RECOMPOSITION
 
-        Dim MaxWidth, MaxHeight, LastComp, ncmp As Integer
+        Dim MaxWidth, MaxHeight, LastComp, ScreenNumber As Integer
 
         ' MaxWidth and MaxHeight are never reset between screens. Each panel is therefore sized to
         ' the largest extent reached so far, and the window to the largest of all screens.
@@ -1114,20 +1114,20 @@ Public Class ClsFormProcessor
         ' definition order. For example, three controls on screen 1 take 1 to 3 and the first
         ' control on screen 2 takes 4.
         LastComp = 0
-        ncmp = 0
+        ScreenNumber = 0
 
         For Each line As String In ScreenRows
 
-            ' ncmp is the 1-based screen index; it matches the InScreen values set by the layout
-            ' pass and the order of ScreenBkg.
-            ncmp += 1
+            ' ScreenNumber is the 1-based screen index; it matches the InScreen values set by the
+            ' layout pass and the order of ScreenBkg.
+            ScreenNumber += 1
 
             'Create main panel to contain all object
             Dim MainPanel As New Panel
-            MainPanel.Name = "__EVBEFEN_MainPanel__" & ncmp
+            MainPanel.Name = "__EVBEFEN_MainPanel__" & ScreenNumber
 
-            If ScreenBkg(ncmp) <> "" Then
-                MainPanel.BackgroundImage = InternalReflection.LoadImage(Replace(ScreenBkg(ncmp), """", ""))
+            If ScreenBkg(ScreenNumber) <> "" Then
+                MainPanel.BackgroundImage = InternalReflection.LoadImage(Replace(ScreenBkg(ScreenNumber), """", ""))
                 MainPanel.BackgroundImageLayout = ImageLayout.Stretch
             End If
 
@@ -1139,7 +1139,7 @@ Public Class ClsFormProcessor
             For Each Ctrl As FieldAttributes In FieldDefinitions
                 If Verbose Then ConsWrite("[Rendering: " & Ctrl.Name, 1)
 
-                If Ctrl.InScreen = ncmp Then
+                If Ctrl.InScreen = ScreenNumber Then
 
                     'COMPONENT IMPORT
                     '----------------------------------------------------------------
@@ -1155,47 +1155,47 @@ Public Class ClsFormProcessor
                             ' The loaded object is late-bound, so Name, IdObject, Initialize and
                             ' the rest are resolved at run time, and a missing member fails only
                             ' here.
-                            Dim FMSLed As Object = LoadAssemblyExt(Ctrl.ObjectPath, Ctrl.ObjectAs)
+                            Dim FObject As Object = LoadAssemblyExt(Ctrl.ObjectPath, Ctrl.ObjectAs)
 
-                            FMSLed.Name = "Container_" & Ctrl.Name & HTCor
-                            FMSLed.IdObject = LastComp
+                            FObject.Name = "Container_" & Ctrl.Name & NameSuffix
+                            FObject.IdObject = LastComp
 
                             If Ctrl.cBackColor <> Color.Transparent Then
-                                FMSLed.BackColor = Ctrl.cBackColor
+                                FObject.BackColor = Ctrl.cBackColor
                             End If
 
                             If Ctrl.cForeColor <> Color.Transparent Then
-                                FMSLed.ForeColor = Ctrl.cForeColor
+                                FObject.ForeColor = Ctrl.cForeColor
                             End If
 
-                            FMSLed.Initialize(Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH, Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT)
+                            FObject.Initialize(Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH, Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT)
 
                             ' Objects, LEDs and TCP controls always use the layout grid; WIDTH,
                             ' HEIGHT, TOP and LEFT from the definition are not applied to them.
-                            FMSLed.Top = (Ctrl.RowAt - 1) * DEFAULT_FIELDS_HEIGHT
-                            FMSLed.Left = (Ctrl.ColumnAt - 1) * DEFAULT_FIELDS_WIDTH + BorderOffSet
+                            FObject.Top = (Ctrl.RowAt - 1) * DEFAULT_FIELDS_HEIGHT
+                            FObject.Left = (Ctrl.ColumnAt - 1) * DEFAULT_FIELDS_WIDTH + BorderOffSet
 
-                            FMSLed.Enabled = Not Ctrl.IsDisabled
+                            FObject.Enabled = Not Ctrl.IsDisabled
 
-                            MainPanel.Controls.Add(FMSLed)
+                            MainPanel.Controls.Add(FObject)
 
                             ' The margin is added only when a control reaches past the current
                             ' maximum. With BorderOffSet 5, a control at Left 45 that is 80 wide
                             ' moves MaxWidth to 130. MaxHeight gets no bottom margin.
-                            If FMSLed.Left + (Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH) > MaxWidth Then
-                                MaxWidth = FMSLed.Left + (Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH) + BorderOffSet
+                            If FObject.Left + (Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH) > MaxWidth Then
+                                MaxWidth = FObject.Left + (Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH) + BorderOffSet
                             End If
 
-                            If FMSLed.Top + (Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT) > MaxHeight Then
-                                MaxHeight = FMSLed.Top + (Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT)
+                            If FObject.Top + (Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT) > MaxHeight Then
+                                MaxHeight = FObject.Top + (Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT)
                             End If
 
                             '-----------------LOADING LED---------------------------------
                         Case ObjectType.IsALed
                             Dim ALed As New RTMLed
 
-                            ALed.Name = "Container_" & Ctrl.Name & HTCor
-                            ALed.PictureBox1.Name = Ctrl.Name & HTCor
+                            ALed.Name = "Container_" & Ctrl.Name & NameSuffix
+                            ALed.PictureBox1.Name = Ctrl.Name & NameSuffix
 
                             ALed.IdObject = LastComp
 
@@ -1228,10 +1228,10 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsATextBox
                             Dim BText As New RTMTextBox
 
-                            BText.Name = "Container_" & Ctrl.Name & HTCor
+                            BText.Name = "Container_" & Ctrl.Name & NameSuffix
                             BText.IdObject = LastComp
-                            BText.TextBox1.Name = Ctrl.Name & HTCor
-                            BText.CheckBox1.Name = Ctrl.Name & HTCor
+                            BText.TextBox1.Name = Ctrl.Name & NameSuffix
+                            BText.CheckBox1.Name = Ctrl.Name & NameSuffix
                             BText.__Contains = Ctrl.Contains
                             BText.AutoRefreshText = Ctrl.AutoRefreshText
 
@@ -1369,10 +1369,10 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsASwitch
                             Dim FSwitch As New RTMSwitch
 
-                            FSwitch.Name = "Container_" & Ctrl.Name & HTCor
+                            FSwitch.Name = "Container_" & Ctrl.Name & NameSuffix
                             FSwitch.IdObject = LastComp
 
-                            FSwitch.PictureBox1.Name = Ctrl.Name & HTCor
+                            FSwitch.PictureBox1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1407,10 +1407,10 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsAButton
                             Dim FButton As New RTMButton
 
-                            FButton.Name = "Container_" & Ctrl.Name & HTCor
+                            FButton.Name = "Container_" & Ctrl.Name & NameSuffix
                             FButton.IdObject = LastComp
 
-                            FButton.Button1.Name = Ctrl.Name & HTCor
+                            FButton.Button1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1479,9 +1479,9 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsALabel
                             Dim FLabel As New RTMLabel
 
-                            FLabel.Name = "Container_" & Ctrl.Name & HTCor
+                            FLabel.Name = "Container_" & Ctrl.Name & NameSuffix
                             FLabel.IdObject = LastComp
-                            FLabel.Label1.Name = Ctrl.Name & HTCor
+                            FLabel.Label1.Name = Ctrl.Name & NameSuffix
 
                             ' A colour written with a "Color." prefix is accepted here: the prefix
                             ' is stripped, the name is looked up again, and alpha is forced to 255
@@ -1509,7 +1509,7 @@ Public Class ClsFormProcessor
 
                                 FLabel.Label1.BackColor = Color.FromArgb(255, Color.FromName(Replace(Ctrl.cBackColor.Name, "Color.", "")))
 
-                            ElseIf ScreenBkg(ncmp) <> "" Then
+                            ElseIf ScreenBkg(ScreenNumber) <> "" Then
                                 ' This runs only when the screen has an IMAGE and no BACKCOLOR was
                                 ' given. The label is parented to the panel before its back colour
                                 ' is made transparent, so the screen's image shows behind it.
@@ -1595,9 +1595,9 @@ Public Class ClsFormProcessor
                             FDgv.TabStop = False
                             FDgv.DataGridView1.TabStop = False
 
-                            FDgv.Name = "Container_" & Ctrl.Name & HTCor
+                            FDgv.Name = "Container_" & Ctrl.Name & NameSuffix
                             FDgv.IdObject = LastComp
-                            FDgv.DataGridView1.Name = Ctrl.Name & HTCor
+                            FDgv.DataGridView1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1663,17 +1663,17 @@ Public Class ClsFormProcessor
                             ' The cells are the CELL fields whose CellOfDataGrid names this grid.
                             ' Each cell key appears only once in FieldDefinitions, so it is added
                             ' to the casing lists at most once.
-                            For Each ColNam As FieldAttributes In FieldDefinitions
-                                If ColNam.FieldType = ObjectType.IsCellOfDataGridView _
-                                    And UCase(ColNam.CellOfDataGrid) = FDgv.DataGridView1.Name Then
-                                    FDgv.collCells.Add(ColNam)
+                            For Each Cell As FieldAttributes In FieldDefinitions
+                                If Cell.FieldType = ObjectType.IsCellOfDataGridView _
+                                    And UCase(Cell.CellOfDataGrid) = FDgv.DataGridView1.Name Then
+                                    FDgv.collCells.Add(Cell)
 
-                                    If ColNam.Casing = 1 Then
-                                        FDgv.U_pper.Add(UCase(ColNam.Name), UCase(ColNam.Name))
+                                    If Cell.Casing = 1 Then
+                                        FDgv.U_pper.Add(UCase(Cell.Name), UCase(Cell.Name))
                                     End If
 
-                                    If ColNam.Casing = 2 Then
-                                        FDgv.L_ower.Add(UCase(ColNam.Name), UCase(ColNam.Name))
+                                    If Cell.Casing = 2 Then
+                                        FDgv.L_ower.Add(UCase(Cell.Name), UCase(Cell.Name))
                                     End If
 
                                 End If
@@ -1697,12 +1697,12 @@ Public Class ClsFormProcessor
                             ' Freeze entries belong to the grid defined most recently before the
                             ' FREEZE attribute. Column names and their IIF conditions go in as
                             ' parallel collections, in file order.
-                            For Each CCG As _GridFreeze In CollFreeze
+                            For Each Freeze As _GridFreeze In CollFreeze
 
-                                If Ctrl.Name = UCase(CCG.gridname) Then
+                                If Ctrl.Name = UCase(Freeze.gridname) Then
 
-                                    FDgv.CollFreeze.Add(CCG.fieldname)
-                                    FDgv.CollFreezeIf.Add(CCG.iffunct)
+                                    FDgv.CollFreeze.Add(Freeze.fieldname)
+                                    FDgv.CollFreezeIf.Add(Freeze.iffunct)
 
                                 End If
 
@@ -1710,11 +1710,11 @@ Public Class ClsFormProcessor
 
                             ' Only one row condition is kept per grid: the last matching FREEZE
                             ' ROW wins.
-                            For Each CCG As _GridFreeze In CollFreezeRow
+                            For Each Freeze As _GridFreeze In CollFreezeRow
 
-                                If Ctrl.Name = UCase(CCG.gridname) Then
+                                If Ctrl.Name = UCase(Freeze.gridname) Then
 
-                                    FDgv.FreezeRowFunct = CCG.iffunct
+                                    FDgv.FreezeRowFunct = Freeze.iffunct
 
                                 End If
 
@@ -1724,9 +1724,9 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsAProgressbar
                             Dim FPgb As New RTMProgressbar
 
-                            FPgb.Name = "Container_" & Ctrl.Name & HTCor
+                            FPgb.Name = "Container_" & Ctrl.Name & NameSuffix
                             FPgb.IdObject = LastComp
-                            FPgb.ProgressBar1.Name = Ctrl.Name & HTCor
+                            FPgb.ProgressBar1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1765,9 +1765,9 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsATreeView
                             Dim FTree As New RTMTreeView
 
-                            FTree.Name = "Container_" & Ctrl.Name & HTCor
+                            FTree.Name = "Container_" & Ctrl.Name & NameSuffix
                             FTree.IdObject = LastComp
-                            FTree.TreeView1.Name = Ctrl.Name & HTCor
+                            FTree.TreeView1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1807,9 +1807,9 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsAPictureBox
                             Dim FImage As New RTMImage
 
-                            FImage.Name = "Container_" & Ctrl.Name & HTCor
+                            FImage.Name = "Container_" & Ctrl.Name & NameSuffix
                             FImage.IdObject = LastComp
-                            FImage.PictureBox1.Name = Ctrl.Name & HTCor
+                            FImage.PictureBox1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1858,8 +1858,8 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsATimer
                             Dim FTimer As New RTMTimer
 
-                            FTimer.Name = "Container_" & Ctrl.Name & HTCor
-                            FTimer.MyName = Ctrl.Name & HTCor
+                            FTimer.Name = "Container_" & Ctrl.Name & NameSuffix
+                            FTimer.MyName = Ctrl.Name & NameSuffix
                             FTimer.IdObject = LastComp
 
                             ' Like the list view and the TCP control, the timer is added to the
@@ -1910,7 +1910,7 @@ Public Class ClsFormProcessor
 
                             ' The list view takes no IdObject and is always made visible, whatever
                             ' HIDE says.
-                            FLt.Name = "Container_" & Ctrl.Name & HTCor
+                            FLt.Name = "Container_" & Ctrl.Name & NameSuffix
                             FLt.AutoSort = Ctrl.AutoSort
 
                             If Ctrl.DefaultImage <> "" Then
@@ -1942,10 +1942,10 @@ Public Class ClsFormProcessor
                             ' KeyField is the KEYFIELD list joined by "§". An empty list still
                             ' yields one empty key, because Split on an empty string returns one
                             ' element.
-                            Dim fIEl As String() = Split(Ctrl.KeyField, "§")
+                            Dim KeyNames As String() = Split(Ctrl.KeyField, "§")
 
-                            For fY As Integer = 0 To fIEl.Length - 1
-                                FLt.CollKeys.Add(fIEl(fY))
+                            For i As Integer = 0 To KeyNames.Length - 1
+                                FLt.CollKeys.Add(KeyNames(i))
                             Next
 
                             FLt.TextField = Ctrl.TextField
@@ -1975,7 +1975,7 @@ Public Class ClsFormProcessor
 
                             ' The TCP control keeps the bare field name, without the "Container_"
                             ' prefix the others carry, and it is not sized by Initialize.
-                            FTCP.Name = Ctrl.Name & HTCor
+                            FTCP.Name = Ctrl.Name & NameSuffix
                             MainPanel.Controls.Add(FTCP)
 
                             ' Address and port are passed on only with AUTORUN; without it,
@@ -2008,10 +2008,10 @@ Public Class ClsFormProcessor
                         Case ObjectType.IaAJobQueue
                             Dim FJobQueue As New RTM_JobQueue
 
-                            FJobQueue.Name = "Container_" & Ctrl.Name & HTCor
+                            FJobQueue.Name = "Container_" & Ctrl.Name & NameSuffix
 
                             FJobQueue.IdObject = LastComp
-                            FJobQueue.DataGridView1.Name = Ctrl.Name & HTCor
+                            FJobQueue.DataGridView1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT

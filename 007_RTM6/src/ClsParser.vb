@@ -54,7 +54,7 @@ Public Class ClsParser
         Dim InChar As Boolean = False
         Dim SlashStar As Boolean = False
         Dim InRemark As Boolean = False
-        Dim CharBufferCount As Integer = 0
+        Dim BraceDepth As Integer = 0
         Dim CharBuffer As String = ""
         CollInstructions.Clear()
         Dim ShadowPointer As Integer = 0
@@ -91,20 +91,20 @@ Public Class ClsParser
                                 Case vbCr
                                     contaCRLF += 1
                                 Case "{"
-                                    If Not (InString Or InChar) Then CharBufferCount += 1
+                                    If Not (InString Or InChar) Then BraceDepth += 1
                                 Case "}"
                                     If Not (InString Or InChar) Then
-                                        CharBufferCount -= 1
+                                        BraceDepth -= 1
                                         ' A block ends only when its outermost brace closes. The
                                         ' closing brace is not copied from the source, so " }" is
                                         ' appended instead.
-                                        If CharBufferCount = 0 Then
+                                        If BraceDepth = 0 Then
                                             AddInstruction(CharBuffer & " }")
                                             CharBuffer = ""
                                             Continue For
-                                        ElseIf CharBufferCount < 0 Then
+                                        ElseIf BraceDepth < 0 Then
                                             StrLastError = "More } than {"
-                                            CharBufferCount = 0
+                                            BraceDepth = 0
                                         End If
                                     End If
                                 ' The "/" is held back until the next character shows whether it
@@ -116,7 +116,7 @@ Public Class ClsParser
                                     If Not (InString Or InChar) Then
                                         ' Inside braces a semicolon stays in the buffer, so a
                                         ' whole block becomes a single instruction.
-                                        If CharBufferCount = 0 Then
+                                        If BraceDepth = 0 Then
                                             AddInstruction(CharBuffer)
                                             CharBuffer = ""
                                             Continue For
