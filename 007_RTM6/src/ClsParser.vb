@@ -139,8 +139,7 @@ Public Class ClsParser
 
     End Sub
     Public Sub AddInstruction(ByVal istruzione As String)
-        Dim newInstruction As New ParserInstruction(contaCRLF, istruzione)
-        CollInstructions.Add(newInstruction)
+        CollInstructions.Add(New ParserInstruction(contaCRLF, istruzione))
     End Sub
     ''' <summary>
     ''' This is also true when there are no instructions and the pointer is 0.
