@@ -252,7 +252,7 @@ Public Class ClsFormProcessor
         ' no rounded border unless CurrentFormStyle is changed later.
         CurrentFormStyle = "NORNAL"
 
-        Dim HTCor As String = ""
+        Dim NameSuffix As String = ""
 
         StrLastError = ""
 
@@ -1157,7 +1157,7 @@ Public Class ClsFormProcessor
                             ' here.
                             Dim FObject As Object = LoadAssemblyExt(Ctrl.ObjectPath, Ctrl.ObjectAs)
 
-                            FObject.Name = "Container_" & Ctrl.Name & HTCor
+                            FObject.Name = "Container_" & Ctrl.Name & NameSuffix
                             FObject.IdObject = LastComp
 
                             If Ctrl.cBackColor <> Color.Transparent Then
@@ -1194,8 +1194,8 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsALed
                             Dim ALed As New RTMLed
 
-                            ALed.Name = "Container_" & Ctrl.Name & HTCor
-                            ALed.PictureBox1.Name = Ctrl.Name & HTCor
+                            ALed.Name = "Container_" & Ctrl.Name & NameSuffix
+                            ALed.PictureBox1.Name = Ctrl.Name & NameSuffix
 
                             ALed.IdObject = LastComp
 
@@ -1228,10 +1228,10 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsATextBox
                             Dim BText As New RTMTextBox
 
-                            BText.Name = "Container_" & Ctrl.Name & HTCor
+                            BText.Name = "Container_" & Ctrl.Name & NameSuffix
                             BText.IdObject = LastComp
-                            BText.TextBox1.Name = Ctrl.Name & HTCor
-                            BText.CheckBox1.Name = Ctrl.Name & HTCor
+                            BText.TextBox1.Name = Ctrl.Name & NameSuffix
+                            BText.CheckBox1.Name = Ctrl.Name & NameSuffix
                             BText.__Contains = Ctrl.Contains
                             BText.AutoRefreshText = Ctrl.AutoRefreshText
 
@@ -1369,10 +1369,10 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsASwitch
                             Dim FSwitch As New RTMSwitch
 
-                            FSwitch.Name = "Container_" & Ctrl.Name & HTCor
+                            FSwitch.Name = "Container_" & Ctrl.Name & NameSuffix
                             FSwitch.IdObject = LastComp
 
-                            FSwitch.PictureBox1.Name = Ctrl.Name & HTCor
+                            FSwitch.PictureBox1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1407,10 +1407,10 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsAButton
                             Dim FButton As New RTMButton
 
-                            FButton.Name = "Container_" & Ctrl.Name & HTCor
+                            FButton.Name = "Container_" & Ctrl.Name & NameSuffix
                             FButton.IdObject = LastComp
 
-                            FButton.Button1.Name = Ctrl.Name & HTCor
+                            FButton.Button1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1479,9 +1479,9 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsALabel
                             Dim FLabel As New RTMLabel
 
-                            FLabel.Name = "Container_" & Ctrl.Name & HTCor
+                            FLabel.Name = "Container_" & Ctrl.Name & NameSuffix
                             FLabel.IdObject = LastComp
-                            FLabel.Label1.Name = Ctrl.Name & HTCor
+                            FLabel.Label1.Name = Ctrl.Name & NameSuffix
 
                             ' A colour written with a "Color." prefix is accepted here: the prefix
                             ' is stripped, the name is looked up again, and alpha is forced to 255
@@ -1595,9 +1595,9 @@ Public Class ClsFormProcessor
                             FDgv.TabStop = False
                             FDgv.DataGridView1.TabStop = False
 
-                            FDgv.Name = "Container_" & Ctrl.Name & HTCor
+                            FDgv.Name = "Container_" & Ctrl.Name & NameSuffix
                             FDgv.IdObject = LastComp
-                            FDgv.DataGridView1.Name = Ctrl.Name & HTCor
+                            FDgv.DataGridView1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1724,9 +1724,9 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsAProgressbar
                             Dim FPgb As New RTMProgressbar
 
-                            FPgb.Name = "Container_" & Ctrl.Name & HTCor
+                            FPgb.Name = "Container_" & Ctrl.Name & NameSuffix
                             FPgb.IdObject = LastComp
-                            FPgb.ProgressBar1.Name = Ctrl.Name & HTCor
+                            FPgb.ProgressBar1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1765,9 +1765,9 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsATreeView
                             Dim FTree As New RTMTreeView
 
-                            FTree.Name = "Container_" & Ctrl.Name & HTCor
+                            FTree.Name = "Container_" & Ctrl.Name & NameSuffix
                             FTree.IdObject = LastComp
-                            FTree.TreeView1.Name = Ctrl.Name & HTCor
+                            FTree.TreeView1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1807,9 +1807,9 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsAPictureBox
                             Dim FImage As New RTMImage
 
-                            FImage.Name = "Container_" & Ctrl.Name & HTCor
+                            FImage.Name = "Container_" & Ctrl.Name & NameSuffix
                             FImage.IdObject = LastComp
-                            FImage.PictureBox1.Name = Ctrl.Name & HTCor
+                            FImage.PictureBox1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
@@ -1858,8 +1858,8 @@ Public Class ClsFormProcessor
                         Case ObjectType.IsATimer
                             Dim FTimer As New RTMTimer
 
-                            FTimer.Name = "Container_" & Ctrl.Name & HTCor
-                            FTimer.MyName = Ctrl.Name & HTCor
+                            FTimer.Name = "Container_" & Ctrl.Name & NameSuffix
+                            FTimer.MyName = Ctrl.Name & NameSuffix
                             FTimer.IdObject = LastComp
 
                             ' Like the list view and the TCP control, the timer is added to the
@@ -1910,7 +1910,7 @@ Public Class ClsFormProcessor
 
                             ' The list view takes no IdObject and is always made visible, whatever
                             ' HIDE says.
-                            FLt.Name = "Container_" & Ctrl.Name & HTCor
+                            FLt.Name = "Container_" & Ctrl.Name & NameSuffix
                             FLt.AutoSort = Ctrl.AutoSort
 
                             If Ctrl.DefaultImage <> "" Then
@@ -1975,7 +1975,7 @@ Public Class ClsFormProcessor
 
                             ' The TCP control keeps the bare field name, without the "Container_"
                             ' prefix the others carry, and it is not sized by Initialize.
-                            FTCP.Name = Ctrl.Name & HTCor
+                            FTCP.Name = Ctrl.Name & NameSuffix
                             MainPanel.Controls.Add(FTCP)
 
                             ' Address and port are passed on only with AUTORUN; without it,
@@ -2008,10 +2008,10 @@ Public Class ClsFormProcessor
                         Case ObjectType.IaAJobQueue
                             Dim FJobQueue As New RTM_JobQueue
 
-                            FJobQueue.Name = "Container_" & Ctrl.Name & HTCor
+                            FJobQueue.Name = "Container_" & Ctrl.Name & NameSuffix
 
                             FJobQueue.IdObject = LastComp
-                            FJobQueue.DataGridView1.Name = Ctrl.Name & HTCor
+                            FJobQueue.DataGridView1.Name = Ctrl.Name & NameSuffix
 
                             Dim FWidth As Integer = Ctrl.ColumnCount * DEFAULT_FIELDS_WIDTH
                             Dim FHeight As Integer = Ctrl.RowCount * DEFAULT_FIELDS_HEIGHT
