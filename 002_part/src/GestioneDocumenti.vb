@@ -11,7 +11,7 @@ Partial Public Class _fGesDocum4
         Get
         End Get
         Set(ByVal value As Object)
-            Dim x As Object = value(0)
+            Dim sender As Object = value(0)
             Dim e As Object = value(1)
             ' The setter does the click work and the getter returns nothing. Ticket 1 is held
             ' until the matching completion call at the end of the setter.
@@ -31,7 +31,7 @@ Partial Public Class _fGesDocum4
         Get
         End Get
         Set(ByVal value As Object)
-            Dim x As Object = value(0)
+            Dim sender As Object = value(0)
             Dim e As Object = value(1)
             InternalReflection.RT_WaitForMyTurnTicketStacker(1)
 

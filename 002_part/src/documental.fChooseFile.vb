@@ -37,8 +37,8 @@ Partial Public Class documental
             Get
             End Get
             Set(ByVal Value)
-                Dim index = Value(0)
-                Dim ctlX = Value(1)
+                Dim sender = Value(0)
+                Dim e = Value(1)
 
 
                 ' Waits its turn in queue 1; the completed call below releases it, so the close

@@ -86,11 +86,11 @@ Partial Public Class documental
             Get
             End Get
             Set(ByVal Value)
-                Dim TitoloAppDaRich As Object
-                Dim IDAppDaRich As Object
+                Dim e As Object
+                Dim sender As Object
                 ' The event arguments arrive as an array; only the first two slots are read.
-                IDAppDaRich = Value(0)
-                TitoloAppDaRich = Value(1)
+                sender = Value(0)
+                e = Value(1)
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
                 Dim num_sel As Integer = 0
@@ -127,10 +127,10 @@ Partial Public Class documental
             Get
             End Get
             Set(ByVal Value)
-                Dim TitoloAppDaRich As Object
-                Dim IDAppDaRich As Object
-                IDAppDaRich = Value(0)
-                TitoloAppDaRich = Value(1)
+                Dim e As Object
+                Dim sender As Object
+                sender = Value(0)
+                e = Value(1)
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
                 Dim num_sel As Integer = 0
@@ -175,10 +175,10 @@ Partial Public Class documental
             Get
             End Get
             Set(ByVal Value)
-                Dim NomeColonna As Object
-                Dim DatiRigaCorrente As Object
-                DatiRigaCorrente = Value(0)
-                NomeColonna = Value(1)
+                Dim e As Object
+                Dim sender As Object
+                sender = Value(0)
+                e = Value(1)
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
                 RichiamaFile(InternalReflection.GetObjectContainer("fGesMultiDoc.griglia").Get_SelectedItem("ID"), "", 13, 0)
                 InternalReflection.RT_TurnTicketStackerCompleted(1)

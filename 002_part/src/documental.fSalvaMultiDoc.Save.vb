@@ -23,7 +23,7 @@ Partial Public Class documental
         Public ArrDocumenti As Object
 
         ''' <summary>
-        ''' This setter acts as the save handler. Value(0) holds the control name and Value(1) the
+        ''' This setter acts as the save handler. Value(0) holds the sender and Value(1) the
         ''' event data, and the getter always returns Nothing.
         ''' </summary>
         Public Property BSALVA_CLICK()
@@ -31,8 +31,8 @@ Partial Public Class documental
                 Return Nothing
             End Get
             Set(ByVal Value)
-                Dim NomeControllo As Object = Value(0)
-                Dim oRiferimentoADocumento As Object = Value(1)
+                Dim sender As Object = Value(0)
+                Dim e As Object = Value(1)
                 ' This is paired with the completion call at the end of the setter, and every
                 ' branch falls through to it.
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
@@ -131,8 +131,8 @@ Partial Public Class documental
                 Return Nothing
             End Get
             Set(ByVal Value)
-                Dim NomeControllo As Object = Value(0)
-                Dim iKey As Object = Value(1)
+                Dim sender As Object = Value(0)
+                Dim e As Object = Value(1)
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
                 ' Enter reuses the double-click handler to take the highlighted row. With no
                 ' selection (index -1), nothing happens.
@@ -148,18 +148,18 @@ Partial Public Class documental
                 Return Nothing
             End Get
             Set(ByVal Value)
-                Dim NomeControllo As Object = Value(0)
-                Dim iKey As Object = Value(1)
+                Dim sender As Object = Value(0)
+                Dim e As Object = Value(1)
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
                 Dim ie As Integer = InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").Get_SelectedIndex
-                If iKey.KeyCode = Keys.Down Then
+                If e.KeyCode = Keys.Down Then
                     ' Moves are clamped to the grid. With 5 rows, Down at index 4 and Up at index
                     ' 0 leave the selection unchanged.
                     If ie + 1 <= InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").RowsCount - 1 Then
                         InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").Set_Selected_Index("TO", {ie + 1})
                     End If
                 End If
-                If iKey.KeyCode = Keys.Up Then
+                If e.KeyCode = Keys.Up Then
                     If ie - 1 > -1 Then
                         InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").Set_Selected_Index("TO", {ie - 1})
                     End If
@@ -173,8 +173,8 @@ Partial Public Class documental
                 Return Nothing
             End Get
             Set(ByVal Value)
-                Dim NomeControllo As Object = Value(0)
-                Dim iKey As Object = Value(1)
+                Dim sender As Object = Value(0)
+                Dim e As Object = Value(1)
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
                 ' Each key release filters the grid by the current category text.
                 AggiornaCursoreScelta(lTabDocumenti.Categoria)
@@ -188,8 +188,8 @@ Partial Public Class documental
                 Return Nothing
             End Get
             Set(ByVal Value)
-                Dim NomeControllo As Object = Value(0)
-                Dim oEvento As Object = Value(1)
+                Dim sender As Object = Value(0)
+                Dim e As Object = Value(1)
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
                 lTabDocumenti.Categoria = InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").Get_SelectedItem("Categoria")
                 InternalReflection.RT_TurnTicketStackerCompleted(1)

@@ -8,8 +8,8 @@ Partial Public Class documental
         Inherits System.Windows.Forms.Form
 
         ''' <summary>
-        ''' Setting this property acts as the save button's click handler: value(0) carries the data
-        ''' and value(1) the sender, so the caller must pass an indexable pair.
+        ''' Setting this property acts as the save button's click handler: value(0) carries the sender
+        ''' and value(1) the event args, so the caller must pass an indexable pair.
         ''' </summary>
         Public Property BSALVA_CLICK() As Object
             Get
@@ -17,11 +17,11 @@ Partial Public Class documental
             End Get
             Set(ByVal value)
 
-                Dim DATOPARAMETRO As Object
-                Dim SENDERPARAMETRO As Object
+                Dim sender As Object
+                Dim e As Object
 
-                DATOPARAMETRO = value(0)
-                SENDERPARAMETRO = value(1)
+                sender = value(0)
+                e = value(1)
 
 
                 '*** Comandi Automatici Export Tabella TabAnagrafica

@@ -14,7 +14,7 @@ Partial Public Class documental
 
             Return oReturn
         End Get
-        Set(qThread)
+        Set(value)
 
             ' Input is read only when redirected, because ReadToEnd on an interactive console
             ' would wait for input; otherwise StandardInput keeps its previous value.
@@ -48,11 +48,11 @@ Partial Public Class documental
             End If
             DB.Open()
 
-            Dim final As New _MyDesktop1
-            InternalReflection.SetDesktopForm(final)
+            Dim frmDesktop As New _MyDesktop1
+            InternalReflection.SetDesktopForm(frmDesktop)
             InternalReflection.ChangeWallPaper("Imgs\background.jpg", 2)
             ' ShowDialog blocks, so this setter returns only after the desktop window closes.
-            final.ShowDialog()
+            frmDesktop.ShowDialog()
 
         End Set
     End Property
