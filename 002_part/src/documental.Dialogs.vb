@@ -36,9 +36,7 @@ Public Partial Class documental
                 InternalReflection.AddParameter(Cmd, "@Par1", quale, "Microsoft")
                 InternalReflection.Setinaddparameter(False)
                 Dim ds As New DataSet
-                Dim Filter = InternalReflection.ExecuteQuery("DB", Cmd, ds)
-                Dim r = Filter
-                RowsAffected = r
+                RowsAffected = InternalReflection.ExecuteQuery("DB", Cmd, ds)
                 RowsAffected = 0
                 RecordCount = 0
                 ' Only the first row is copied into lTabAnagrafica. With no match the record stays

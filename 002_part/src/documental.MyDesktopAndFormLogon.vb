@@ -64,12 +64,10 @@ Partial Public Class documental
 
                 Case "DATE"
                     ' DATE and DATETIME share this fixed date in place of a missing one.
-                    Dim vDate As Date = New Date(1800, 1, 1)
-                    vResult = vDate
+                    vResult = New Date(1800, 1, 1)
 
                 Case "DATETIME"
-                    Dim vDate As Date = New Date(1800, 1, 1)
-                    vResult = vDate
+                    vResult = New Date(1800, 1, 1)
 
                 Case "STRING"
                     vResult = ""

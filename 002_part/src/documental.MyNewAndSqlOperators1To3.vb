@@ -161,9 +161,7 @@ Partial Public Class documental
 
 					' 1 January 1800 means "no date", so callers should compare against it rather
 					' than test for Nothing.
-					Dim MyDay As New DateTime(1800, 01, 01)
-
-					_Return = MyDay
+					_Return = New DateTime(1800, 01, 01)
 
 				Case "STRING"
 
@@ -260,9 +258,7 @@ Partial Public Class documental
 
 				Case "DATE", "DATETIME"
 
-					Dim MyDay As New DateTime(1800, 01, 01)
-
-					_Return = MyDay
+					_Return = New DateTime(1800, 01, 01)
 
 				Case "STRING"
 
@@ -362,9 +358,7 @@ Partial Public Class documental
 
 				Case "DATE", "DATETIME"
 
-					Dim MyDay As New DateTime(1800, 01, 01)
-
-					_Return = MyDay
+					_Return = New DateTime(1800, 01, 01)
 
 				Case "STRING"
 

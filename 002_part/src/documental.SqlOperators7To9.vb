@@ -50,8 +50,7 @@ Partial Public Class documental
                 Case "DATE", "DATETIME"
                     ' Dates fall back to 1 Jan 1800 rather than Nothing, so callers always receive
                     ' a Date for these types.
-                    Dim fecha_init As New Date(1800, 1, 1)
-                    r_Result = fecha_init
+                    r_Result = New Date(1800, 1, 1)
                 Case "STRING"
                     r_Result = ""
                 Case "IMAGE"
@@ -100,8 +99,7 @@ Partial Public Class documental
                 Case "INTEGER", "DECIMAL"
                     r_Result = 0
                 Case "DATE", "DATETIME"
-                    Dim fecha_init As New Date(1800, 1, 1)
-                    r_Result = fecha_init
+                    r_Result = New Date(1800, 1, 1)
                 Case "STRING"
                     r_Result = ""
                 Case "IMAGE"
@@ -148,8 +146,7 @@ Partial Public Class documental
                 Case "INTEGER", "DECIMAL"
                     r_Result = 0
                 Case "DATE", "DATETIME"
-                    Dim fecha_init As New Date(1800, 1, 1)
-                    r_Result = fecha_init
+                    r_Result = New Date(1800, 1, 1)
                 Case "STRING"
                     r_Result = ""
                 Case "IMAGE"

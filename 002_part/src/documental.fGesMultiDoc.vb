@@ -115,7 +115,7 @@ Partial Public Class documental
                     ScegliCartellaCopia(RecInp, 14, 0)
                     For i = 0 To RecDocumenti.Count - 1
                         If RecDocumenti(i).SiNo Then
-                            RichiamaFile(CInt(RecDocumenti(i).ID), RecInp.CopiaIn, 13, 0)
+                            RichiamaFile(RecDocumenti(i).ID, RecInp.CopiaIn, 13, 0)
                         End If
                     Next
                 End If
