@@ -21,13 +21,13 @@ Public Partial Class documental
             InternalReflection.SetSQLState(True)
             Try
                 'blocco
-                Dim bIsClosed As Boolean = True
+                Dim bWasOpen As Boolean = True
                 If DB.State <> ConnectionState.Open Then
                     DB.Open()
-                    bIsClosed = False
+                    bWasOpen = False
                 End If
                 'blocco
-                bIsClosed = True
+                bWasOpen = True
                 Dim Cmd = DB.CreateCommand
                 Cmd.CommandText = "Select * From TabAnagrafica where ID= @Par1 "
                 Cmd.Connection = DB
@@ -46,7 +46,7 @@ Public Partial Class documental
                     RecordCount = ds.Tables(0).Rows.Count
                     InternalReflection.Let_Value_TableRow(lTabAnagrafica, ds.Tables(0), 0)
                 End If
-                If bIsClosed = False Then DB.Close()
+                If bWasOpen = False Then DB.Close()
             Catch ex As Exception
                 MsgBox(ex.Message.ToString)
             End Try

@@ -187,7 +187,7 @@ Partial Public Class documental
             For Each uThread In Me.MyThreadsToKill
                 Try
                     uThread.Abort()
-                Catch i As Exception
+                Catch ex As Exception
 
                 End Try
 
@@ -340,7 +340,7 @@ Partial Public Class documental
             For Each uThread In Me.MyThreadsToKill
                 Try
                     uThread.Abort()
-                Catch i As Exception
+                Catch ex As Exception
 
                 End Try
 

@@ -33,15 +33,15 @@ Partial Public Class documental
 
                         InternalReflection.AutoCloseNewSql("DB")
                         Dim risp As Integer = 0
-                        Dim MyCmd As Object, CreatoDaMe As Boolean
+                        Dim MyCmd As Object, WasOpen As Boolean
                         InternalReflection.SetSQLState(True)
                         Try
-                            CreatoDaMe = True
+                            WasOpen = True
                             If DB.State <> ConnectionState.Open Then
                                 DB.Open()
-                                CreatoDaMe = False
+                                WasOpen = False
                             End If
-                            CreatoDaMe = True
+                            WasOpen = True
                             MyCmd = DB.CreateCommand
 
                             MyCmd.CommandText = "insert into TabCategorie( Categoria) values( @Par1 )"
@@ -52,7 +52,7 @@ Partial Public Class documental
                             InternalReflection.Setinaddparameter(False)
                             risp = InternalReflection.ExecuteNonQuery("DB", MyCmd)
 
-                            If Not CreatoDaMe Then DB.Close()
+                            If Not WasOpen Then DB.Close()
 
                         Catch ex As Exception
                             ' A failed insert only shows the message. Filing carries on, and the

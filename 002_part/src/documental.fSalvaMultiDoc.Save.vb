@@ -50,23 +50,23 @@ Partial Public Class documental
                         InternalReflection.RT_WaitForMyTurnTicketStacker(2)
 
                         InternalReflection.AutoCloseNewSql("DB")
-                        Dim LOCK_SALVA_STAT As Integer = 0
+                        Dim ris As Integer = 0
                         InternalReflection.SetSQLState(True)
                         Try
-                            Dim LoggingINTO As Boolean = True
+                            Dim WasOpen As Boolean = True
                             If DB.State <> ConnectionState.Open Then
                                 DB.Open()
-                                LoggingINTO = False
+                                WasOpen = False
                             End If
-                            LoggingINTO = True
+                            WasOpen = True
                             Dim SQL As Object = DB.CreateCommand
                             SQL.CommandText = "insert into TabCategorie( Categoria) values( @Par1 )"
                             SQL.Connection = DB
                             InternalReflection.Setinaddparameter(True)
                             InternalReflection.AddParameter(SQL, "@Par1", lTabDocumenti.Categoria, "Microsoft")
                             InternalReflection.Setinaddparameter(False)
-                            LOCK_SALVA_STAT = InternalReflection.ExecuteNonQuery("DB", SQL)
-                            If LoggingINTO = False Then
+                            ris = InternalReflection.ExecuteNonQuery("DB", SQL)
+                            If WasOpen = False Then
                                 DB.Close()
                             End If
                         Catch ex As System.Exception
@@ -92,21 +92,21 @@ Partial Public Class documental
                             MsgBox(ex.Message.ToString)
                             Continue For
                         End Try
-                        Dim fts As String = RecINI.FileIn + "\" + GetFileName(3, 0)
+                        Dim JobFile As String = RecINI.FileIn + "\" + GetFileName(3, 0)
 
                         ' Each record has eight lines in a fixed order: "0", title, source path,
                         ' user ID, date as dd/MM/yyyy, notes (line breaks as spaces), contact,
                         ' category ID. The last line has no trailing newline, so any reader must
                         ' rely on this order.
-                        Dim sSomeText As Object = "0" & vbNewLine
-                        sSomeText = sSomeText & ArrDocumenti(i).Titolo & vbNewLine
-                        sSomeText = sSomeText & ArrDocumenti(i).PercorsoOriginale & vbNewLine
-                        sSomeText = sSomeText & TabUtenti.ID & vbNewLine
-                        sSomeText = sSomeText & Format(Now, "dd/MM/yyyy") & vbNewLine
-                        sSomeText = sSomeText & Replace(Replace(lTabDocumenti.Annotazioni, vbCr, ""), vbLf, " ") & vbNewLine
-                        sSomeText = sSomeText & IDAnagrafico & vbNewLine
-                        sSomeText = sSomeText & lTabDocumenti.IDCategoria
-                        File.WriteAllText(fts, sSomeText)
+                        Dim JobText As Object = "0" & vbNewLine
+                        JobText = JobText & ArrDocumenti(i).Titolo & vbNewLine
+                        JobText = JobText & ArrDocumenti(i).PercorsoOriginale & vbNewLine
+                        JobText = JobText & TabUtenti.ID & vbNewLine
+                        JobText = JobText & Format(Now, "dd/MM/yyyy") & vbNewLine
+                        JobText = JobText & Replace(Replace(lTabDocumenti.Annotazioni, vbCr, ""), vbLf, " ") & vbNewLine
+                        JobText = JobText & IDAnagrafico & vbNewLine
+                        JobText = JobText & lTabDocumenti.IDCategoria
+                        File.WriteAllText(JobFile, JobText)
                     Next
 
                     ' The form closes after every file is copied (or its failure shown) and its
@@ -151,17 +151,17 @@ Partial Public Class documental
                 Dim sender As Object = Value(0)
                 Dim e As Object = Value(1)
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
-                Dim ie As Integer = InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").Get_SelectedIndex
+                Dim cella As Integer = InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").Get_SelectedIndex
                 If e.KeyCode = Keys.Down Then
                     ' Moves are clamped to the grid. With 5 rows, Down at index 4 and Up at index
                     ' 0 leave the selection unchanged.
-                    If ie + 1 <= InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").RowsCount - 1 Then
-                        InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").Set_Selected_Index("TO", {ie + 1})
+                    If cella + 1 <= InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").RowsCount - 1 Then
+                        InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").Set_Selected_Index("TO", {cella + 1})
                     End If
                 End If
                 If e.KeyCode = Keys.Up Then
-                    If ie - 1 > -1 Then
-                        InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").Set_Selected_Index("TO", {ie - 1})
+                    If cella - 1 > -1 Then
+                        InternalReflection.GetObjectContainer("fSalvaMultiDoc.griglia").Set_Selected_Index("TO", {cella - 1})
                     End If
                 End If
                 InternalReflection.RT_TurnTicketStackerCompleted(1)

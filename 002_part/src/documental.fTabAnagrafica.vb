@@ -31,7 +31,7 @@ Partial Public Class documental
                 If quale = 0 Then
                     InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                     InternalReflection.AutoCloseNewSql("DB")
-                    Dim UsaTrans As Integer = 0
+                    Dim ris As Integer = 0
                     ' SetSQLState(True) is paired with SetSQLState(False) after the Try. The Catch
                     ' does not rethrow, so the state is reset even when the command fails.
                     InternalReflection.SetSQLState(True)
@@ -112,7 +112,7 @@ Partial Public Class documental
                         InternalReflection.AddParameter(MyCommand, "@Par18", lTabAnagrafica.EMailPEC, "Microsoft")
                         InternalReflection.AddParameter(MyCommand, "@Par19", lTabAnagrafica.Annotazioni, "Microsoft")
                         InternalReflection.Setinaddparameter(False)
-                        UsaTrans = InternalReflection.ExecuteNonQuery("DB", MyCommand)
+                        ris = InternalReflection.ExecuteNonQuery("DB", MyCommand)
                         If AperturaImplicita = False Then
                             DB.Close()
                         End If
@@ -122,11 +122,11 @@ Partial Public Class documental
                         ' -2 marks the failure: ExecuteNonQuery itself gives -1 when no rows are
                         ' counted.
                         MsgBox(ex.Message.ToString)
-                        UsaTrans = -2
+                        ris = -2
                     End Try
                     InternalReflection.SetSQLState(False)
                     InternalReflection.RT_TurnTicketStackerCompleted(2)
-                    If UsaTrans = -2 Then InternalReflection.RT_TurnTicketStackerCompleted(1) : Exit Property
+                    If ris = -2 Then InternalReflection.RT_TurnTicketStackerCompleted(1) : Exit Property
                     ' This runs after ticket 2 is released, once the insert succeeded. It takes
                     ' the highest ID as the new record's number. For example, with rows 1 to 41
                     ' present, a successful insert of 42 returns 42.
@@ -134,7 +134,7 @@ Partial Public Class documental
                 Else
                     InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                     InternalReflection.AutoCloseNewSql("DB")
-                    Dim UsaTrans As Integer = 0
+                    Dim ris As Integer = 0
                     InternalReflection.SetSQLState(True)
                     Try
                         Dim AperturaImplicita As Boolean = True
@@ -196,18 +196,18 @@ Partial Public Class documental
                         ' raised.
                         InternalReflection.AddParameter(MyCommand, "@Par20", quale, "Microsoft")
                         InternalReflection.Setinaddparameter(False)
-                        UsaTrans = InternalReflection.ExecuteNonQuery("DB", MyCommand)
+                        ris = InternalReflection.ExecuteNonQuery("DB", MyCommand)
                         If AperturaImplicita = False Then
                             DB.Close()
                         End If
                     Catch ex As Exception
                         ' As in the insert branch, the error is shown and the form stays open.
                         MsgBox(ex.Message.ToString)
-                        UsaTrans = -2
+                        ris = -2
                     End Try
                     InternalReflection.SetSQLState(False)
                     InternalReflection.RT_TurnTicketStackerCompleted(2)
-                    If UsaTrans = -2 Then InternalReflection.RT_TurnTicketStackerCompleted(1) : Exit Property
+                    If ris = -2 Then InternalReflection.RT_TurnTicketStackerCompleted(1) : Exit Property
                 End If
                 ' The form is closed in both branches once the command succeeded; after a failed
                 ' command the setter has already left, keeping the input for a retry.
