@@ -64,12 +64,10 @@ Partial Public Class documental
 
                 Case "DATE"
                     ' DATE and DATETIME share this fixed date in place of a missing one.
-                    Dim vDate As Date = New Date(1800, 1, 1)
-                    vResult = vDate
+                    vResult = New Date(1800, 1, 1)
 
                 Case "DATETIME"
-                    Dim vDate As Date = New Date(1800, 1, 1)
-                    vResult = vDate
+                    vResult = New Date(1800, 1, 1)
 
                 Case "STRING"
                     vResult = ""
@@ -189,7 +187,7 @@ Partial Public Class documental
             For Each uThread In Me.MyThreadsToKill
                 Try
                     uThread.Abort()
-                Catch i As Exception
+                Catch ex As Exception
 
                 End Try
 
@@ -342,7 +340,7 @@ Partial Public Class documental
             For Each uThread In Me.MyThreadsToKill
                 Try
                     uThread.Abort()
-                Catch i As Exception
+                Catch ex As Exception
 
                 End Try
 
