@@ -17,24 +17,24 @@ Public Class Form1
         System.IO.File.WriteAllText("C:\rtm\rtm6\Testparser\prova.rtm", TextBox1.Text)
         ' The parser is given TestParser.rtm, a different file from the prova.rtm just saved. The
         ' script text itself reaches it through IIParse below.
-        Dim o As New ClsParser("C:\RTM\RTM6\TestParser\TestParser.rtm", 0)
-        o.IIParse(TextBox1.Text)
+        Dim parser As New ClsParser("C:\RTM\RTM6\TestParser\TestParser.rtm", 0)
+        parser.IIParse(TextBox1.Text)
 
-        Dim i As New ClsInterpreter
+        Dim interpreter As New ClsInterpreter
 
         ' Parsed and GenerateComment are set before Analyze is called. StrGlobalsLocal, StrCode
         ' and StrGlobals are read only after it returns.
-        i.Parsed = o
-        i.GenerateComment = True
-        i.Analyze(0, False)
+        interpreter.Parsed = parser
+        interpreter.GenerateComment = True
+        interpreter.Analyze(0, False)
 
         ' The class body is the local globals, then the code, each followed by a line break. With
         ' StrGlobalsLocal "Dim a" and StrCode "a = 1", the body is "Dim a", CRLF, "a = 1", CRLF.
-        TextBox2.Text = ModGlobals.GenerateClass("Prova", i.StrGlobalsLocal + vbCrLf + i.StrCode + vbCrLf)
+        TextBox2.Text = ModGlobals.GenerateClass("Prova", interpreter.StrGlobalsLocal + vbCrLf + interpreter.StrCode + vbCrLf)
 
         ' Globals go only to their own file, not to the screen, and use the same name Prova as the
         ' class shown above.
-        System.IO.File.WriteAllText("c:\rtm\rtm6\TestParser\Globals_prova.vb", GenerateGlobals("Prova", i.StrGlobals))
+        System.IO.File.WriteAllText("c:\rtm\rtm6\TestParser\Globals_prova.vb", GenerateGlobals("Prova", interpreter.StrGlobals))
 
 
         ' Saves exactly what TextBox2 shows, replacing any earlier prova.vb.
@@ -48,7 +48,7 @@ Public Class Form1
             DataGridView1.Columns.Add("parola", "parola")
         End If
         ' One row per word, in CollWords order. An empty collection leaves only the header.
-        For Each s In o.CollWords
+        For Each s In parser.CollWords
             ' Rows.Add returns the index of the row it inserted. Rows.Count - 1 could instead land
             ' on the blank new-row placeholder that the grid keeps at the end while users may add
             ' rows. Cells(0) is parola because it is the only column.
