@@ -9,24 +9,24 @@ Public Class DatabaseConnection
     Private Sub DataGridView1_RowLeave(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView1.RowLeave
         ' EditedFormattedValue is used so a combo choice not yet committed still counts when the
         ' row is left.
-        Dim WithCaption As String = DataGridView1.Rows(e.RowIndex).Cells(0).EditedFormattedValue
+        Dim DbTypeText As String = DataGridView1.Rows(e.RowIndex).Cells(0).EditedFormattedValue
         Dim DbNameText As String = DataGridView1.Rows(e.RowIndex).Cells(1).Value
         Dim StringConnection = DataGridView1.Rows(e.RowIndex).Cells(2).Value
         Dim DatabaseBrand = DataGridView1.Rows(e.RowIndex).Cells(3).Value
-        If IsNothing(WithCaption) Then WithCaption = ""
+        If IsNothing(DbTypeText) Then DbTypeText = ""
         If IsNothing(DbNameText) Then DbNameText = ""
         If IsNothing(StringConnection) Then StringConnection = ""
         If IsNothing(DatabaseBrand) Then DatabaseBrand = ""
 
-        WithCaption = WithCaption.Trim
+        DbTypeText = DbTypeText.Trim
         DbNameText = DbNameText.Trim
         StringConnection = StringConnection.trim
         DatabaseBrand = DatabaseBrand.trim
         ' A row with all four fields blank is an unused row and gets no warning.
-        If (WithCaption = "" And DbNameText = "") And StringConnection = "" And DatabaseBrand = "" Then Exit Sub
+        If (DbTypeText = "" And DbNameText = "") And StringConnection = "" And DatabaseBrand = "" Then Exit Sub
 
         ' Brand is not checked here, but saving drops any row without one.
-        If WithCaption = "" Or DbNameText = "" Or StringConnection = "" Then
+        If DbTypeText = "" Or DbNameText = "" Or StringConnection = "" Then
             MsgBox("Input data incomplete.", MsgBoxStyle.Information)
             Exit Sub
         End If
@@ -48,7 +48,7 @@ Public Class DatabaseConnection
         ToolStripButton1.Image = InternalReflection.LoadImage(PATH_IMG & "\Imgs\Save.png")
         If File.Exists(PATH_DBS & "\Config\DatabaseConnections") Then
 
-            Dim Int() As String
+            Dim Fields() As String
             ' Lines are written with CRLF. Removing LF and splitting on CR gives one entry per
             ' line.
             Dim lgstr() As String = Split(Replace(ReadEncryptedFile(PATH_DBS & "\Config\DatabaseConnections"), vbLf, ""), vbCr)
@@ -57,18 +57,18 @@ Public Class DatabaseConnection
                 If lgstr(i) = "" Then Continue For
                 DataGridView1.Rows.Add()
                 Try
-                    Int = Split(lgstr(i), "|")
+                    Fields = Split(lgstr(i), "|")
                     ' A wrong key decrypts to text whose first field is not a known type, so this
                     ' check reports a bad password.
-                    If Not (Int(0) = "MSSQL" Or Int(0) = "OLEDB" Or Int(0) = "ODBC") Then
+                    If Not (Fields(0) = "MSSQL" Or Fields(0) = "OLEDB" Or Fields(0) = "ODBC") Then
                         MsgBox("Incorrect Password")
                         Me.Close()
                         Exit For
                     End If
-                    DataGridView1.Rows(i).Cells(0).Value = Int(0)
-                    DataGridView1.Rows(i).Cells(1).Value = Int(1)
-                    DataGridView1.Rows(i).Cells(2).Value = Int(2)
-                    DataGridView1.Rows(i).Cells(3).Value = Int(3)
+                    DataGridView1.Rows(i).Cells(0).Value = Fields(0)
+                    DataGridView1.Rows(i).Cells(1).Value = Fields(1)
+                    DataGridView1.Rows(i).Cells(2).Value = Fields(2)
+                    DataGridView1.Rows(i).Cells(3).Value = Fields(3)
 
                 Catch
                     MsgBox("Incorrect Password")
@@ -104,24 +104,24 @@ Public Class DatabaseConnection
 
         Dim lgstr As String = ""
         For xr = 0 To DataGridView1.Rows.Count - 1
-            Dim WithCaption As String = DataGridView1.Rows(xr).Cells(0).EditedFormattedValue
+            Dim DbTypeText As String = DataGridView1.Rows(xr).Cells(0).EditedFormattedValue
             Dim DbNameText As String = DataGridView1.Rows(xr).Cells(1).Value
             Dim StringConnection = DataGridView1.Rows(xr).Cells(2).Value
             Dim DatabaseBrand As String = DataGridView1.Rows(xr).Cells(3).Value
-            If IsNothing(WithCaption) Then WithCaption = ""
+            If IsNothing(DbTypeText) Then DbTypeText = ""
             If IsNothing(DbNameText) Then DbNameText = ""
             If IsNothing(StringConnection) Then StringConnection = ""
             If IsNothing(DatabaseBrand) Then DatabaseBrand = ""
 
-            WithCaption = WithCaption.Trim
+            DbTypeText = DbTypeText.Trim
             DbNameText = DbNameText.Trim
             StringConnection = StringConnection.trim
             DatabaseBrand = DatabaseBrand.Trim
             ' Rows missing any field, including the grid's empty new row, are skipped without
             ' notice.
-            If WithCaption = "" Or DbNameText = "" Or StringConnection = "" Or DatabaseBrand = "" Then Continue For
+            If DbTypeText = "" Or DbNameText = "" Or StringConnection = "" Or DatabaseBrand = "" Then Continue For
             If lgstr <> "" Then lgstr = lgstr & vbCrLf
-            lgstr = lgstr & WithCaption & "|" & DbNameText & "|" & StringConnection & "|" & DatabaseBrand & "|"
+            lgstr = lgstr & DbTypeText & "|" & DbNameText & "|" & StringConnection & "|" & DatabaseBrand & "|"
         Next
         WriteEncryptedFile(PATH_DBS & "\Config\DatabaseConnections", lgstr)
         Close()
