@@ -72,12 +72,12 @@ Public Class FSendMail
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
-        Dim filenames As String
+        Dim filename As String
         If OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            For Each filenames In OpenFileDialog1.FileNames
+            For Each filename In OpenFileDialog1.FileNames
                 ' Paths are compared as exact strings, so the same path in a different case is
                 ' added twice.
-                If Not ListBox1.Items.Contains(filenames) Then ListBox1.Items.Add(filenames)
+                If Not ListBox1.Items.Contains(filename) Then ListBox1.Items.Add(filename)
             Next
         End If
     End Sub
