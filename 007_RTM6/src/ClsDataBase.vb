@@ -237,7 +237,7 @@ Public Class ClsDataBase
 
     Public Function GetField(ByVal DatabaseNameAlias As String, ByVal RecordName As String, ByVal FieldName As String, ByRef lunghezza As Integer) As String
         Dim conn As ClsConnection = Nothing
-        Dim nomerecord As String
+        Dim nometipo As String
         Dim StrSql As String
         Dim ioDataSet As DataSet = Nothing
 
@@ -249,7 +249,7 @@ Public Class ClsDataBase
             InternalReflection.ApplicationTerminate()
         End Try
 
-        nomerecord = ""
+        nometipo = ""
         Select Case UCase(conn.DbBrand)
             Case "POSTGRES"
                 ' Length is character length plus scale plus precision, with each null taken as 0.
@@ -267,18 +267,18 @@ Public Class ClsDataBase
                     If ioDataSet.Tables(0).Rows.Count = 0 Then
                         MsgBox("Verify: " & RecordName & "." & FieldName)
                     End If
-                    nomerecord = "Object"
+                    nometipo = "Object"
                     For Each ioROw As DataRow In ioDataSet.Tables(0).Rows
                         ' Only the first row is read. The first type entry whose SQLType equals
                         ' data_type exactly gives the result, and an unmatched type leaves
                         ' "Object".
                         lunghezza = ioROw("character_maximum_length")
-                        Dim query = From elenco As DatabaseDefinition In GetTypesCollection()
-                                    Where elenco.SQLType = ioROw(3)
-                                    Select elenco
+                        Dim query = From tipo As DatabaseDefinition In GetTypesCollection()
+                                    Where tipo.SQLType = ioROw(3)
+                                    Select tipo
 
-                        For Each objectTable As DatabaseDefinition In query
-                            nomerecord = objectTable.NETType
+                        For Each voce As DatabaseDefinition In query
+                            nometipo = voce.NETType
                             Exit For
 
                         Next
@@ -300,15 +300,15 @@ Public Class ClsDataBase
                     If ioDataSet.Tables(0).Rows.Count = 0 Then
                         MsgBox("Verify: " & RecordName & "." & FieldName)
                     End If
-                    nomerecord = "Object"
+                    nometipo = "Object"
                     For Each ioROw As DataRow In ioDataSet.Tables(0).Rows
                         lunghezza = ioROw("character_maximum_length")
-                        Dim query = From elenco As DatabaseDefinition In GetTypesCollection()
-                                    Where elenco.SQLType = ioROw(3)
-                                    Select elenco
+                        Dim query = From tipo As DatabaseDefinition In GetTypesCollection()
+                                    Where tipo.SQLType = ioROw(3)
+                                    Select tipo
 
-                        For Each objectTable As DatabaseDefinition In query
-                            nomerecord = objectTable.NETType
+                        For Each voce As DatabaseDefinition In query
+                            nometipo = voce.NETType
                             Exit For
 
                         Next
@@ -331,15 +331,15 @@ Public Class ClsDataBase
                     If ioDataSet.Tables(0).Rows.Count = 0 Then
                         MsgBox("Verify: " & RecordName & "." & FieldName)
                     End If
-                    nomerecord = "Object"
+                    nometipo = "Object"
                     For Each ioROw As DataRow In ioDataSet.Tables(0).Rows
                         lunghezza = ioROw("character_maximum_length")
-                        Dim query = From elenco As DatabaseDefinition In GetTypesCollection()
-                                    Where elenco.SQLType = ioROw(3)
-                                    Select elenco
+                        Dim query = From tipo As DatabaseDefinition In GetTypesCollection()
+                                    Where tipo.SQLType = ioROw(3)
+                                    Select tipo
 
-                        For Each objectTable As DatabaseDefinition In query
-                            nomerecord = objectTable.NETType
+                        For Each voce As DatabaseDefinition In query
+                            nometipo = voce.NETType
                             Exit For
 
                         Next
@@ -350,12 +350,12 @@ Public Class ClsDataBase
         End Select
         ' Any type whose .NET name contains DATE, including time columns mapped to "date", reports
         ' a length of 10 whatever the database said.
-        If InStr(UCase(nomerecord), "DATE") > 0 Then
+        If InStr(UCase(nometipo), "DATE") > 0 Then
             lunghezza = 10
 
         End If
 
-        Return nomerecord
+        Return nometipo
     End Function
 
 
@@ -442,13 +442,13 @@ Public Class ClsDataBase
         Dim strTypes As String = ""
         Dim lent As Integer = 0
         Dim objParsertype As New ClsParser
-        Dim chartosearch As String
+        Dim nextword As String
 
         objParsertype.IIParse(strSQLtoparse)
         Dim nConn As ClsConnection = CType(CollDatabases(UCase(dbname)), ClsConnection)
         While Not objParsertype.IsLastWord
-            chartosearch = objParsertype.GetNextWord
-            Select Case chartosearch
+            nextword = objParsertype.GetNextWord
+            Select Case nextword
                 Case "{"
                     ' Braces do not nest. The first "}" ends the block, and a second "{" only
                     ' keeps collection on.
