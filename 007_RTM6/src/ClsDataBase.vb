@@ -5,7 +5,7 @@ Imports System.Data.Odbc
 Public Class ClsDataBase
     Public StrLastError As String = ""
     Public Class ClsConnection
-        Private _DbType As System.Data.DbType = System.Data.DbType.AnsiString
+        Private _DbType As DbTypes = DbTypes.MsSQL
         Private _DbName As String = ""
         Private _StringConnection As String = ""
         Private _Connection As Object = Nothing
