@@ -99,8 +99,7 @@ Public Module ModStacker
 
                         Try
 
-                            Dim Cnt As Integer = CollTicketStaker.Count
-                            For k = 1 To Cnt
+                            For k = 1 To CollTicketStaker.Count
 
                                 CurrentTicket = CInt(CollTicketStaker(k))
                                 CollTicketStaker.Remove(k)
