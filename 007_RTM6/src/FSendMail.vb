@@ -96,7 +96,7 @@ Public Class FSendMail
 
     Private Sub ListBox1_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles ListBox1.MouseDoubleClick
         ' IndexFromPoint is -1 when the click falls below the last item.
-        If ListBox1.IndexFromPoint(e.Location) <> -1 Then
+        If ListBox1.IndexFromPoint(e.Location) <> ListBox.NoMatches Then
             Try
                 Process.Start(ListBox1.Items(ListBox1.IndexFromPoint(e.Location)))
             Catch ex As Exception
