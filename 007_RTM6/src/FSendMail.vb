@@ -72,12 +72,12 @@ Public Class FSendMail
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
-        Dim filenames As String
+        Dim filename As String
         If OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            For Each filenames In OpenFileDialog1.FileNames
+            For Each filename In OpenFileDialog1.FileNames
                 ' Paths are compared as exact strings, so the same path in a different case is
                 ' added twice.
-                If Not ListBox1.Items.Contains(filenames) Then ListBox1.Items.Add(filenames)
+                If Not ListBox1.Items.Contains(filename) Then ListBox1.Items.Add(filename)
             Next
         End If
     End Sub
@@ -96,7 +96,7 @@ Public Class FSendMail
 
     Private Sub ListBox1_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles ListBox1.MouseDoubleClick
         ' IndexFromPoint is -1 when the click falls below the last item.
-        If ListBox1.IndexFromPoint(e.Location) <> -1 Then
+        If ListBox1.IndexFromPoint(e.Location) <> ListBox.NoMatches Then
             Try
                 Process.Start(ListBox1.Items(ListBox1.IndexFromPoint(e.Location)))
             Catch ex As Exception
