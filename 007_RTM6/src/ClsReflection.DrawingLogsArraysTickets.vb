@@ -302,33 +302,33 @@ ByVal m_color As Pen)
     ''' TurnTicketStackerCompleted is called under the same rule, so the level must not change
     ''' between the wait and the completion, or the two will not pair.
     ''' </summary>
-    Public Sub RT_WaitForMyTurnTicketStacker(ByVal __from As Integer)
+    Public Sub RT_WaitForMyTurnTicketStacker(ByVal level As Integer)
         Select Case TicketLevel
             Case 1
-                If __from = 1 Then
+                If level = 1 Then
                     ConsColor(ConsoleColor.Red)
                     ConsWrite("Code critical Lock.", 0)
                     ConsColor(ConsoleColor.Gray)
                     WaitForMyTurnTicketStacker()
                 End If
             Case 2
-                If __from = 2 Then
+                If level = 2 Then
                     WaitForMyTurnTicketStacker()
                 End If
         End Select
     End Sub
 
-    Public Sub RT_TurnTicketStackerCompleted(ByVal __from As Integer)
+    Public Sub RT_TurnTicketStackerCompleted(ByVal level As Integer)
         Select Case TicketLevel
             Case 1
-                If __from = 1 Then
+                If level = 1 Then
                     ConsColor(ConsoleColor.Green)
                     ConsWrite("Code critical Unlock.", 0)
                     ConsColor(ConsoleColor.Gray)
                     TurnTicketStackerCompleted()
                 End If
             Case 2
-                If __from = 2 Then
+                If level = 2 Then
                     TurnTicketStackerCompleted()
                 End If
         End Select

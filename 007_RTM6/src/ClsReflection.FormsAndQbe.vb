@@ -160,13 +160,13 @@ Partial Public Class ClsReflection
     End Sub
 
  
-    Public Sub FormStyle(ByVal controlli As Object, ByVal ty_pe As Integer)
+    Public Sub FormStyle(ByVal controlli As Object, ByVal tipoform As Integer)
         Dim i As Object
         For Each i In controlli
 
             If TypeOf (i) Is Panel And Len(i.name) > i.name.StartsWith("__EVBEFEN_MainPanel__") Then
 
-                Select Case ty_pe
+                Select Case tipoform
                     Case 2
 
                         i.height = i.height + 3
@@ -177,7 +177,7 @@ Partial Public Class ClsReflection
                 DirectCast(i, RTMDatagrid).DataGridView1.BorderStyle = BorderStyle.Fixed3D
             End If
             If TypeOf (i) Is RTMButton Then
-                Select Case ty_pe
+                Select Case tipoform
                     Case 2
                         DirectCast(i, RTMButton).SetColors("COLOR.BLACK")
                 End Select
@@ -186,7 +186,7 @@ Partial Public Class ClsReflection
                     DirectCast(i, RTMLabel).ForeColor = Color.White
                 End If
                 If TypeOf (i) Is RTMTextBox Then
-                    Select Case ty_pe
+                    Select Case tipoform
                         Case 2
 
                         Case 1
@@ -219,7 +219,7 @@ Partial Public Class ClsReflection
                     Try
                         ' Controls other than buttons and textboxes are recursed into. An error
                         ' from one with no usable Controls is shown and does not stop the loop.
-                        If i.controls.Count > 0 Then FormStyle(i.Controls, ty_pe)
+                        If i.controls.Count > 0 Then FormStyle(i.Controls, tipoform)
                     Catch ex As Exception
                         MsgBox(ex.Message.ToString)
                     End Try

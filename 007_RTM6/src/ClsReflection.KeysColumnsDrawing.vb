@@ -273,14 +273,13 @@ Partial Public Class ClsReflection
         RunDll(GetRelativePath(nomedll), args, Nothing)
     End Sub
 
-    Public Function GestShared(ByVal shname As String, ByVal value As Object, ByVal ope_ration As String) As Object
+    Public Function GestShared(ByVal shname As String, ByVal value As Object, ByVal operation As String) As Object
 
         Dim retv = Nothing
         ' Names are upper-cased, so shared values ignore case: Total and TOTAL are the same entry.
         ' An operation other than the four below returns Nothing.
         shname = UCase(shname)
-        Dim ops = UCase(ope_ration)
-        Select Case ops
+        Select Case UCase(operation)
             Case "SET"
 
                 ' The existing entry is removed first so SET replaces the value under that name

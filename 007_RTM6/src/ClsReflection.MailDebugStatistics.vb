@@ -43,26 +43,26 @@ Partial Public Class ClsReflection
                 gFrmDesktop.WindowState = FormWindowState.Minimized
         End Select
     End Sub
-    Public Function SerializeToXML(ByVal Name As String, ByVal o_bject As Object) As String
+    Public Function SerializeToXML(ByVal Name As String, ByVal obj As Object) As String
         Dim ClsXML1 As New ClsXML
 
-        Return ClsXML1.ToXml(0, Name, o_bject)
+        Return ClsXML1.ToXml(0, Name, obj)
 
     End Function
     ''' <summary>
     ''' A binding list is filled and returned. Any other object gets the parsed values copied into
     ''' it, and Nothing is returned.
     ''' </summary>
-    Public Function DeSerializeFromXml(ByVal name As String, ByVal o_bject As Object) As Object
+    Public Function DeSerializeFromXml(ByVal name As String, ByVal obj As Object) As Object
         Dim ClsXML1 As New ClsXML
         Dim theCollection As Object
-        If TypeOf (o_bject) Is IBindingList Then
+        If TypeOf (obj) Is IBindingList Then
 
-            theCollection = ClsXML1.FromXml(name, 0, Nothing, o_bject, "", -1)
+            theCollection = ClsXML1.FromXml(name, 0, Nothing, obj, "", -1)
 
         Else
 
-            Let_Value_Record(ClsXML1.FromXml(name, 0, Nothing, o_bject, "", -1), o_bject)
+            Let_Value_Record(ClsXML1.FromXml(name, 0, Nothing, obj, "", -1), obj)
             theCollection = Nothing
 
         End If
@@ -431,17 +431,17 @@ Partial Public Class ClsReflection
         Loop
     End Sub
 
-    Public Sub DataBaseAutoClose(ByVal dbname As String, ByVal objDatabase As Object, ByVal Time_out As Integer)
+    Public Sub DataBaseAutoClose(ByVal dbname As String, ByVal objDatabase As Object, ByVal timeout As Integer)
         Dim newdb As New thautoclose
 
         newdb.dbname = objDatabase
-        newdb.timeout = Time_out
-        newdb.savetime = Time_out
+        newdb.timeout = timeout
+        newdb.savetime = timeout
         Dim objs(2) As Object
 
         objs(0) = dbname
         objs(1) = objDatabase
-        objs(2) = Time_out
+        objs(2) = timeout
         Application.DoEvents()
         newdb.ThreadObject = New Thread(AddressOf ThreadDatabaseAutoClose)
         newdb.ThreadObject.Start(objs)

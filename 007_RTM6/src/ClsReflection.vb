@@ -97,8 +97,8 @@ Partial Public Class ClsReflection
         Next
     End Sub
 
-    Public Sub SetForcedFilterString(a_t As Boolean)
-        ForcedFilterString = a_t
+    Public Sub SetForcedFilterString(forced As Boolean)
+        ForcedFilterString = forced
     End Sub
 
     Public Function AccentStringFilter(accentedStr)

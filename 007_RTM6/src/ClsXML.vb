@@ -9,44 +9,44 @@ Imports First.Commons.[Property].DynaAccessUtils
 ''' </summary>
 Public Class ClsXML
     ''' <summary>
-    ''' The element nome holding o_bject; a list holds one Item element per record. Each level
+    ''' The element nome holding obj; a list holds one Item element per record. Each level
     ''' indents by two spaces.
     ''' </summary>
-    Public Function ToXml(ByVal level As Integer, ByVal nome As String, ByVal o_bject As Object) As String
+    Public Function ToXml(ByVal level As Integer, ByVal nome As String, ByVal obj As Object) As String
         Dim rientro As String = Space(level * 2)
         Dim testo As String = rientro & "<" & nome & ">" & vbCrLf
-        If TypeOf o_bject Is IBindingList Then
-            For Each elemento As Object In o_bject
+        If TypeOf obj Is IBindingList Then
+            For Each elemento As Object In obj
                 testo &= ToXml(level + 1, "Item", elemento)
             Next
-        ElseIf HasProperty(o_bject, "__Fields") Then
-            For Each campo As String In Split(GetProperty(o_bject, "__Fields"), "|")
-                testo &= rientro & "  " & New XElement(campo, If(GetProperty(o_bject, campo), "")).ToString() & vbCrLf
+        ElseIf HasProperty(obj, "__Fields") Then
+            For Each campo As String In Split(GetProperty(obj, "__Fields"), "|")
+                testo &= rientro & "  " & New XElement(campo, If(GetProperty(obj, campo), "")).ToString() & vbCrLf
             Next
         End If
         Return testo & rientro & "</" & nome & ">" & vbCrLf
     End Function
 
     ''' <summary>
-    ''' Reads the XML text that ToXml wrote into o_bject and returns o_bject: a list gets a new
+    ''' Reads the XML text that ToXml wrote into obj and returns obj: a list gets a new
     ''' record (AddNew) per Item, a record each of its __Fields that the element holds. nodo is the
     ''' element being read (Nothing parses xml) and level its depth; campo and indice are the
     ''' caller's "" and -1, which this reader does not need.
     ''' </summary>
-    Public Function FromXml(ByVal xml As String, ByVal level As Integer, ByVal nodo As XElement, ByVal o_bject As Object, ByVal campo As String, ByVal indice As Integer) As Object
+    Public Function FromXml(ByVal xml As String, ByVal level As Integer, ByVal nodo As XElement, ByVal obj As Object, ByVal campo As String, ByVal indice As Integer) As Object
         If IsNothing(nodo) Then nodo = XElement.Parse(xml)
-        If TypeOf o_bject Is IBindingList Then
+        If TypeOf obj Is IBindingList Then
             For Each elemento As XElement In nodo.Elements("Item")
-                FromXml(xml, level + 1, elemento, CType(o_bject, IBindingList).AddNew(), campo, indice)
+                FromXml(xml, level + 1, elemento, CType(obj, IBindingList).AddNew(), campo, indice)
             Next
-        ElseIf HasProperty(o_bject, "__Fields") Then
-            For Each nome As String In Split(GetProperty(o_bject, "__Fields"), "|")
+        ElseIf HasProperty(obj, "__Fields") Then
+            For Each nome As String In Split(GetProperty(obj, "__Fields"), "|")
                 Dim valore As XElement = nodo.Element(nome)
                 If Not IsNothing(valore) Then
-                    SetProperty(o_bject, nome, Convert.ChangeType(valore.Value, GetPropertyType(o_bject, nome), CultureInfo.InvariantCulture))
+                    SetProperty(obj, nome, Convert.ChangeType(valore.Value, GetPropertyType(obj, nome), CultureInfo.InvariantCulture))
                 End If
             Next
         End If
-        Return o_bject
+        Return obj
     End Function
 End Class
