@@ -18,19 +18,19 @@ Partial Public Class ClsReflection
 
     Public Function DrawPie(ByVal oggetto As String, ByVal X As Integer, ByVal Y As Integer, ByVal X1 As Integer, ByVal Y1 As Integer, Fill As Integer, ByVal StartAngle As Single, ByVal SweepAngle As Single) As Boolean
         DrawPie = True
-        Dim objesso As RTMImage = InternalReflection.GetObjectContainer(oggetto)
+        Dim miaimage As RTMImage = InternalReflection.GetObjectContainer(oggetto)
         ' Returns False when no image control has this name.
-        If IsNothing(objesso) Then
+        If IsNothing(miaimage) Then
             DrawPie = False
             Exit Function
         End If
         ' Must run before queueing the shape.
-        objesso.WaitForDrawDispose()
+        miaimage.WaitForDrawDispose()
         Dim arc As New ClsDrawPie
         ' The pen and brush references are taken now. DrawPen and DrawBrush later assign new
         ' objects, so a shape already queued keeps its colours.
-        arc.DrawPen = objesso.drawpen
-        arc.drawbrush = objesso.drawbrush
+        arc.DrawPen = miaimage.drawpen
+        arc.drawbrush = miaimage.drawbrush
         arc.x = X
         arc.y = Y
         arc.x1 = X1
@@ -46,39 +46,39 @@ Partial Public Class ClsReflection
         gendraw.Objectclass = arc
         ' The shared counter makes each key unique. Collection.Add throws on a duplicate key.
         DrawObjectCount += 1
-        objesso.colldrawer.add(gendraw, oggetto & ":" & DrawObjectCount)
+        miaimage.colldrawer.add(gendraw, oggetto & ":" & DrawObjectCount)
         ' A refresh is forced only while the picture box has no image yet. Otherwise the
         ' queued shape is not redrawn here.
-        If IsNothing(objesso.PictureBox1.Image) Then objesso.IntRefresh()
+        If IsNothing(miaimage.PictureBox1.Image) Then miaimage.IntRefresh()
 
 
     End Function
     Public Function DrawFont(ByVal oggetto As String, ByVal fonte As System.Drawing.Font) As Boolean
         DrawFont = True
-        Dim objesso As RTMImage = InternalReflection.GetObjectContainer(oggetto)
-        If IsNothing(objesso) Then
+        Dim miaimage As RTMImage = InternalReflection.GetObjectContainer(oggetto)
+        If IsNothing(miaimage) Then
             DrawFont = False
             Exit Function
         End If
-        objesso.DrawFont = fonte
+        miaimage.DrawFont = fonte
     End Function
     Public Function DrawBrush(ByVal oggetto As String, ByVal Colore As System.Drawing.Color) As Boolean
         DrawBrush = True
-        Dim objesso As RTMImage = InternalReflection.GetObjectContainer(oggetto)
-        If IsNothing(objesso) Then
+        Dim miaimage As RTMImage = InternalReflection.GetObjectContainer(oggetto)
+        If IsNothing(miaimage) Then
             DrawBrush = False
             Exit Function
         End If
-        objesso.DrawBrush = New SolidBrush(Colore)
+        miaimage.DrawBrush = New SolidBrush(Colore)
     End Function
     Public Function DrawPen(ByVal oggetto As String, ByVal Colore As System.Drawing.Color) As Boolean
         DrawPen = True
-        Dim objesso As RTMImage = InternalReflection.GetObjectContainer(oggetto)
-        If IsNothing(objesso) Then
+        Dim miaimage As RTMImage = InternalReflection.GetObjectContainer(oggetto)
+        If IsNothing(miaimage) Then
             DrawPen = False
             Exit Function
         End If
-        objesso.DrawPen = New Pen(Colore)
+        miaimage.DrawPen = New Pen(Colore)
     End Function
     Public Sub DrawRoundedRectangle(ByVal objGraphics As System.Drawing.Graphics, ByVal m_intxAxis As Integer, ByVal m_intyAxis As Integer,
 ByVal m_intWidth As Integer, ByVal m_intHeight As Integer, ByVal m_diameter As Integer,
@@ -163,23 +163,23 @@ ByVal m_color As Pen)
             ' Only Tables(0) is read. A DBNull field counts as 0 and still counts toward the
             ' AVGOF divisor: values 10, null and 20 average to 30 / 3 = 10.
             For cont = 0 To objarray.tables(0).rows.count - 1
-                Dim fodd
+                Dim valore
                 Try
-                    fodd = CType(objarray, DataSet).Tables(0).Rows(cont)(nomecampo)
-                    If VarType(fodd) = vbNull Then fodd = 0
+                    valore = CType(objarray, DataSet).Tables(0).Rows(cont)(nomecampo)
+                    If VarType(valore) = vbNull Then valore = 0
                     Select Case UCase(operazione)
                         Case "SUMOF"
-                            ret += fodd
+                            ret += valore
                         Case "MINOF"
-                            If fodd < ret Or cont = 0 Then ret = fodd
+                            If valore < ret Or cont = 0 Then ret = valore
                         Case "MAXOF"
-                            If fodd > ret Or cont = 0 Then ret = fodd
+                            If valore > ret Or cont = 0 Then ret = valore
                         Case "AVGOF"
                             bb = 0
                             ' ee is set only here, so with no rows it stays 0 and the divisor
                             ' is 1, giving an average of 0 instead of a division by zero.
                             ee = CType(objarray, DataSet).Tables(0).Rows.Count - 1
-                            ret += fodd
+                            ret += valore
                     End Select
                 Catch ex As Exception
                 End Try

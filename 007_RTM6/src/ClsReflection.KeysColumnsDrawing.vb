@@ -36,8 +36,7 @@ Partial Public Class ClsReflection
 
         ' The runtime type is the first |-separated field of the entry for the upper-cased
         ' database name. Any other value leaves querystr empty.
-        Dim cdtc = UCase(Split(CollDatabasesRutimeType(UCase(dbname)), "|")(0))
-        Select Case cdtc
+        Select Case UCase(Split(CollDatabasesRutimeType(UCase(dbname)), "|")(0))
             Case "MICROSOFT"
 
                 ' Only the table name is matched here, so same-named tables in every schema of the
@@ -142,8 +141,7 @@ Partial Public Class ClsReflection
         Dim lkeys As DataSet = Nothing
         Dim querystr As String = ""
 
-        Dim cdtc = UCase(Split(CollDatabasesRutimeType(UCase(dbname)), "|")(0))
-        Select Case cdtc
+        Select Case UCase(Split(CollDatabasesRutimeType(UCase(dbname)), "|")(0))
             Case "MICROSOFT"
 
                 ' Only this branch sorts by ordinal_position. The MySQL and PostgreSQL queries

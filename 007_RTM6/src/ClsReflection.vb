@@ -81,18 +81,17 @@ Partial Public Class ClsReflection
             MsgBox(ex.Message.ToString)
         End Try
         For n = 0 To lDataTable.Columns.Count - 1
-            'rowfunzione
-            Dim rowfunzione = lDataTable.Rows(Row).Item(n)
+            Dim cella = lDataTable.Rows(Row).Item(n)
             ' DBNull cells are skipped, so those properties keep whatever Initialize left in them.
-            If VarType(rowfunzione) <> vbNull Then
-                If TypeOf rowfunzione Is Byte() Then
-                    If rowfunzione.length = 8 Then
-                        rowfunzione = "0x" & Replace(BitConverter.ToString(rowfunzione), "-", "")
+            If VarType(cella) <> vbNull Then
+                If TypeOf cella Is Byte() Then
+                    If cella.length = 8 Then
+                        cella = "0x" & Replace(BitConverter.ToString(cella), "-", "")
                     Else
-                        rowfunzione = InternalReflection.ConvertByteArrayToImage(rowfunzione)
+                        cella = InternalReflection.ConvertByteArrayToImage(cella)
                     End If
                 End If
-                Let_Value(oggetto, lDataTable.Columns(n).ColumnName, rowfunzione)
+                Let_Value(oggetto, lDataTable.Columns(n).ColumnName, cella)
             End If
         Next
     End Sub
@@ -116,10 +115,10 @@ Partial Public Class ClsReflection
             End If
         End If
 
-        Dim win1251 As System.Text.Encoding
-        win1251 = System.Text.Encoding.GetEncoding("ISO-8859-8")
+        Dim isoEncoding As System.Text.Encoding
+        isoEncoding = System.Text.Encoding.GetEncoding("ISO-8859-8")
         Dim raw() As Byte
-        raw = win1251.GetBytes(accentedStr)
+        raw = isoEncoding.GetBytes(accentedStr)
         Return System.Text.Encoding.UTF8.GetString(raw)
     End Function
 
@@ -137,33 +136,33 @@ Partial Public Class ClsReflection
             ' When a column name repeats ignoring case, the first column wins, because Collection
             ' keys are not case sensitive.
             If Not MiaLista.Contains(Dc.ColumnName) Then
-                Dim dare = Dr(Dc)
+                Dim valore = Dr(Dc)
                 ' Nulls get a default chosen from the .NET type name: Int16/Int32/Int64 and
                 ' Decimal give 0, DateTime gives 1/1/1800, Char gives "". A String column matches
                 ' none of these tests and stays Nothing.
-                If VarType(dare) = vbNull Then
-                    dare = Nothing
-                    If Mid(Dc.DataType.Name.ToUpper, 1, 3) = "INT" Then dare = 0
-                    If Mid(Dc.DataType.Name.ToUpper, 1, 3) = "DEC" Then dare = 0
-                    If Mid(Dc.DataType.Name.ToUpper, 1, 3) = "DAT" Then dare = #1/1/1800#
-                    If InStr(Dc.DataType.Name.ToUpper, "CHAR") > 0 Then dare = ""
+                If VarType(valore) = vbNull Then
+                    valore = Nothing
+                    If Mid(Dc.DataType.Name.ToUpper, 1, 3) = "INT" Then valore = 0
+                    If Mid(Dc.DataType.Name.ToUpper, 1, 3) = "DEC" Then valore = 0
+                    If Mid(Dc.DataType.Name.ToUpper, 1, 3) = "DAT" Then valore = #1/1/1800#
+                    If InStr(Dc.DataType.Name.ToUpper, "CHAR") > 0 Then valore = ""
                 Else
                     If Mid(Dc.DataType.Name.ToUpper, 1, 3) = "BYT" Then
                         Try
-                            If dare.length = 8 Then
-                                dare = "0x" & Replace(BitConverter.ToString(dare), "-", "")
+                            If valore.length = 8 Then
+                                valore = "0x" & Replace(BitConverter.ToString(valore), "-", "")
                             Else
-                                dare = InternalReflection.ConvertByteArrayToImage(dare)
+                                valore = InternalReflection.ConvertByteArrayToImage(valore)
                             End If
                         Catch
                             Try
-                                dare = InternalReflection.ConvertByteArrayToImage(dare)
+                                valore = InternalReflection.ConvertByteArrayToImage(valore)
                             Catch
                             End Try
                         End Try
                     End If
                 End If
-                MiaLista.Add(dare, Dc.ColumnName)
+                MiaLista.Add(valore, Dc.ColumnName)
             End If
 
         Next
@@ -213,10 +212,10 @@ Partial Public Class ClsReflection
                     valore = [Property].DynaAccessUtils.GetProperty(oggettoorig, xcampo) ' per disinibire i tipi primitivi (es decimali) -  potrebbe introdurre problemi se oggettoorig ha un valore che è un oggetto ?!?
 
                     If IsNothing(valore) Then
-                        Dim ttt = [Property].DynaAccessUtils.GetPropertyType(oggettoorig, xcampo)
+                        Dim tipo = [Property].DynaAccessUtils.GetPropertyType(oggettoorig, xcampo)
                         ' Type.Name is passed here, so Int32 and Int64 fall through to "". Only
                         ' String, DateTime and Decimal get a typed default.
-                        valore = GetDefaultValueFromString(ttt.NAME)
+                        valore = GetDefaultValueFromString(tipo.NAME)
                     End If
                     Try
                         Let_Value(oggettodest, campo, valore)
