@@ -163,8 +163,8 @@ Partial Public Class ClsReflection
     Public Function ParamsIfPresent(_myrecord As Object, myparam As String) As Object
         ' If the record has no property with this name, the name itself is returned as a literal
         ' value.
-        If First.Commons.Property.DynaAccessUtils.HasProperty(CType(_myrecord, Object), myparam) Then
-            Return First.Commons.Property.DynaAccessUtils.GetProperty(CType(_myrecord, Object), myparam)
+        If First.Commons.Property.DynaAccessUtils.HasProperty(_myrecord, myparam) Then
+            Return First.Commons.Property.DynaAccessUtils.GetProperty(_myrecord, myparam)
         Else
             Return myparam
         End If
