@@ -533,19 +533,19 @@ Partial Public Class ClsReflection
         End If
 
         miaimage.WaitForDrawDispose()
-        Dim mystr As New ClsDrawLine
+        Dim myline As New ClsDrawLine
 
-        mystr.DrawPen = miaimage.DrawPen
-        mystr.X = X
-        mystr.Y = Y
-        mystr.X1 = X1
-        mystr.Y1 = Y1
+        myline.DrawPen = miaimage.DrawPen
+        myline.X = X
+        myline.Y = Y
+        myline.X1 = X1
+        myline.Y1 = Y1
 
         Dim mydraw As New ClsGenDraw
         mydraw.Name = oggetto
         mydraw.ObjectType = "LINE"
         mydraw.Order = 1
-        mydraw.ObjectClass = mystr
+        mydraw.ObjectClass = myline
         DrawObjectCount = DrawObjectCount + 1
         miaimage.CollDrawer.Add(mydraw, oggetto & ":" & DrawObjectCount)
 
@@ -567,20 +567,20 @@ Partial Public Class ClsReflection
         End If
 
         miaimage.WaitForDrawDispose()
-        Dim mystr As New ClsDrawEllipse
+        Dim myellipse As New ClsDrawEllipse
 
-        mystr.DrawPen = miaimage.DrawPen
-        mystr.DrawBrush = miaimage.DrawBrush
-        mystr.X = X
-        mystr.Y = Y
-        mystr.X1 = X1
-        mystr.Y1 = Y1
-        mystr.Fill = Fill
+        myellipse.DrawPen = miaimage.DrawPen
+        myellipse.DrawBrush = miaimage.DrawBrush
+        myellipse.X = X
+        myellipse.Y = Y
+        myellipse.X1 = X1
+        myellipse.Y1 = Y1
+        myellipse.Fill = Fill
         Dim mydraw As New ClsGenDraw
         mydraw.Name = oggetto
         mydraw.ObjectType = "ELLIPSE"
         mydraw.Order = 1
-        mydraw.ObjectClass = mystr
+        mydraw.ObjectClass = myellipse
         DrawObjectCount = DrawObjectCount + 1
         miaimage.CollDrawer.Add(mydraw, oggetto & ":" & DrawObjectCount)
 
@@ -601,20 +601,20 @@ Partial Public Class ClsReflection
         End If
 
         miaimage.WaitForDrawDispose()
-        Dim mystr As New ClsDrawRectangle
+        Dim myrectangle As New ClsDrawRectangle
 
-        mystr.DrawPen = miaimage.DrawPen
-        mystr.DrawBrush = miaimage.DrawBrush
-        mystr.X = X
-        mystr.Y = Y
-        mystr.X1 = X1
-        mystr.Y1 = Y1
-        mystr.Fill = Fill
+        myrectangle.DrawPen = miaimage.DrawPen
+        myrectangle.DrawBrush = miaimage.DrawBrush
+        myrectangle.X = X
+        myrectangle.Y = Y
+        myrectangle.X1 = X1
+        myrectangle.Y1 = Y1
+        myrectangle.Fill = Fill
         Dim mydraw As New ClsGenDraw
         mydraw.Name = oggetto
         mydraw.ObjectType = "RECTANGLE"
         mydraw.Order = 1
-        mydraw.ObjectClass = mystr
+        mydraw.ObjectClass = myrectangle
         DrawObjectCount = DrawObjectCount + 1
         miaimage.CollDrawer.Add(mydraw, oggetto & ":" & DrawObjectCount)
 
@@ -635,20 +635,20 @@ Partial Public Class ClsReflection
         End If
 
         miaimage.WaitForDrawDispose()
-        Dim mystr As New ClsDrawImage
+        Dim mypicture As New ClsDrawImage
 
         ' The file is loaded when the item is queued, not when it is drawn.
-        mystr.Image = LoadImage(Filename)
-        mystr.X = X
-        mystr.Y = Y
-        mystr.X1 = X1
-        mystr.Y1 = Y1
+        mypicture.Image = LoadImage(Filename)
+        mypicture.X = X
+        mypicture.Y = Y
+        mypicture.X1 = X1
+        mypicture.Y1 = Y1
 
         Dim mydraw As New ClsGenDraw
         mydraw.Name = oggetto
         mydraw.ObjectType = "IMAGE"
         mydraw.Order = 1
-        mydraw.ObjectClass = mystr
+        mydraw.ObjectClass = mypicture
         DrawObjectCount = DrawObjectCount + 1
         miaimage.CollDrawer.Add(mydraw, oggetto & ":" & DrawObjectCount)
 
