@@ -80,43 +80,43 @@ Partial Public Class ClsReflection
         End If
         miaimage.DrawPen = New Pen(Colore)
     End Function
-    Public Sub DrawRoundedRectangle(ByVal objGraphics As System.Drawing.Graphics, ByVal m_intxAxis As Integer, ByVal m_intyAxis As Integer,
-ByVal m_intWidth As Integer, ByVal m_intHeight As Integer, ByVal m_diameter As Integer,
-ByVal m_color As Pen)
+    Public Sub DrawRoundedRectangle(ByVal objGraphics As System.Drawing.Graphics, ByVal x As Integer, ByVal y As Integer,
+ByVal width As Integer, ByVal height As Integer, ByVal diameter As Integer,
+ByVal pen As Pen)
 
         'Declare a rectangle whose upper left corner is (X, Y) and has width Width and height Height
         'This is the rectangle with an ellipsis at any given corner
-        Dim outerrec As RectangleF = New RectangleF(m_intxAxis, m_intyAxis, m_intWidth, m_intHeight)
+        Dim outerrec As RectangleF = New RectangleF(x, y, width, height)
 
         'Declare a rectangle, this rectangle is the one at the corner/beginning of an arc
-        Dim cornerrec As RectangleF = New RectangleF(outerrec.Location, New SizeF(m_diameter, m_diameter))
+        Dim cornerrec As RectangleF = New RectangleF(outerrec.Location, New SizeF(diameter, diameter))
 
         'Top left corner
-        objGraphics.DrawArc(m_color, cornerrec, 180, 90)
+        objGraphics.DrawArc(pen, cornerrec, 180, 90)
 
         'Draw Top
-        objGraphics.DrawLine(m_color, m_intxAxis + CInt(m_diameter / 2), m_intyAxis, (m_intxAxis + m_intWidth) - CInt(m_diameter / 2), m_intyAxis)
+        objGraphics.DrawLine(pen, x + CInt(diameter / 2), y, (x + width) - CInt(diameter / 2), y)
 
         'Top right corner
-        cornerrec.X = outerrec.Right - m_diameter
-        objGraphics.DrawArc(m_color, cornerrec, 270, 90)
+        cornerrec.X = outerrec.Right - diameter
+        objGraphics.DrawArc(pen, cornerrec, 270, 90)
 
         'Draw Right
-        objGraphics.DrawLine(m_color, (m_intxAxis + m_intWidth), m_intyAxis + CInt(m_diameter / 2), m_intxAxis + m_intWidth, (m_intyAxis + m_intHeight) - CInt(m_diameter / 2))
+        objGraphics.DrawLine(pen, (x + width), y + CInt(diameter / 2), x + width, (y + height) - CInt(diameter / 2))
 
         'Bottom right corner
-        cornerrec.Y = outerrec.Bottom - m_diameter
-        objGraphics.DrawArc(m_color, cornerrec, 0, 90)
+        cornerrec.Y = outerrec.Bottom - diameter
+        objGraphics.DrawArc(pen, cornerrec, 0, 90)
 
         'Draw Bottom
-        objGraphics.DrawLine(m_color, m_intxAxis + CInt(m_diameter / 2), (m_intyAxis + m_intHeight), (m_intxAxis + m_intWidth) - CInt(m_diameter / 2), m_intyAxis + m_intHeight)
+        objGraphics.DrawLine(pen, x + CInt(diameter / 2), (y + height), (x + width) - CInt(diameter / 2), y + height)
 
         'Bottom left corner
         cornerrec.X = outerrec.Left
-        objGraphics.DrawArc(m_color, cornerrec, 90, 90)
+        objGraphics.DrawArc(pen, cornerrec, 90, 90)
 
         'Draw Left
-        objGraphics.DrawLine(m_color, m_intxAxis, m_intyAxis + CInt(m_diameter / 2), m_intxAxis, (m_intyAxis + m_intHeight) - CInt(m_diameter / 2))
+        objGraphics.DrawLine(pen, x, y + CInt(diameter / 2), x, (y + height) - CInt(diameter / 2))
     End Sub
 
 #End Region
@@ -436,12 +436,12 @@ ByVal m_color As Pen)
                     ' stays open.
                     ciseranogia = False ' O APRO
                 End If
-                Dim arrComm As SqlCommand
-                arrComm = dbase.CreateCommand
-                arrComm.CommandText = miaquery
-                arrComm.Connection = dbase
+                Dim mysqlc As SqlCommand
+                mysqlc = dbase.CreateCommand
+                mysqlc.CommandText = miaquery
+                mysqlc.Connection = dbase
 
-                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, arrComm, cont) > 0, True, False)
+                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, mysqlc, cont) > 0, True, False)
 
                 If Not ciseranogia Then
                     dbase.close()
@@ -457,12 +457,12 @@ ByVal m_color As Pen)
                     dbase.open()
                     ciseranogia = False ' O APRO
                 End If
-                Dim arrComm As System.Data.OleDb.OleDbCommand
-                arrComm = dbase.CreateCommand
-                arrComm.CommandText = miaquery
-                arrComm.Connection = dbase
+                Dim mysqlc As System.Data.OleDb.OleDbCommand
+                mysqlc = dbase.CreateCommand
+                mysqlc.CommandText = miaquery
+                mysqlc.Connection = dbase
 
-                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, arrComm, cont) > 0, True, False)
+                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, mysqlc, cont) > 0, True, False)
 
                 If Not ciseranogia Then
                     dbase.close()
@@ -478,12 +478,12 @@ ByVal m_color As Pen)
                     dbase.open()
                     ciseranogia = False ' O APRO
                 End If
-                Dim arrComm As System.Data.Odbc.OdbcCommand
-                arrComm = dbase.CreateCommand
-                arrComm.CommandText = miaquery
-                arrComm.Connection = dbase
+                Dim mysqlc As System.Data.Odbc.OdbcCommand
+                mysqlc = dbase.CreateCommand
+                mysqlc.CommandText = miaquery
+                mysqlc.Connection = dbase
 
-                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, arrComm, cont) > 0, True, False)
+                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, mysqlc, cont) > 0, True, False)
 
                 If Not ciseranogia Then
                     dbase.close()

@@ -370,11 +370,11 @@ Partial Public Class ClsReflection
 
       If TypeOf ParValue Is clsDocuments Then
 
-        Dim vbl As New SqlParameter
-        vbl.ParameterName = ParName
-        vbl.DbType = DbType.String
-        vbl.Value = ModSerializeDeserialize.SerializeObject(ParValue)
-        MyCommand.Parameters.Add(vbl)
+        Dim param As New SqlParameter
+        param.ParameterName = ParName
+        param.DbType = DbType.String
+        param.Value = ModSerializeDeserialize.SerializeObject(ParValue)
+        MyCommand.Parameters.Add(param)
 
       ElseIf (TypeOf ParValue Is String) AndAlso (Len(ParValue) = 18) AndAlso (Mid(ParValue, 1, 2) = "0x") Then
 
@@ -385,11 +385,11 @@ Partial Public Class ClsReflection
 
       ElseIf TypeOf ParValue Is System.Drawing.Image Then
 
-        Dim vbl As New SqlParameter
-        vbl.ParameterName = ParName
-        vbl.DbType = DbType.Binary
-        vbl.Value = InternalReflection.ConvertImageToByteArray(ParValue)
-        MyCommand.Parameters.Add(vbl)
+        Dim param As New SqlParameter
+        param.ParameterName = ParName
+        param.DbType = DbType.Binary
+        param.Value = InternalReflection.ConvertImageToByteArray(ParValue)
+        MyCommand.Parameters.Add(param)
 
       Else
 
@@ -408,11 +408,11 @@ Partial Public Class ClsReflection
     ' order of the ? placeholders.
     If TypeOf MyCommand Is OleDbCommand Then
       If TypeOf ParValue Is System.Drawing.Image Then
-        Dim vbl As New OleDbParameter
-        vbl.ParameterName = ParName
-        vbl.DbType = DbType.Binary
-        vbl.Value = InternalReflection.ConvertImageToByteArray(ParValue)
-        MyCommand.Parameters.Add(vbl)
+        Dim param As New OleDbParameter
+        param.ParameterName = ParName
+        param.DbType = DbType.Binary
+        param.Value = InternalReflection.ConvertImageToByteArray(ParValue)
+        MyCommand.Parameters.Add(param)
       Else
         If IsNothing(ParValue) Then
           MyCommand.Parameters.AddWithValue(ParName, DBNull.Value)
@@ -430,11 +430,11 @@ Partial Public Class ClsReflection
         Select Case UCase(dbbrand)
 
           Case "MYSQL"
-            Dim vbl As New OdbcParameter
-            vbl.ParameterName = ParName
-            vbl.DbType = DbType.Binary
-            vbl.Value = InternalReflection.ConvertImageToByteArray(ParValue)
-            DirectCast(MyCommand, OdbcCommand).Parameters.Add(vbl)
+            Dim param As New OdbcParameter
+            param.ParameterName = ParName
+            param.DbType = DbType.Binary
+            param.Value = InternalReflection.ConvertImageToByteArray(ParValue)
+            DirectCast(MyCommand, OdbcCommand).Parameters.Add(param)
 
           Case "POSTGRES"
             'PostgeSql neeeds a workaround
@@ -443,11 +443,11 @@ Partial Public Class ClsReflection
             param.value = arrImage
 
           Case Else
-            Dim vbl As New OdbcParameter
-            vbl.ParameterName = ParName
-            vbl.DbType = DbType.Binary
-            vbl.Value = InternalReflection.ConvertImageToByteArray(ParValue)
-            DirectCast(MyCommand, OdbcCommand).Parameters.Add(vbl)
+            Dim param As New OdbcParameter
+            param.ParameterName = ParName
+            param.DbType = DbType.Binary
+            param.Value = InternalReflection.ConvertImageToByteArray(ParValue)
+            DirectCast(MyCommand, OdbcCommand).Parameters.Add(param)
 
         End Select
 
