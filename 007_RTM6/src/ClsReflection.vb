@@ -123,16 +123,16 @@ Partial Public Class ClsReflection
     End Function
 
 
-    Public Sub FillListWithDsRow(ByRef MiaLista As Collection, __miods As Object, __miariga As Integer)
-        If TypeOf __miods Is DataSet = False Then
+    Public Sub FillListWithDsRow(ByRef MiaLista As Collection, miods As Object, miariga As Integer)
+        If TypeOf miods Is DataSet = False Then
             MsgBox("Foreach with collection works only with a dataset source.")
             Exit Sub
         End If
 
         ' Only the first table is read, and the list is rebuilt from scratch for each row.
-        Dim Dr As DataRow = __miods.Tables(0).Rows(__miariga)
+        Dim Dr As DataRow = miods.Tables(0).Rows(miariga)
         MiaLista.Clear()
-        For Each Dc As DataColumn In __miods.Tables(0).Columns
+        For Each Dc As DataColumn In miods.Tables(0).Columns
             ' When a column name repeats ignoring case, the first column wins, because Collection
             ' keys are not case sensitive.
             If Not MiaLista.Contains(Dc.ColumnName) Then
