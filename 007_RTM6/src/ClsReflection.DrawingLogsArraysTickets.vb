@@ -18,19 +18,19 @@ Partial Public Class ClsReflection
 
     Public Function DrawPie(ByVal oggetto As String, ByVal X As Integer, ByVal Y As Integer, ByVal X1 As Integer, ByVal Y1 As Integer, Fill As Integer, ByVal StartAngle As Single, ByVal SweepAngle As Single) As Boolean
         DrawPie = True
-        Dim objesso As RTMImage = InternalReflection.GetObjectContainer(oggetto)
+        Dim miaimage As RTMImage = InternalReflection.GetObjectContainer(oggetto)
         ' Returns False when no image control has this name.
-        If IsNothing(objesso) Then
+        If IsNothing(miaimage) Then
             DrawPie = False
             Exit Function
         End If
         ' Must run before queueing the shape.
-        objesso.WaitForDrawDispose()
+        miaimage.WaitForDrawDispose()
         Dim arc As New ClsDrawPie
         ' The pen and brush references are taken now. DrawPen and DrawBrush later assign new
         ' objects, so a shape already queued keeps its colours.
-        arc.DrawPen = objesso.drawpen
-        arc.drawbrush = objesso.drawbrush
+        arc.DrawPen = miaimage.drawpen
+        arc.drawbrush = miaimage.drawbrush
         arc.x = X
         arc.y = Y
         arc.x1 = X1
@@ -46,77 +46,77 @@ Partial Public Class ClsReflection
         gendraw.Objectclass = arc
         ' The shared counter makes each key unique. Collection.Add throws on a duplicate key.
         DrawObjectCount += 1
-        objesso.colldrawer.add(gendraw, oggetto & ":" & DrawObjectCount)
+        miaimage.colldrawer.add(gendraw, oggetto & ":" & DrawObjectCount)
         ' A refresh is forced only while the picture box has no image yet. Otherwise the
         ' queued shape is not redrawn here.
-        If IsNothing(objesso.PictureBox1.Image) Then objesso.IntRefresh()
+        If IsNothing(miaimage.PictureBox1.Image) Then miaimage.IntRefresh()
 
 
     End Function
     Public Function DrawFont(ByVal oggetto As String, ByVal fonte As System.Drawing.Font) As Boolean
         DrawFont = True
-        Dim objesso As RTMImage = InternalReflection.GetObjectContainer(oggetto)
-        If IsNothing(objesso) Then
+        Dim miaimage As RTMImage = InternalReflection.GetObjectContainer(oggetto)
+        If IsNothing(miaimage) Then
             DrawFont = False
             Exit Function
         End If
-        objesso.DrawFont = fonte
+        miaimage.DrawFont = fonte
     End Function
     Public Function DrawBrush(ByVal oggetto As String, ByVal Colore As System.Drawing.Color) As Boolean
         DrawBrush = True
-        Dim objesso As RTMImage = InternalReflection.GetObjectContainer(oggetto)
-        If IsNothing(objesso) Then
+        Dim miaimage As RTMImage = InternalReflection.GetObjectContainer(oggetto)
+        If IsNothing(miaimage) Then
             DrawBrush = False
             Exit Function
         End If
-        objesso.DrawBrush = New SolidBrush(Colore)
+        miaimage.DrawBrush = New SolidBrush(Colore)
     End Function
     Public Function DrawPen(ByVal oggetto As String, ByVal Colore As System.Drawing.Color) As Boolean
         DrawPen = True
-        Dim objesso As RTMImage = InternalReflection.GetObjectContainer(oggetto)
-        If IsNothing(objesso) Then
+        Dim miaimage As RTMImage = InternalReflection.GetObjectContainer(oggetto)
+        If IsNothing(miaimage) Then
             DrawPen = False
             Exit Function
         End If
-        objesso.DrawPen = New Pen(Colore)
+        miaimage.DrawPen = New Pen(Colore)
     End Function
-    Public Sub DrawRoundedRectangle(ByVal objGraphics As System.Drawing.Graphics, ByVal m_intxAxis As Integer, ByVal m_intyAxis As Integer,
-ByVal m_intWidth As Integer, ByVal m_intHeight As Integer, ByVal m_diameter As Integer,
-ByVal m_color As Pen)
+    Public Sub DrawRoundedRectangle(ByVal objGraphics As System.Drawing.Graphics, ByVal x As Integer, ByVal y As Integer,
+ByVal width As Integer, ByVal height As Integer, ByVal diameter As Integer,
+ByVal pen As Pen)
 
         'Declare a rectangle whose upper left corner is (X, Y) and has width Width and height Height
         'This is the rectangle with an ellipsis at any given corner
-        Dim outerrec As RectangleF = New RectangleF(m_intxAxis, m_intyAxis, m_intWidth, m_intHeight)
+        Dim outerrec As RectangleF = New RectangleF(x, y, width, height)
 
         'Declare a rectangle, this rectangle is the one at the corner/beginning of an arc
-        Dim cornerrec As RectangleF = New RectangleF(outerrec.Location, New SizeF(m_diameter, m_diameter))
+        Dim cornerrec As RectangleF = New RectangleF(outerrec.Location, New SizeF(diameter, diameter))
 
         'Top left corner
-        objGraphics.DrawArc(m_color, cornerrec, 180, 90)
+        objGraphics.DrawArc(pen, cornerrec, 180, 90)
 
         'Draw Top
-        objGraphics.DrawLine(m_color, m_intxAxis + CInt(m_diameter / 2), m_intyAxis, (m_intxAxis + m_intWidth) - CInt(m_diameter / 2), m_intyAxis)
+        objGraphics.DrawLine(pen, x + CInt(diameter / 2), y, (x + width) - CInt(diameter / 2), y)
 
         'Top right corner
-        cornerrec.X = outerrec.Right - m_diameter
-        objGraphics.DrawArc(m_color, cornerrec, 270, 90)
+        cornerrec.X = outerrec.Right - diameter
+        objGraphics.DrawArc(pen, cornerrec, 270, 90)
 
         'Draw Right
-        objGraphics.DrawLine(m_color, (m_intxAxis + m_intWidth), m_intyAxis + CInt(m_diameter / 2), m_intxAxis + m_intWidth, (m_intyAxis + m_intHeight) - CInt(m_diameter / 2))
+        objGraphics.DrawLine(pen, (x + width), y + CInt(diameter / 2), x + width, (y + height) - CInt(diameter / 2))
 
         'Bottom right corner
-        cornerrec.Y = outerrec.Bottom - m_diameter
-        objGraphics.DrawArc(m_color, cornerrec, 0, 90)
+        cornerrec.Y = outerrec.Bottom - diameter
+        objGraphics.DrawArc(pen, cornerrec, 0, 90)
 
         'Draw Bottom
-        objGraphics.DrawLine(m_color, m_intxAxis + CInt(m_diameter / 2), (m_intyAxis + m_intHeight), (m_intxAxis + m_intWidth) - CInt(m_diameter / 2), m_intyAxis + m_intHeight)
+        objGraphics.DrawLine(pen, x + CInt(diameter / 2), (y + height), (x + width) - CInt(diameter / 2), y + height)
 
         'Bottom left corner
         cornerrec.X = outerrec.Left
-        objGraphics.DrawArc(m_color, cornerrec, 90, 90)
+        objGraphics.DrawArc(pen, cornerrec, 90, 90)
 
         'Draw Left
-        objGraphics.DrawLine(m_color, m_intxAxis, m_intyAxis + CInt(m_diameter / 2), m_intxAxis, (m_intyAxis + m_intHeight) - CInt(m_diameter / 2))
+        objGraphics.DrawLine(pen, x, y + CInt(diameter / 2), x, (y + height) - CInt(diameter / 2))
     End Sub
 
 #End Region
@@ -163,23 +163,23 @@ ByVal m_color As Pen)
             ' Only Tables(0) is read. A DBNull field counts as 0 and still counts toward the
             ' AVGOF divisor: values 10, null and 20 average to 30 / 3 = 10.
             For cont = 0 To objarray.tables(0).rows.count - 1
-                Dim fodd
+                Dim valore
                 Try
-                    fodd = CType(objarray, DataSet).Tables(0).Rows(cont)(nomecampo)
-                    If VarType(fodd) = vbNull Then fodd = 0
+                    valore = CType(objarray, DataSet).Tables(0).Rows(cont)(nomecampo)
+                    If VarType(valore) = vbNull Then valore = 0
                     Select Case UCase(operazione)
                         Case "SUMOF"
-                            ret += fodd
+                            ret += valore
                         Case "MINOF"
-                            If fodd < ret Or cont = 0 Then ret = fodd
+                            If valore < ret Or cont = 0 Then ret = valore
                         Case "MAXOF"
-                            If fodd > ret Or cont = 0 Then ret = fodd
+                            If valore > ret Or cont = 0 Then ret = valore
                         Case "AVGOF"
                             bb = 0
                             ' ee is set only here, so with no rows it stays 0 and the divisor
                             ' is 1, giving an average of 0 instead of a division by zero.
                             ee = CType(objarray, DataSet).Tables(0).Rows.Count - 1
-                            ret += fodd
+                            ret += valore
                     End Select
                 Catch ex As Exception
                 End Try
@@ -302,33 +302,33 @@ ByVal m_color As Pen)
     ''' TurnTicketStackerCompleted is called under the same rule, so the level must not change
     ''' between the wait and the completion, or the two will not pair.
     ''' </summary>
-    Public Sub RT_WaitForMyTurnTicketStacker(ByVal __from As Integer)
+    Public Sub RT_WaitForMyTurnTicketStacker(ByVal level As Integer)
         Select Case TicketLevel
             Case 1
-                If __from = 1 Then
+                If level = 1 Then
                     ConsColor(ConsoleColor.Red)
                     ConsWrite("Code critical Lock.", 0)
                     ConsColor(ConsoleColor.Gray)
                     WaitForMyTurnTicketStacker()
                 End If
             Case 2
-                If __from = 2 Then
+                If level = 2 Then
                     WaitForMyTurnTicketStacker()
                 End If
         End Select
     End Sub
 
-    Public Sub RT_TurnTicketStackerCompleted(ByVal __from As Integer)
+    Public Sub RT_TurnTicketStackerCompleted(ByVal level As Integer)
         Select Case TicketLevel
             Case 1
-                If __from = 1 Then
+                If level = 1 Then
                     ConsColor(ConsoleColor.Green)
                     ConsWrite("Code critical Unlock.", 0)
                     ConsColor(ConsoleColor.Gray)
                     TurnTicketStackerCompleted()
                 End If
             Case 2
-                If __from = 2 Then
+                If level = 2 Then
                     TurnTicketStackerCompleted()
                 End If
         End Select
@@ -436,12 +436,12 @@ ByVal m_color As Pen)
                     ' stays open.
                     ciseranogia = False ' O APRO
                 End If
-                Dim arrComm As SqlCommand
-                arrComm = dbase.CreateCommand
-                arrComm.CommandText = miaquery
-                arrComm.Connection = dbase
+                Dim mysqlc As SqlCommand
+                mysqlc = dbase.CreateCommand
+                mysqlc.CommandText = miaquery
+                mysqlc.Connection = dbase
 
-                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, arrComm, cont) > 0, True, False)
+                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, mysqlc, cont) > 0, True, False)
 
                 If Not ciseranogia Then
                     dbase.close()
@@ -457,12 +457,12 @@ ByVal m_color As Pen)
                     dbase.open()
                     ciseranogia = False ' O APRO
                 End If
-                Dim arrComm As System.Data.OleDb.OleDbCommand
-                arrComm = dbase.CreateCommand
-                arrComm.CommandText = miaquery
-                arrComm.Connection = dbase
+                Dim mysqlc As System.Data.OleDb.OleDbCommand
+                mysqlc = dbase.CreateCommand
+                mysqlc.CommandText = miaquery
+                mysqlc.Connection = dbase
 
-                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, arrComm, cont) > 0, True, False)
+                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, mysqlc, cont) > 0, True, False)
 
                 If Not ciseranogia Then
                     dbase.close()
@@ -478,12 +478,12 @@ ByVal m_color As Pen)
                     dbase.open()
                     ciseranogia = False ' O APRO
                 End If
-                Dim arrComm As System.Data.Odbc.OdbcCommand
-                arrComm = dbase.CreateCommand
-                arrComm.CommandText = miaquery
-                arrComm.Connection = dbase
+                Dim mysqlc As System.Data.Odbc.OdbcCommand
+                mysqlc = dbase.CreateCommand
+                mysqlc.CommandText = miaquery
+                mysqlc.Connection = dbase
 
-                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, arrComm, cont) > 0, True, False)
+                TableExists = IIf(InternalReflection.ExecuteScalar(dbname, mysqlc, cont) > 0, True, False)
 
                 If Not ciseranogia Then
                     dbase.close()

@@ -36,8 +36,7 @@ Partial Public Class ClsReflection
 
         ' The runtime type is the first |-separated field of the entry for the upper-cased
         ' database name. Any other value leaves querystr empty.
-        Dim cdtc = UCase(Split(CollDatabasesRutimeType(UCase(dbname)), "|")(0))
-        Select Case cdtc
+        Select Case UCase(Split(CollDatabasesRutimeType(UCase(dbname)), "|")(0))
             Case "MICROSOFT"
 
                 ' Only the table name is matched here, so same-named tables in every schema of the
@@ -142,8 +141,7 @@ Partial Public Class ClsReflection
         Dim lkeys As DataSet = Nothing
         Dim querystr As String = ""
 
-        Dim cdtc = UCase(Split(CollDatabasesRutimeType(UCase(dbname)), "|")(0))
-        Select Case cdtc
+        Select Case UCase(Split(CollDatabasesRutimeType(UCase(dbname)), "|")(0))
             Case "MICROSOFT"
 
                 ' Only this branch sorts by ordinal_position. The MySQL and PostgreSQL queries
@@ -273,14 +271,13 @@ Partial Public Class ClsReflection
         RunDll(GetRelativePath(nomedll), args, Nothing)
     End Sub
 
-    Public Function GestShared(ByVal shname As String, ByVal value As Object, ByVal ope_ration As String) As Object
+    Public Function GestShared(ByVal shname As String, ByVal value As Object, ByVal operation As String) As Object
 
         Dim retv = Nothing
         ' Names are upper-cased, so shared values ignore case: Total and TOTAL are the same entry.
         ' An operation other than the four below returns Nothing.
         shname = UCase(shname)
-        Dim ops = UCase(ope_ration)
-        Select Case ops
+        Select Case UCase(operation)
             Case "SET"
 
                 ' The existing entry is removed first so SET replaces the value under that name
@@ -536,19 +533,19 @@ Partial Public Class ClsReflection
         End If
 
         miaimage.WaitForDrawDispose()
-        Dim mystr As New ClsDrawLine
+        Dim myline As New ClsDrawLine
 
-        mystr.DrawPen = miaimage.DrawPen
-        mystr.X = X
-        mystr.Y = Y
-        mystr.X1 = X1
-        mystr.Y1 = Y1
+        myline.DrawPen = miaimage.DrawPen
+        myline.X = X
+        myline.Y = Y
+        myline.X1 = X1
+        myline.Y1 = Y1
 
         Dim mydraw As New ClsGenDraw
         mydraw.Name = oggetto
         mydraw.ObjectType = "LINE"
         mydraw.Order = 1
-        mydraw.ObjectClass = mystr
+        mydraw.ObjectClass = myline
         DrawObjectCount = DrawObjectCount + 1
         miaimage.CollDrawer.Add(mydraw, oggetto & ":" & DrawObjectCount)
 
@@ -570,20 +567,20 @@ Partial Public Class ClsReflection
         End If
 
         miaimage.WaitForDrawDispose()
-        Dim mystr As New ClsDrawEllipse
+        Dim myellipse As New ClsDrawEllipse
 
-        mystr.DrawPen = miaimage.DrawPen
-        mystr.DrawBrush = miaimage.DrawBrush
-        mystr.X = X
-        mystr.Y = Y
-        mystr.X1 = X1
-        mystr.Y1 = Y1
-        mystr.Fill = Fill
+        myellipse.DrawPen = miaimage.DrawPen
+        myellipse.DrawBrush = miaimage.DrawBrush
+        myellipse.X = X
+        myellipse.Y = Y
+        myellipse.X1 = X1
+        myellipse.Y1 = Y1
+        myellipse.Fill = Fill
         Dim mydraw As New ClsGenDraw
         mydraw.Name = oggetto
         mydraw.ObjectType = "ELLIPSE"
         mydraw.Order = 1
-        mydraw.ObjectClass = mystr
+        mydraw.ObjectClass = myellipse
         DrawObjectCount = DrawObjectCount + 1
         miaimage.CollDrawer.Add(mydraw, oggetto & ":" & DrawObjectCount)
 
@@ -604,20 +601,20 @@ Partial Public Class ClsReflection
         End If
 
         miaimage.WaitForDrawDispose()
-        Dim mystr As New ClsDrawRectangle
+        Dim myrectangle As New ClsDrawRectangle
 
-        mystr.DrawPen = miaimage.DrawPen
-        mystr.DrawBrush = miaimage.DrawBrush
-        mystr.X = X
-        mystr.Y = Y
-        mystr.X1 = X1
-        mystr.Y1 = Y1
-        mystr.Fill = Fill
+        myrectangle.DrawPen = miaimage.DrawPen
+        myrectangle.DrawBrush = miaimage.DrawBrush
+        myrectangle.X = X
+        myrectangle.Y = Y
+        myrectangle.X1 = X1
+        myrectangle.Y1 = Y1
+        myrectangle.Fill = Fill
         Dim mydraw As New ClsGenDraw
         mydraw.Name = oggetto
         mydraw.ObjectType = "RECTANGLE"
         mydraw.Order = 1
-        mydraw.ObjectClass = mystr
+        mydraw.ObjectClass = myrectangle
         DrawObjectCount = DrawObjectCount + 1
         miaimage.CollDrawer.Add(mydraw, oggetto & ":" & DrawObjectCount)
 
@@ -638,20 +635,20 @@ Partial Public Class ClsReflection
         End If
 
         miaimage.WaitForDrawDispose()
-        Dim mystr As New ClsDrawImage
+        Dim mypicture As New ClsDrawImage
 
         ' The file is loaded when the item is queued, not when it is drawn.
-        mystr.Image = LoadImage(Filename)
-        mystr.X = X
-        mystr.Y = Y
-        mystr.X1 = X1
-        mystr.Y1 = Y1
+        mypicture.Image = LoadImage(Filename)
+        mypicture.X = X
+        mypicture.Y = Y
+        mypicture.X1 = X1
+        mypicture.Y1 = Y1
 
         Dim mydraw As New ClsGenDraw
         mydraw.Name = oggetto
         mydraw.ObjectType = "IMAGE"
         mydraw.Order = 1
-        mydraw.ObjectClass = mystr
+        mydraw.ObjectClass = mypicture
         DrawObjectCount = DrawObjectCount + 1
         miaimage.CollDrawer.Add(mydraw, oggetto & ":" & DrawObjectCount)
 
