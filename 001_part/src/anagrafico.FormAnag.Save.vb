@@ -12,11 +12,11 @@ Partial Public Class _FormAnag3
             Return e
         End Get
         Set(ByVal Value)
-            Dim m1, m2 As Object
+            Dim sender, e As Object
             Dim fallito As Boolean = False
 
-            m1 = Value(0)
-            m2 = Value(1)
+            sender = Value(0)
+            e = Value(1)
 
             ' Ticket 1 is taken before validation and released at the end whether or not the form
             ' was valid. Ticket 2 is taken inside it and covers only the database write.

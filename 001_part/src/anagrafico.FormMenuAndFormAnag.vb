@@ -134,10 +134,10 @@ Partial Public Class anagrafico
                 Return Nothing
             End Get
             Set(ByVal Value)
-                Dim Codice As Object
-                Dim NOME As Object
-                Codice = Value(0)
-                NOME = Value(1)
+                Dim sender As Object
+                Dim e As Object
+                sender = Value(0)
+                e = Value(1)
                 ' Every wait on ticket 1 must be paired with its completion below, including when
                 ' a duplicate is found.
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
@@ -156,10 +156,10 @@ Partial Public Class anagrafico
                 Return Nothing
             End Get
             Set(ByVal Value)
-                Dim Codice As Object
-                Dim NOME As Object
-                Codice = Value(0)
-                NOME = Value(1)
+                Dim sender As Object
+                Dim e As Object
+                sender = Value(0)
+                e = Value(1)
                 Dim SQL_RESULT As Integer
                 Dim Connessione_Aperta As Boolean
                 Dim varComando As Object
@@ -221,10 +221,10 @@ Fine_ELIMINA:
                 Return Nothing
             End Get
             Set(ByVal Value)
-                Dim Codice As Object
-                Dim NOME As Object
-                Codice = Value(0)
-                NOME = Value(1)
+                Dim sender As Object
+                Dim e As Object
+                sender = Value(0)
+                e = Value(1)
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
                 cTabAnagrafica.Initialize()
                 ' The code field is re-enabled so a new code can be typed for the next record.

@@ -9,15 +9,15 @@ Partial Public Class anagrafico
 
         ''' <summary>
         ''' This event handler is exposed as a write-only property. Assigning an array runs the
-        ''' setter, with the window in element 0 and the control in element 1.
+        ''' setter, with the sender in element 0 and the event args in element 1.
         ''' </summary>
         Public Property CODICEMOV_LEAVE As Object
             Get
             End Get
             Set(value As Object)
-                Dim nWindow As Object, nControl As Object
-                nWindow = value(0)
-                nControl = value(1)
+                Dim sender As Object, e As Object
+                sender = value(0)
+                e = value(1)
 
                 ' Ticket 1 brackets the whole handler and ticket 2 the database work inside it.
                 ' They are released in reverse order, 2 before 1.
@@ -79,8 +79,8 @@ Partial Public Class anagrafico
             Get
             End Get
             Set(value As Object)
-                Dim nWindow As Object, e As Object
-                nWindow = value(0)
+                Dim sender As Object, e As Object
+                sender = value(0)
                 e = value(1)
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
@@ -102,9 +102,9 @@ Partial Public Class anagrafico
             Get
             End Get
             Set(value As Object)
-                Dim nWindow As Object, nControl As Object
-                nWindow = value(0)
-                nControl = value(1)
+                Dim sender As Object, e As Object
+                sender = value(0)
+                e = value(1)
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
 
@@ -154,9 +154,9 @@ Partial Public Class anagrafico
             Get
             End Get
             Set(value As Object)
-                Dim nWindow As Object, nControl As Object
-                nWindow = value(0)
-                nControl = value(1)
+                Dim sender As Object, e As Object
+                sender = value(0)
+                e = value(1)
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
                 cTabMovimenti.Initialize()

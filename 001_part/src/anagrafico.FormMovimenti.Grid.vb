@@ -6,8 +6,8 @@ Partial Public Class anagrafico
 		Public cTabMovimenti As Object
 
 		''' <summary>
-		''' This setter serves as the double-click handler. The value holds the old value at index 0
-		''' and the new one at index 1, and the getter always returns Nothing.
+		''' This setter serves as the double-click handler. The value holds the sender at index 0
+		''' and the event args at index 1, and the getter always returns Nothing.
 		''' </summary>
 		Public Property GRIGLIA_CELLDOUBLECLICK() As Object
 			Get
@@ -16,8 +16,8 @@ Partial Public Class anagrafico
 				Return _ReturnValue
 			End Get
 			Set(ByVal value As Object)
-				Dim oldValue = value(0)
-				Dim newValue = value(1)
+				Dim sender = value(0)
+				Dim e = value(1)
 				Dim Sub_ReturnCode As Integer
 				Dim WFMT_ReturnCode As Integer
 				Dim WFMT_ReturnCodeB As Integer

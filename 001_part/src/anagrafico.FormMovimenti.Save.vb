@@ -4,15 +4,15 @@ Partial Public Class anagrafico
         Inherits System.Windows.Forms.Form
 
         ''' <summary>
-        ''' Assigning to this property runs the save; the getter does nothing. The setter reads u(0)
-        ''' and u(1), so u needs at least two elements.
+        ''' Assigning to this property runs the save; the getter does nothing. The setter reads
+        ''' Value(0) and Value(1), so Value needs at least two elements.
         ''' </summary>
         Public Property BSALVA_CLICK()
             Get
             End Get
-            Set(ByVal u As Object)
-                Dim da_salvare_sempre As Object = u(0)
-                Dim da_salvare = u(1)
+            Set(ByVal Value As Object)
+                Dim sender As Object = Value(0)
+                Dim e = Value(1)
                 Dim salvataggio_fallito As Boolean = False
 
                 ' Ticket 1 covers the whole save and is released at the end, even when the form is

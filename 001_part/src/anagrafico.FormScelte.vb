@@ -49,9 +49,9 @@ Partial Public Class anagrafico
 		Public Property GRIGLIA_CELLDOUBLECLICK() As Object
 			Get
 			End Get
-			Set(ByVal GRIGLIA_CELLDOUBLECLICK_row As Object)
-				Dim table As Object = GRIGLIA_CELLDOUBLECLICK_row(0)
-				Dim colname As Object = GRIGLIA_CELLDOUBLECLICK_row(1)
+			Set(ByVal value As Object)
+				Dim sender As Object = value(0)
+				Dim e As Object = value(1)
 
 
 				' Ticket 1 covers the whole handler, and the ticket 2 queries run inside it.

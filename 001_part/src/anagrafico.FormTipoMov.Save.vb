@@ -20,14 +20,14 @@ Partial Public Class anagrafico
             End Get
 
             Set(ByVal Value As Object)
-                Dim MyRtStartTime, _Codice_Originale_of_updated_Elemet As Object
+                Dim sender, e As Object
                 Dim _OP_Result_Of_SQLOP_High As Integer
                 Dim _MyORAReadConnectionOpen As Boolean
                 Dim _MySqlCommand As Object
                 Dim _Salvataggio_Fallito As Boolean = False
 
-                MyRtStartTime = Value(0)
-                _Codice_Originale_of_updated_Elemet = Value(1)
+                sender = Value(0)
+                e = Value(1)
                 ' Ticket 1 covers the whole save. It is completed at the end even when the form is
                 ' invalid and nothing is written.
                 Call InternalReflection.RT_WaitForMyTurnTicketStacker(1)

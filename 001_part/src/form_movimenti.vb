@@ -46,19 +46,19 @@ Partial Public Class _FormMovimenti5
         AggiornaGriglia(7, 0)
     End Sub
     ''' <summary>
-    ''' This setter serves as the leave handler of the code field. Element 0 of value is the form.
+    ''' This setter serves as the leave handler of the code field. Element 0 of value is the sender.
     ''' </summary>
     Public Property CODICE_LEAVE()
         Get
 
         End Get
         Set(ByVal value)
-            Dim Frm As Object
-            Dim Riga As Object
+            Dim sender As Object
+            Dim e As Object
             Dim Risultato As Integer
 
-            Frm = value(0)
-            Riga = value(1)
+            sender = value(0)
+            e = value(1)
             InternalReflection.RT_WaitForMyTurnTicketStacker(1)
             Dim cTabAnagrafica As Globals_anagrafico.___1gTabAnagrafica
             ' A fresh record is made on every call. If no row matches, the code and name still get
@@ -70,17 +70,17 @@ Partial Public Class _FormMovimenti5
 
             Risultato = 0
 
-            Dim oldSQlstate As Boolean
+            Dim wasOpen As Boolean
             InternalReflection.SetSQLState(True)
 
             Try
-                oldSQlstate = True
+                wasOpen = True
                 If DBDEMO.State <> ConnectionState.Open Then
                     DBDEMO.Open()
-                    oldSQlstate = False
+                    wasOpen = False
                 End If
 
-                oldSQlstate = True
+                wasOpen = True
                 Dim Com As Object
                 Com = DBDEMO.CreateCommand
                 Com.CommandText = "Select * From TabAnagrafica where Codice= @Par1 "
@@ -99,7 +99,7 @@ Partial Public Class _FormMovimenti5
                     Risultato = DbMyTab.Tables(0).Rows.Count
                     InternalReflection.Let_Value_TableRow(cTabAnagrafica, DbMyTab.Tables(0), 0)
                 End If          'If DbMyTab.Tables(0).Rows.Count > 0 Then
-                If Not oldSQlstate Then
+                If Not wasOpen Then
                     DBDEMO.Close()
                 End If
             Catch Err As Exception
@@ -122,10 +122,10 @@ Partial Public Class _FormMovimenti5
 
         End Get
         Set(ByVal value)
-            Dim Frm As Object
+            Dim sender As Object
             Dim evt As Object
 
-            Frm = value(0)
+            sender = value(0)
             evt = value(1)
             InternalReflection.RT_WaitForMyTurnTicketStacker(1)
 

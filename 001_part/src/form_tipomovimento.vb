@@ -3,20 +3,20 @@ Partial Public Class _FormTipoMov4
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' This setter serves as the grid's double-click handler. Element 0 of value is the form and
-    ''' element 1 is the row.
+    ''' This setter serves as the grid's double-click handler. Element 0 of value is the sender and
+    ''' element 1 is the event args.
     ''' </summary>
     Public Property GRIGLIA_CELLDOUBLECLICK()
         Get
 
         End Get
         Set(ByVal value)
-            Dim Frm As Object
-            Dim Riga As Object
+            Dim sender As Object
+            Dim e As Object
             Dim Risultato As Integer
 
-            Frm = value(0)
-            Riga = value(1)
+            sender = value(0)
+            e = value(1)
             ' Ticket 1 covers the whole handler and is released at the end. Ticket 2 covers only
             ' the database query.
             InternalReflection.RT_WaitForMyTurnTicketStacker(1)
@@ -32,17 +32,17 @@ Partial Public Class _FormTipoMov4
 
                 Risultato = 0
 
-                Dim oldSQlstate As Boolean
+                Dim wasOpen As Boolean
                 InternalReflection.SetSQLState(True)
 
                 Try
-                    oldSQlstate = True
+                    wasOpen = True
                     If DBDEMO.State <> ConnectionState.Open Then
                         DBDEMO.Open()
-                        oldSQlstate = False
+                        wasOpen = False
                     End If
 
-                    oldSQlstate = True
+                    wasOpen = True
                     Dim Com As Object
                     Com = DBDEMO.CreateCommand
                     Com.CommandText = "Select * From TabTipoMovimenti where CodiceMov= @Par1 "
@@ -64,7 +64,7 @@ Partial Public Class _FormTipoMov4
                         Risultato = DbMyTab.Tables(0).Rows.Count
                         InternalReflection.Let_Value_TableRow(cTabTipoMovimenti, DbMyTab.Tables(0), 0)
                     End If          'If DbMyTab.Tables(0).Rows.Count > 0 Then
-                    If Not oldSQlstate Then
+                    If Not wasOpen Then
                         DBDEMO.Close()
                     End If
                 Catch Err As Exception
