@@ -81,14 +81,14 @@ Partial Public Class anagrafico
 						InternalReflection.SetSQLState(True)
 
 						Try
-							Dim HH0000 As Boolean = True
+							Dim wasOpen As Boolean = True
 							If DBDEMO.State <> ConnectionState.Open Then
 								DBDEMO.Open()
-								HH0000 = False
+								wasOpen = False
 							End If
 
 							'=============================================================================
-							Dim HH1451 As Boolean = True
+							Dim keepOpen As Boolean = True
 							cmd1 = DBDEMO.CreateCommand
 							cmd1.CommandText = "Select *, Cognome+ ' '+ Nome as DesAnagrafico From TabAnagrafica Where Codice= @Par1 "
 							cmd1.Connection = DBDEMO
@@ -100,12 +100,11 @@ Partial Public Class anagrafico
 							InternalReflection.AddParameter(cmd1, "@Par1", InternalReflection.GetObjectContainer("FormScelte.griglia").Get_SelectedItem("Codice"), "Microsoft")
 							InternalReflection.Setinaddparameter(False)
 
-							Dim chiamante21 As New DataSet()
+							Dim rsTabAnagrafica As New DataSet()
 
-							RowsAffected = InternalReflection.ExecuteQuery("DBDEMO", cmd1, chiamante21)
+							RowsAffected = InternalReflection.ExecuteQuery("DBDEMO", cmd1, rsTabAnagrafica)
 
 
-							Dim rsTabAnagrafica As DataSet = chiamante21
 							RowsAffected = 0
 
 							passedRowsAffected = 0
@@ -118,20 +117,19 @@ Partial Public Class anagrafico
 								InternalReflection.Let_Value_TableRow(rec1, rsTabAnagrafica.Tables(0), 0)
 							End If
 
-							If HH1451 = False Then DBDEMO.Close()
+							If keepOpen = False Then DBDEMO.Close()
 							'============================================================================
 
 							'=================================================
 
 
-						Catch chiamante20 As Exception   'errore trappola
+						Catch ex As Exception   'errore trappola
 
-							Dim ee As Exception = chiamante20
 
 							' The error is shown and then swallowed, so execution goes on to the
 							' state reset and ticket release below. The caller still gets an empty
 							' record.
-							MsgBox(ee.Message.ToString)
+							MsgBox(ex.Message.ToString)
 						End Try
 
 						' This runs on both success and error, because the Catch above does not
@@ -159,14 +157,14 @@ Partial Public Class anagrafico
 						InternalReflection.SetSQLState(True)
 
 						Try
-							Dim HH0000 As Boolean = True
+							Dim wasOpen As Boolean = True
 							If DBDEMO.State <> ConnectionState.Open Then
 								DBDEMO.Open()
-								HH0000 = False
+								wasOpen = False
 							End If
 
 							'=============================================================================
-							Dim HH2283 As Boolean = True
+							Dim keepOpen As Boolean = True
 							cmd1 = DBDEMO.CreateCommand
 							cmd1.CommandText = "Select * From TabTipoMovimenti Where CodiceMov= @Par1 "
 							cmd1.Connection = DBDEMO
@@ -178,12 +176,11 @@ Partial Public Class anagrafico
 							InternalReflection.AddParameter(cmd1, "@Par1", InternalReflection.GetObjectContainer("FormScelte.griglia").Get_SelectedItem("CodiceMov"), "Microsoft")
 							InternalReflection.Setinaddparameter(False)
 
-							Dim chiamante22 As New DataSet()
+							Dim rsTabTipoMovimenti As New DataSet()
 
-							RowsAffected = InternalReflection.ExecuteQuery("DBDEMO", cmd1, chiamante22)
+							RowsAffected = InternalReflection.ExecuteQuery("DBDEMO", cmd1, rsTabTipoMovimenti)
 
 
-							Dim rsTabTipoMovimenti As DataSet = chiamante22
 							RowsAffected = 0
 
 							passedRowsAffected = 0
@@ -194,17 +191,16 @@ Partial Public Class anagrafico
 								InternalReflection.Let_Value_TableRow(rec1, rsTabTipoMovimenti.Tables(0), 0)
 							End If
 
-							If HH2283 = False Then DBDEMO.Close()
+							If keepOpen = False Then DBDEMO.Close()
 							'============================================================================
 
 							'=================================================
 
 
-						Catch chiamante20 As Exception   'errore trappola
+						Catch ex As Exception   'errore trappola
 
-							Dim ee As Exception = chiamante20
 
-							MsgBox(ee.Message.ToString)
+							MsgBox(ex.Message.ToString)
 						End Try
 
 						InternalReflection.SetSQLState(False)
