@@ -16,7 +16,6 @@ Partial Public Class anagrafico
                 Dim ds As System.Data.DataSet
                 Dim bConnOpen As Boolean
                 Dim cmd
-                Dim ex As System.Exception
                 sender = value(0)
                 e = value(1)
                 ' Every path reaches RT_TurnTicketStackerCompleted(1) at the end, so ticket 1 is
@@ -62,8 +61,7 @@ Partial Public Class anagrafico
                         If Not bConnOpen Then
                             DBDEMO.Close()
                         End If
-                    Catch exc As System.Exception
-                        ex = exc
+                    Catch ex As System.Exception
                         ' A failure is only shown to the user. SQL state and ticket 2 are still
                         ' reset after the Try.
                         MsgBox(ex.Message.ToString())
@@ -154,7 +152,6 @@ Partial Public Class anagrafico
                 Dim nRecords As Integer
                 Dim bConnOpen As Boolean
                 Dim cmd
-                Dim ex As System.Exception
                 sender = value(0)
                 e = value(1)
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
@@ -179,12 +176,11 @@ Partial Public Class anagrafico
                             InternalReflection.Setinaddparameter(True)
                             InternalReflection.AddParameter(cmd, "@Par1", cTabTipoMovimenti.CodiceMov, "Microsoft")
                             InternalReflection.Setinaddparameter(False)
-                            nRecords = CInt(InternalReflection.ExecuteNonQuery("DBDEMO", cmd))
+                            nRecords = InternalReflection.ExecuteNonQuery("DBDEMO", cmd)
                             If Not bConnOpen Then
                                 DBDEMO.Close()
                             End If
-                        Catch exc As System.Exception
-                            ex = exc
+                        Catch ex As System.Exception
                             MsgBox(ex.Message.ToString())
                         End Try
                         InternalReflection.SetSQLState(False)
