@@ -27,8 +27,8 @@ Partial Public Class anagrafico
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                 InternalReflection.AutoCloseNewSql("DBDEMO")
-                Dim nswDB As Integer
-                nswDB = 0
+                Dim nRecords As Integer
+                nRecords = 0
                 InternalReflection.SetSQLState(True)
                 Try
                     Dim cn As Boolean, loCmdOpenDB As Object
@@ -48,11 +48,11 @@ Partial Public Class anagrafico
 
                     Globals_anagrafico.RowsAffected = InternalReflection.ExecuteQuery("DBDEMO", loCmdOpenDB, dData)
                     Globals_anagrafico.RowsAffected = 0
-                    nswDB = 0
+                    nRecords = 0
 
                     If dData.Tables(0).Rows.Count > 0 Then
                         Globals_anagrafico.RowsAffected = dData.Tables(0).Rows.Count
-                        nswDB = dData.Tables(0).Rows.Count
+                        nRecords = dData.Tables(0).Rows.Count
                         ' Only the first row is loaded. Any further rows with the same code are
                         ' ignored.
                         InternalReflection.Let_Value_TableRow(rTabTipoMovimenti, dData.Tables(0), 0)
@@ -114,8 +114,8 @@ Partial Public Class anagrafico
                     If InternalReflection.Confirm("Confermi eliminazione") Then
                         InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                         InternalReflection.AutoCloseNewSql("DBDEMO")
-                        Dim nswDB As Integer
-                        nswDB = 0
+                        Dim nRecords As Integer
+                        nRecords = 0
                         InternalReflection.SetSQLState(True)
                         Try
                             Dim cn As Boolean, loCmdOpenDB As Object
@@ -128,7 +128,7 @@ Partial Public Class anagrafico
                             InternalReflection.Setinaddparameter(True)
                             InternalReflection.AddParameter(loCmdOpenDB, "@Par1", cTabMovimenti.Progressivo, "Microsoft")
                             InternalReflection.Setinaddparameter(False)
-                            nswDB = InternalReflection.ExecuteNonQuery("DBDEMO", loCmdOpenDB)
+                            nRecords = InternalReflection.ExecuteNonQuery("DBDEMO", loCmdOpenDB)
                             If cn = False Then DBDEMO.Close()
 
                         Catch ex As Exception

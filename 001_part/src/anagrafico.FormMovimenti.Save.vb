@@ -38,7 +38,7 @@ Partial Public Class anagrafico
                         InternalReflection.RT_WaitForMyTurnTicketStacker(2)
 
                         InternalReflection.AutoCloseNewSql("DBDEMO")
-                        Dim IsSQLOpenedHere As Integer = 0
+                        Dim nRecords As Integer = 0
                         InternalReflection.SetSQLState(True)
                         Try
                             Dim IsOpen As Boolean = True
@@ -60,7 +60,7 @@ Partial Public Class anagrafico
 
 
                             InternalReflection.Setinaddparameter(False)
-                            IsSQLOpenedHere = InternalReflection.ExecuteNonQuery("DBDEMO", DbComm)
+                            nRecords = InternalReflection.ExecuteNonQuery("DBDEMO", DbComm)
 
                             If IsOpen = False Then DBDEMO.Close()
 
@@ -82,7 +82,7 @@ Partial Public Class anagrafico
                         InternalReflection.RT_WaitForMyTurnTicketStacker(2)
 
                         InternalReflection.AutoCloseNewSql("DBDEMO")
-                        Dim IsSQLOpenedHere As Integer = 0
+                        Dim nRecords As Integer = 0
                         InternalReflection.SetSQLState(True)
                         Try
                             Dim IsOpen As Boolean = True
@@ -104,7 +104,7 @@ Partial Public Class anagrafico
                             InternalReflection.AddParameter(DbComm, "@Par7", cTabMovimenti.Progressivo, "Microsoft")
 
                             InternalReflection.Setinaddparameter(False)
-                            IsSQLOpenedHere = InternalReflection.ExecuteNonQuery("DBDEMO", DbComm)
+                            nRecords = InternalReflection.ExecuteNonQuery("DBDEMO", DbComm)
 
                             If IsOpen = False Then DBDEMO.Close()
 

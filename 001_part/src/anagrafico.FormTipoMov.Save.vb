@@ -22,7 +22,7 @@ Partial Public Class anagrafico
             Set(ByVal Value As Object)
                 Dim sender, e As Object
                 Dim _OP_Result_Of_SQLOP_High As Integer
-                Dim _MyORAReadConnectionOpen As Boolean
+                Dim _MyConnectionWasOpen As Boolean
                 Dim _MySqlCommand As Object
                 Dim _Salvataggio_Fallito As Boolean = False
 
@@ -47,14 +47,14 @@ Partial Public Class anagrafico
                         Try
 
 
-                            _MyORAReadConnectionOpen = True
+                            _MyConnectionWasOpen = True
                             If DBDEMO.State <> ConnectionState.Open Then
                                 Call DBDEMO.Open()
-                                _MyORAReadConnectionOpen = False
+                                _MyConnectionWasOpen = False
                             End If
 
 
-                            _MyORAReadConnectionOpen = True
+                            _MyConnectionWasOpen = True
 
                             _MySqlCommand = DBDEMO.CreateCommand
 
@@ -71,7 +71,7 @@ Partial Public Class anagrafico
 
                             Call InternalReflection.Setinaddparameter(False)
                             _OP_Result_Of_SQLOP_High = InternalReflection.ExecuteNonQuery("DBDEMO", _MySqlCommand)
-                            If Not _MyORAReadConnectionOpen Then Call DBDEMO.Close()
+                            If Not _MyConnectionWasOpen Then Call DBDEMO.Close()
 
                         Catch ex As Exception
 
@@ -97,14 +97,14 @@ Partial Public Class anagrafico
                         Try
 
 
-                            _MyORAReadConnectionOpen = True
+                            _MyConnectionWasOpen = True
                             If DBDEMO.State <> ConnectionState.Open Then
                                 Call DBDEMO.Open()
-                                _MyORAReadConnectionOpen = False
+                                _MyConnectionWasOpen = False
                             End If
 
 
-                            _MyORAReadConnectionOpen = True
+                            _MyConnectionWasOpen = True
 
                             _MySqlCommand = DBDEMO.CreateCommand
 
@@ -127,7 +127,7 @@ Partial Public Class anagrafico
 
                             Call InternalReflection.Setinaddparameter(False)
                             _OP_Result_Of_SQLOP_High = InternalReflection.ExecuteNonQuery("DBDEMO", _MySqlCommand)
-                            If Not _MyORAReadConnectionOpen Then Call DBDEMO.Close()
+                            If Not _MyConnectionWasOpen Then Call DBDEMO.Close()
 
                         Catch ex As Exception
 

@@ -71,12 +71,12 @@ Partial Public Class anagrafico
                 Dim QTiperSql0 As Object
                 InternalReflection.SetSQLState(True)
                 Try
-                    Dim OpenedInside0 As Boolean = True
+                    Dim wasOpen As Boolean = True
                     If DBDEMO.State <> ConnectionState.Open Then
                         DBDEMO.Open()
-                        OpenedInside0 = False
+                        wasOpen = False
                     End If
-                    OpenedInside0 = True
+                    wasOpen = True
                     QTiperSql0 = DBDEMO.CreateCommand
                     With QTiperSql0
                         ' The filter is matched against surname, a space, then given name, so a
@@ -90,7 +90,7 @@ Partial Public Class anagrafico
                     InternalReflection.Setinaddparameter(False)
                     QTiper0 = InternalReflection.ExecuteQuery("DBDEMO", QTiperSql0, QTiperDS0)
 
-                    If Not OpenedInside0 Then
+                    If Not wasOpen Then
                         DBDEMO.Close()
                     End If
 
@@ -113,12 +113,12 @@ Partial Public Class anagrafico
                 Dim QTiperSql1 As Object
                 InternalReflection.SetSQLState(True)
                 Try
-                    Dim OpenedInside0 As Boolean = True
+                    Dim wasOpen As Boolean = True
                     If DBDEMO.State <> ConnectionState.Open Then
                         DBDEMO.Open()
-                        OpenedInside0 = False
+                        wasOpen = False
                     End If
-                    OpenedInside0 = True
+                    wasOpen = True
                     QTiperSql1 = DBDEMO.CreateCommand
                     With QTiperSql1
                         .CommandText = "select CodiceMov, DesMovimento from TabTipoMovimenti where DesMovimento like @Par1  order by DesMovimento"
@@ -130,7 +130,7 @@ Partial Public Class anagrafico
                     InternalReflection.Setinaddparameter(False)
                     QTiper1 = InternalReflection.ExecuteQuery("DBDEMO", QTiperSql1, QTiperDS1)
 
-                    If Not OpenedInside0 Then
+                    If Not wasOpen Then
                         DBDEMO.Close()
                     End If
 
@@ -156,12 +156,12 @@ Partial Public Class anagrafico
         Dim QTiper As Integer = 0
         InternalReflection.SetSQLState(True)
         Try
-            Dim OpenedInside As Boolean = True
+            Dim wasOpen As Boolean = True
             If DBDEMO.State <> ConnectionState.Open Then
                 DBDEMO.Open()
-                OpenedInside = False
+                wasOpen = False
             End If
-            OpenedInside = True
+            wasOpen = True
             Dim QSqlTiper As Object
             QSqlTiper = DBDEMO.CreateCommand
             With QSqlTiper
@@ -176,7 +176,7 @@ Partial Public Class anagrafico
             InternalReflection.Setinaddparameter(False)
             __SqlOperator1 = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DBDEMO", QSqlTiper, QTiper))
 
-            If Not OpenedInside Then
+            If Not wasOpen Then
                 DBDEMO.Close()
             End If
         Catch ex As Exception
