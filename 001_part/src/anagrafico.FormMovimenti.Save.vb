@@ -68,7 +68,7 @@ Partial Public Class anagrafico
                         Catch ex As Exception
                             ' The error is shown, the movement is marked as not stored again and
                             ' the grid refresh and form clearing are skipped, so the input stays.
-                            MsgBox(ex.Message.ToString, 0 + 0, Nothing)
+                            MsgBox(ex.Message.ToString, MsgBoxStyle.OkOnly, Nothing)
                             cTabMovimenti.Progressivo = 0
                             salvataggio_fallito = True
                         End Try
@@ -110,7 +110,7 @@ Partial Public Class anagrafico
 
 
                         Catch ex As Exception
-                            MsgBox(ex.Message.ToString, 0 + 0, Nothing)
+                            MsgBox(ex.Message.ToString, MsgBoxStyle.OkOnly, Nothing)
                             salvataggio_fallito = True
                         End Try
 
