@@ -66,9 +66,9 @@ Partial Public Class anagrafico
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                 InternalReflection.AutoCloseNewSql("DBDEMO")
-                Dim QTiper0 As Integer = 0
-                Dim QTiperDS0 As New DataSet
-                Dim QTiperSql0 As Object
+                Dim nRecords0 As Integer = 0
+                Dim ds0 As New DataSet
+                Dim cmd0 As Object
                 InternalReflection.SetSQLState(True)
                 Try
                     Dim wasOpen As Boolean = True
@@ -77,8 +77,8 @@ Partial Public Class anagrafico
                         wasOpen = False
                     End If
                     wasOpen = True
-                    QTiperSql0 = DBDEMO.CreateCommand
-                    With QTiperSql0
+                    cmd0 = DBDEMO.CreateCommand
+                    With cmd0
                         ' The filter is matched against surname, a space, then given name, so a
                         ' pattern can span both parts across that single space.
                         .CommandText = "select Codice, Cognome+ ' '+ Nome as DesAnagrafico from TabAnagrafica where Cognome+ ' '+ Nome like @Par1  order by Cognome+ ' '+ Nome"
@@ -86,9 +86,9 @@ Partial Public Class anagrafico
                     End With
 
                     InternalReflection.Setinaddparameter(True)
-                    InternalReflection.AddParameter(QTiperSql0, "@Par1", Par1, "Microsoft")
+                    InternalReflection.AddParameter(cmd0, "@Par1", Par1, "Microsoft")
                     InternalReflection.Setinaddparameter(False)
-                    QTiper0 = InternalReflection.ExecuteQuery("DBDEMO", QTiperSql0, QTiperDS0)
+                    nRecords0 = InternalReflection.ExecuteQuery("DBDEMO", cmd0, ds0)
 
                     If Not wasOpen Then
                         DBDEMO.Close()
@@ -103,14 +103,14 @@ Partial Public Class anagrafico
                 ' throws. The grid is then refreshed with whatever the DataSet holds, which is
                 ' empty on failure.
                 InternalReflection.RT_TurnTicketStackerCompleted(2)
-                InternalReflection.GetObjectContainer("FormScelte.griglia").RefreshDataSource(QTiperDS0)
+                InternalReflection.GetObjectContainer("FormScelte.griglia").RefreshDataSource(ds0)
             Case "TipoMovimenti"
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                 InternalReflection.AutoCloseNewSql("DBDEMO")
-                Dim QTiper1 As Integer = 0
-                Dim QTiperDS1 As New DataSet
-                Dim QTiperSql1 As Object
+                Dim nRecords1 As Integer = 0
+                Dim ds1 As New DataSet
+                Dim cmd1 As Object
                 InternalReflection.SetSQLState(True)
                 Try
                     Dim wasOpen As Boolean = True
@@ -119,16 +119,16 @@ Partial Public Class anagrafico
                         wasOpen = False
                     End If
                     wasOpen = True
-                    QTiperSql1 = DBDEMO.CreateCommand
-                    With QTiperSql1
+                    cmd1 = DBDEMO.CreateCommand
+                    With cmd1
                         .CommandText = "select CodiceMov, DesMovimento from TabTipoMovimenti where DesMovimento like @Par1  order by DesMovimento"
                         .Connection = DBDEMO
                     End With
 
                     InternalReflection.Setinaddparameter(True)
-                    InternalReflection.AddParameter(QTiperSql1, "@Par1", Par1, "Microsoft")
+                    InternalReflection.AddParameter(cmd1, "@Par1", Par1, "Microsoft")
                     InternalReflection.Setinaddparameter(False)
-                    QTiper1 = InternalReflection.ExecuteQuery("DBDEMO", QTiperSql1, QTiperDS1)
+                    nRecords1 = InternalReflection.ExecuteQuery("DBDEMO", cmd1, ds1)
 
                     If Not wasOpen Then
                         DBDEMO.Close()
@@ -140,7 +140,7 @@ Partial Public Class anagrafico
                 End Try
                 InternalReflection.SetSQLState(False)
                 InternalReflection.RT_TurnTicketStackerCompleted(2)
-                InternalReflection.GetObjectContainer("FormScelte.griglia").RefreshDataSource(QTiperDS1)
+                InternalReflection.GetObjectContainer("FormScelte.griglia").RefreshDataSource(ds1)
         End Select
     End Sub
 
@@ -153,7 +153,7 @@ Partial Public Class anagrafico
 
         InternalReflection.RT_WaitForMyTurnTicketStacker(2)
         InternalReflection.AutoCloseNewSql("DBDEMO")
-        Dim QTiper As Integer = 0
+        Dim nRecords As Integer = 0
         InternalReflection.SetSQLState(True)
         Try
             Dim wasOpen As Boolean = True
@@ -162,9 +162,9 @@ Partial Public Class anagrafico
                 wasOpen = False
             End If
             wasOpen = True
-            Dim QSqlTiper As Object
-            QSqlTiper = DBDEMO.CreateCommand
-            With QSqlTiper
+            Dim cmd As Object
+            cmd = DBDEMO.CreateCommand
+            With cmd
                 .CommandText = __SqlInstr
                 .Connection = DBDEMO
             End With
@@ -172,9 +172,9 @@ Partial Public Class anagrafico
             InternalReflection.Setinaddparameter(True)
             ' Only ParamsValues(0) is bound, and always as @Par1, so the SQL text must use that
             ' name. An empty array throws here, and the default below is returned.
-            InternalReflection.AddParameter(QSqlTiper, "@Par1", ParamsValues(0), "Microsoft")
+            InternalReflection.AddParameter(cmd, "@Par1", ParamsValues(0), "Microsoft")
             InternalReflection.Setinaddparameter(False)
-            __SqlOperator1 = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DBDEMO", QSqlTiper, QTiper))
+            __SqlOperator1 = InternalReflection.Get_Value(InternalReflection.ExecuteScalar("DBDEMO", cmd, nRecords))
 
             If Not wasOpen Then
                 DBDEMO.Close()
