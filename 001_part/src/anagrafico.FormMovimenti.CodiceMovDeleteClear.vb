@@ -9,15 +9,15 @@ Partial Public Class anagrafico
 
         ''' <summary>
         ''' This event handler is exposed as a write-only property. Assigning an array runs the
-        ''' setter, with the window in element 0 and the control in element 1.
+        ''' setter, with the sender in element 0 and the event args in element 1.
         ''' </summary>
         Public Property CODICEMOV_LEAVE As Object
             Get
             End Get
             Set(value As Object)
-                Dim nWindow As Object, nControl As Object
-                nWindow = value(0)
-                nControl = value(1)
+                Dim sender As Object, e As Object
+                sender = value(0)
+                e = value(1)
 
                 ' Ticket 1 brackets the whole handler and ticket 2 the database work inside it.
                 ' They are released in reverse order, 2 before 1.
@@ -27,8 +27,8 @@ Partial Public Class anagrafico
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                 InternalReflection.AutoCloseNewSql("DBDEMO")
-                Dim nswDB As Integer
-                nswDB = 0
+                Dim nRecords As Integer
+                nRecords = 0
                 InternalReflection.SetSQLState(True)
                 Try
                     Dim cn As Boolean, loCmdOpenDB As Object
@@ -48,11 +48,11 @@ Partial Public Class anagrafico
 
                     Globals_anagrafico.RowsAffected = InternalReflection.ExecuteQuery("DBDEMO", loCmdOpenDB, dData)
                     Globals_anagrafico.RowsAffected = 0
-                    nswDB = 0
+                    nRecords = 0
 
                     If dData.Tables(0).Rows.Count > 0 Then
                         Globals_anagrafico.RowsAffected = dData.Tables(0).Rows.Count
-                        nswDB = dData.Tables(0).Rows.Count
+                        nRecords = dData.Tables(0).Rows.Count
                         ' Only the first row is loaded. Any further rows with the same code are
                         ' ignored.
                         InternalReflection.Let_Value_TableRow(rTabTipoMovimenti, dData.Tables(0), 0)
@@ -79,8 +79,8 @@ Partial Public Class anagrafico
             Get
             End Get
             Set(value As Object)
-                Dim nWindow As Object, e As Object
-                nWindow = value(0)
+                Dim sender As Object, e As Object
+                sender = value(0)
                 e = value(1)
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
@@ -102,9 +102,9 @@ Partial Public Class anagrafico
             Get
             End Get
             Set(value As Object)
-                Dim nWindow As Object, nControl As Object
-                nWindow = value(0)
-                nControl = value(1)
+                Dim sender As Object, e As Object
+                sender = value(0)
+                e = value(1)
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
 
@@ -114,8 +114,8 @@ Partial Public Class anagrafico
                     If InternalReflection.Confirm("Confermi eliminazione") Then
                         InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                         InternalReflection.AutoCloseNewSql("DBDEMO")
-                        Dim nswDB As Integer
-                        nswDB = 0
+                        Dim nRecords As Integer
+                        nRecords = 0
                         InternalReflection.SetSQLState(True)
                         Try
                             Dim cn As Boolean, loCmdOpenDB As Object
@@ -128,7 +128,7 @@ Partial Public Class anagrafico
                             InternalReflection.Setinaddparameter(True)
                             InternalReflection.AddParameter(loCmdOpenDB, "@Par1", cTabMovimenti.Progressivo, "Microsoft")
                             InternalReflection.Setinaddparameter(False)
-                            nswDB = InternalReflection.ExecuteNonQuery("DBDEMO", loCmdOpenDB)
+                            nRecords = InternalReflection.ExecuteNonQuery("DBDEMO", loCmdOpenDB)
                             If cn = False Then DBDEMO.Close()
 
                         Catch ex As Exception
@@ -154,9 +154,9 @@ Partial Public Class anagrafico
             Get
             End Get
             Set(value As Object)
-                Dim nWindow As Object, nControl As Object
-                nWindow = value(0)
-                nControl = value(1)
+                Dim sender As Object, e As Object
+                sender = value(0)
+                e = value(1)
 
                 InternalReflection.RT_WaitForMyTurnTicketStacker(1)
                 cTabMovimenti.Initialize()

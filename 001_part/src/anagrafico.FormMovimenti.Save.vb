@@ -4,15 +4,15 @@ Partial Public Class anagrafico
         Inherits System.Windows.Forms.Form
 
         ''' <summary>
-        ''' Assigning to this property runs the save; the getter does nothing. The setter reads u(0)
-        ''' and u(1), so u needs at least two elements.
+        ''' Assigning to this property runs the save; the getter does nothing. The setter reads
+        ''' Value(0) and Value(1), so Value needs at least two elements.
         ''' </summary>
         Public Property BSALVA_CLICK()
             Get
             End Get
-            Set(ByVal u As Object)
-                Dim da_salvare_sempre As Object = u(0)
-                Dim da_salvare = u(1)
+            Set(ByVal Value As Object)
+                Dim sender As Object = Value(0)
+                Dim e = Value(1)
                 Dim salvataggio_fallito As Boolean = False
 
                 ' Ticket 1 covers the whole save and is released at the end, even when the form is
@@ -38,7 +38,7 @@ Partial Public Class anagrafico
                         InternalReflection.RT_WaitForMyTurnTicketStacker(2)
 
                         InternalReflection.AutoCloseNewSql("DBDEMO")
-                        Dim IsSQLOpenedHere As Integer = 0
+                        Dim nRecords As Integer = 0
                         InternalReflection.SetSQLState(True)
                         Try
                             Dim IsOpen As Boolean = True
@@ -60,7 +60,7 @@ Partial Public Class anagrafico
 
 
                             InternalReflection.Setinaddparameter(False)
-                            IsSQLOpenedHere = InternalReflection.ExecuteNonQuery("DBDEMO", DbComm)
+                            nRecords = InternalReflection.ExecuteNonQuery("DBDEMO", DbComm)
 
                             If IsOpen = False Then DBDEMO.Close()
 
@@ -68,7 +68,7 @@ Partial Public Class anagrafico
                         Catch ex As Exception
                             ' The error is shown, the movement is marked as not stored again and
                             ' the grid refresh and form clearing are skipped, so the input stays.
-                            MsgBox(ex.Message.ToString, 0 + 0, Nothing)
+                            MsgBox(ex.Message.ToString, MsgBoxStyle.OkOnly, Nothing)
                             cTabMovimenti.Progressivo = 0
                             salvataggio_fallito = True
                         End Try
@@ -82,7 +82,7 @@ Partial Public Class anagrafico
                         InternalReflection.RT_WaitForMyTurnTicketStacker(2)
 
                         InternalReflection.AutoCloseNewSql("DBDEMO")
-                        Dim IsSQLOpenedHere As Integer = 0
+                        Dim nRecords As Integer = 0
                         InternalReflection.SetSQLState(True)
                         Try
                             Dim IsOpen As Boolean = True
@@ -104,13 +104,13 @@ Partial Public Class anagrafico
                             InternalReflection.AddParameter(DbComm, "@Par7", cTabMovimenti.Progressivo, "Microsoft")
 
                             InternalReflection.Setinaddparameter(False)
-                            IsSQLOpenedHere = InternalReflection.ExecuteNonQuery("DBDEMO", DbComm)
+                            nRecords = InternalReflection.ExecuteNonQuery("DBDEMO", DbComm)
 
                             If IsOpen = False Then DBDEMO.Close()
 
 
                         Catch ex As Exception
-                            MsgBox(ex.Message.ToString, 0 + 0, Nothing)
+                            MsgBox(ex.Message.ToString, MsgBoxStyle.OkOnly, Nothing)
                             salvataggio_fallito = True
                         End Try
 
