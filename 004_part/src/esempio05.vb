@@ -119,9 +119,9 @@ Public Class esempio05
                 If Len(Trim(MyStringReturn)) = 0 Then
 
                 Else
-                    Dim MyString As String() = Split(MyStringReturn, "|")
+                    Dim MyParts As String() = Split(MyStringReturn, "|")
                     ' For example, "a|b|c|d" registers ("B", "c", "d|a").
-                    InternalReflection.AddRemoveDatabase(UCase(MyString(1)), MyString(2), MyString(3) + "|" + MyString(0))
+                    InternalReflection.AddRemoveDatabase(UCase(MyParts(1)), MyParts(2), MyParts(3) + "|" + MyParts(0))
                 End If
             Next
 
