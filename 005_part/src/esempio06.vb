@@ -25,8 +25,8 @@ Public Property EntryMain() as Object
         For each _MyItem in InternalReflection.ReadDatabases("prova")
             if Len(trim(_MyItem))=0 then
             Else
-                Dim __databases() as String = Split(_MyItem,"|")
-                InternalReflection.AddRemoveDatabase(UCase(__databases(1)),__databases(2),__databases(3) & "|" & __databases(0))
+                Dim __parts() as String = Split(_MyItem,"|")
+                InternalReflection.AddRemoveDatabase(UCase(__parts(1)),__parts(2),__parts(3) & "|" & __parts(0))
 
             End if
         Next
