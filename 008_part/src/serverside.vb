@@ -66,26 +66,26 @@ Public Class serverside
                                 AlreadyOpen = False
                             End If
                             AlreadyOpen = True
-                            Dim GroupCommand = DB.CreateCommand()
-                            GroupCommand.CommandText = "insert into TabDocumenti( Titolo, PercorsoOriginale, IDUtente, DataUltimaMod, Annotazioni, IDAnagrafico, IDCategoria) values( @Par1 , @Par2 , @Par3 , @Par4 , @Par5 , @Par6 , @Par7 )"
-                            GroupCommand.Connection = DB
+                            Dim Command = DB.CreateCommand()
+                            Command.CommandText = "insert into TabDocumenti( Titolo, PercorsoOriginale, IDUtente, DataUltimaMod, Annotazioni, IDAnagrafico, IDCategoria) values( @Par1 , @Par2 , @Par3 , @Par4 , @Par5 , @Par6 , @Par7 )"
+                            Command.Connection = DB
 
                             ' AddParameter calls sit between Setinaddparameter True and False.
                             Call InternalReflection.Setinaddparameter(True)
 
                             ' @Par1 to @Par7 follow the column order of the insert, one job line
                             ' each.
-                            Call InternalReflection.AddParameter(GroupCommand, "@Par1", xData(1), "Microsoft")
-                            Call InternalReflection.AddParameter(GroupCommand, "@Par2", xData(2), "Microsoft")
-                            Call InternalReflection.AddParameter(GroupCommand, "@Par3", xData(3), "Microsoft")
-                            Call InternalReflection.AddParameter(GroupCommand, "@Par4", xData(4), "Microsoft")
-                            Call InternalReflection.AddParameter(GroupCommand, "@Par5", xData(5), "Microsoft")
-                            Call InternalReflection.AddParameter(GroupCommand, "@Par6", xData(6), "Microsoft")
-                            Call InternalReflection.AddParameter(GroupCommand, "@Par7", xData(7), "Microsoft")
+                            Call InternalReflection.AddParameter(Command, "@Par1", xData(1), "Microsoft")
+                            Call InternalReflection.AddParameter(Command, "@Par2", xData(2), "Microsoft")
+                            Call InternalReflection.AddParameter(Command, "@Par3", xData(3), "Microsoft")
+                            Call InternalReflection.AddParameter(Command, "@Par4", xData(4), "Microsoft")
+                            Call InternalReflection.AddParameter(Command, "@Par5", xData(5), "Microsoft")
+                            Call InternalReflection.AddParameter(Command, "@Par6", xData(6), "Microsoft")
+                            Call InternalReflection.AddParameter(Command, "@Par7", xData(7), "Microsoft")
 
                             Call InternalReflection.Setinaddparameter(False)
 
-                            RowsAffected = InternalReflection.ExecuteNonQuery("DB", GroupCommand)
+                            RowsAffected = InternalReflection.ExecuteNonQuery("DB", Command)
 
                             If Not AlreadyOpen Then DB.Close()
                         Catch e As Exception
@@ -127,11 +127,11 @@ Public Class serverside
                 Delete(FileName)
             Case "LOAD"
                 Console.WriteLine("Finding server location...")
-                Dim Ticket As New ___2TabDocumenti
-                Call Ticket.Initialize()
+                Dim Document As New ___2TabDocumenti
+                Call Document.Initialize()
 
                 ' Titolo is preset so the reply reads "Not Found: <id>" when no row matches.
-                Ticket.Titolo = "Not Found: " & xData(0)
+                Document.Titolo = "Not Found: " & xData(0)
 
                 Call InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                 If True Then
@@ -145,27 +145,27 @@ Public Class serverside
                             AlreadyOpen = False
                         End If
                         AlreadyOpen = True
-                        Dim GetTicketCommand = DB.CreateCommand()
-                        GetTicketCommand.CommandText = "Select * From TabDocumenti where ID= @Par1 "
-                        GetTicketCommand.Connection = DB
+                        Dim GetDocumentCommand = DB.CreateCommand()
+                        GetDocumentCommand.CommandText = "Select * From TabDocumenti where ID= @Par1 "
+                        GetDocumentCommand.Connection = DB
 
                         Call InternalReflection.Setinaddparameter(True)
 
                         ' Val("42") is 42, while Val("abc") is 0 and Val("12abc") is 12.
-                        Call InternalReflection.AddParameter(GetTicketCommand, "@Par1", Val(xData(0)), "Microsoft")
+                        Call InternalReflection.AddParameter(GetDocumentCommand, "@Par1", Val(xData(0)), "Microsoft")
 
                         Call InternalReflection.Setinaddparameter(False)
-                        Dim ControlTable As New DataSet()
+                        Dim QueryResult As New DataSet()
 
-                        RowsAffected = InternalReflection.ExecuteQuery("DB", GetTicketCommand, ControlTable)
+                        RowsAffected = InternalReflection.ExecuteQuery("DB", GetDocumentCommand, QueryResult)
 
                         RowsAffected = 0
                         iRowsAffected = 0
-                        ' Only the first row is loaded into Ticket.
-                        If ControlTable.Tables(0).Rows.Count > 0 Then
-                            RowsAffected = ControlTable.Tables(0).Rows.Count
-                            iRowsAffected = ControlTable.Tables(0).Rows.Count
-                            InternalReflection.Let_Value_TableRow(Ticket, ControlTable.Tables(0), 0)
+                        ' Only the first row is loaded into Document.
+                        If QueryResult.Tables(0).Rows.Count > 0 Then
+                            RowsAffected = QueryResult.Tables(0).Rows.Count
+                            iRowsAffected = QueryResult.Tables(0).Rows.Count
+                            InternalReflection.Let_Value_TableRow(Document, QueryResult.Tables(0), 0)
                         End If
 
                         If Not AlreadyOpen Then DB.Close()
@@ -181,18 +181,18 @@ Public Class serverside
 
                         ' Titolo comes from the table and becomes the output file name, so it is
                         ' checked against FileOut.
-                        If Not IsInsideFolder(RecINI.StorageFolder, RecINI.StorageFolder & "\" & Ticket.IDAnagrafico & "\" & Ticket.IDCategoria & "\" & Ticket.ID) OrElse _
-                           Not IsInsideFolder(RecINI.FileOut, RecINI.FileOut & "\" & Ticket.Titolo) Then
+                        If Not IsInsideFolder(RecINI.StorageFolder, RecINI.StorageFolder & "\" & Document.IDAnagrafico & "\" & Document.IDCategoria & "\" & Document.ID) OrElse _
+                           Not IsInsideFolder(RecINI.FileOut, RecINI.FileOut & "\" & Document.Titolo) Then
                             Throw New UnauthorizedAccessException("Path outside of its base folder: " & FileName)
                         End If
 
-                        Console.WriteLine(RecINI.StorageFolder & "\" & Ticket.IDAnagrafico & "\" & Ticket.IDCategoria & "\" & Ticket.ID & " -> " & RecINI.FileOut & "\" & Ticket.Titolo)
+                        Console.WriteLine(RecINI.StorageFolder & "\" & Document.IDAnagrafico & "\" & Document.IDCategoria & "\" & Document.ID & " -> " & RecINI.FileOut & "\" & Document.Titolo)
 
-                        System.IO.File.Copy(RecINI.StorageFolder & "\" & Ticket.IDAnagrafico & "\" & Ticket.IDCategoria & "\" & Ticket.ID, RecINI.FileOut & "\" & Ticket.Titolo, True)
+                        System.IO.File.Copy(RecINI.StorageFolder & "\" & Document.IDAnagrafico & "\" & Document.IDCategoria & "\" & Document.ID, RecINI.FileOut & "\" & Document.Titolo, True)
                     End If
                     ' The reply is written over the job file and renamed to .done, so the *.job
                     ' pattern no longer matches it and it is not processed twice.
-                    System.IO.File.WriteAllText(FileName, "LOADED" & vbCrLf & Ticket.Titolo)
+                    System.IO.File.WriteAllText(FileName, "LOADED" & vbCrLf & Document.Titolo)
                     '---- delete 
                     If System.IO.File.Exists(FileName & ".done") Then
                         System.IO.File.Delete(FileName & ".done")
@@ -202,10 +202,10 @@ Public Class serverside
 
             Case "DELETE"
 
-                Dim Ticket As New ___2TabDocumenti
-                Call Ticket.Initialize()
+                Dim Document As New ___2TabDocumenti
+                Call Document.Initialize()
 
-                Ticket.Titolo = "Not Found: " & xData(0)
+                Document.Titolo = "Not Found: " & xData(0)
 
                 Call InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                 If True Then
@@ -219,25 +219,25 @@ Public Class serverside
                             AlreadyOpen = False
                         End If
                         AlreadyOpen = True
-                        Dim GetTicketCommand = DB.CreateCommand()
-                        GetTicketCommand.CommandText = "Select * From TabDocumenti where ID= @Par1 "
-                        GetTicketCommand.Connection = DB
+                        Dim GetDocumentCommand = DB.CreateCommand()
+                        GetDocumentCommand.CommandText = "Select * From TabDocumenti where ID= @Par1 "
+                        GetDocumentCommand.Connection = DB
 
                         Call InternalReflection.Setinaddparameter(True)
 
-                        Call InternalReflection.AddParameter(GetTicketCommand, "@Par1", Val(xData(0)), "Microsoft")
+                        Call InternalReflection.AddParameter(GetDocumentCommand, "@Par1", Val(xData(0)), "Microsoft")
 
                         Call InternalReflection.Setinaddparameter(False)
-                        Dim ControlTable As New DataSet()
+                        Dim QueryResult As New DataSet()
 
-                        RowsAffected = InternalReflection.ExecuteQuery("DB", GetTicketCommand, ControlTable)
+                        RowsAffected = InternalReflection.ExecuteQuery("DB", GetDocumentCommand, QueryResult)
 
                         RowsAffected = 0
                         iRowsAffected = 0
-                        If ControlTable.Tables(0).Rows.Count > 0 Then
-                            RowsAffected = ControlTable.Tables(0).Rows.Count
-                            iRowsAffected = ControlTable.Tables(0).Rows.Count
-                            InternalReflection.Let_Value_TableRow(Ticket, ControlTable.Tables(0), 0)
+                        If QueryResult.Tables(0).Rows.Count > 0 Then
+                            RowsAffected = QueryResult.Tables(0).Rows.Count
+                            iRowsAffected = QueryResult.Tables(0).Rows.Count
+                            InternalReflection.Let_Value_TableRow(Document, QueryResult.Tables(0), 0)
                         End If
 
                         If Not AlreadyOpen Then DB.Close()
@@ -250,16 +250,16 @@ Public Class serverside
                     End Try
 
                     If iRowsAffected > 0 Then
-                        If Not IsInsideFolder(RecINI.StorageFolder, RecINI.StorageFolder & "\" & Ticket.IDAnagrafico & "\" & Ticket.IDCategoria & "\" & Ticket.ID) Then
+                        If Not IsInsideFolder(RecINI.StorageFolder, RecINI.StorageFolder & "\" & Document.IDAnagrafico & "\" & Document.IDCategoria & "\" & Document.ID) Then
                             Throw New UnauthorizedAccessException("Path outside of its base folder: " & FileName)
                         End If
 
-                        Console.WriteLine("Deleting: " & RecINI.StorageFolder & "\" & Ticket.IDAnagrafico & "\" & Ticket.ID)
+                        Console.WriteLine("Deleting: " & RecINI.StorageFolder & "\" & Document.IDAnagrafico & "\" & Document.ID)
 
                         ' The stored file is removed before its row. File.Delete does not throw
                         ' for a missing file, but it does throw if the owner or category folder is
                         ' missing.
-                        System.IO.File.Delete(RecINI.StorageFolder & "\" & Ticket.IDAnagrafico & "\" & Ticket.IDCategoria & "\" & Ticket.ID)
+                        System.IO.File.Delete(RecINI.StorageFolder & "\" & Document.IDAnagrafico & "\" & Document.IDCategoria & "\" & Document.ID)
                         '-- delete from db
                         Call InternalReflection.RT_WaitForMyTurnTicketStacker(2)
                         If True Then
@@ -273,17 +273,17 @@ Public Class serverside
                                     AlreadyOpen = False
                                 End If
                                 AlreadyOpen = True
-                                Dim GroupCommand = DB.CreateCommand()
-                                GroupCommand.CommandText = "delete from TabDocumenti where ID= @Par1 "
-                                GroupCommand.Connection = DB
+                                Dim Command = DB.CreateCommand()
+                                Command.CommandText = "delete from TabDocumenti where ID= @Par1 "
+                                Command.Connection = DB
 
                                 Call InternalReflection.Setinaddparameter(True)
 
-                                Call InternalReflection.AddParameter(GroupCommand, "@Par1", Val(xData(0)), "Microsoft")
+                                Call InternalReflection.AddParameter(Command, "@Par1", Val(xData(0)), "Microsoft")
 
                                 Call InternalReflection.Setinaddparameter(False)
 
-                                RowsAffected = InternalReflection.ExecuteNonQuery("DB", GroupCommand)
+                                RowsAffected = InternalReflection.ExecuteNonQuery("DB", Command)
 
                                 If Not AlreadyOpen Then DB.Close()
                             Catch e As Exception
@@ -296,7 +296,7 @@ Public Class serverside
                         End If
                     End If
 
-                    System.IO.File.WriteAllText(FileName, "DELETED" & vbCrLf & Ticket.Titolo)
+                    System.IO.File.WriteAllText(FileName, "DELETED" & vbCrLf & Document.Titolo)
                     '---- delete 
                     If System.IO.File.Exists(FileName & ".done") Then
                         System.IO.File.Delete(FileName & ".done")
@@ -329,17 +329,17 @@ Public Class serverside
                             AlreadyOpen = False
                         End If
                         AlreadyOpen = True
-                        Dim GroupCommand = DB.CreateCommand()
-                        GroupCommand.CommandText = "delete from TabDocumenti where IDAnagrafico= @Par1 "
-                        GroupCommand.Connection = DB
+                        Dim Command = DB.CreateCommand()
+                        Command.CommandText = "delete from TabDocumenti where IDAnagrafico= @Par1 "
+                        Command.Connection = DB
 
                         Call InternalReflection.Setinaddparameter(True)
 
-                        Call InternalReflection.AddParameter(GroupCommand, "@Par1", Val(xData(0)), "Microsoft")
+                        Call InternalReflection.AddParameter(Command, "@Par1", Val(xData(0)), "Microsoft")
 
                         Call InternalReflection.Setinaddparameter(False)
 
-                        RowsAffected = InternalReflection.ExecuteNonQuery("DB", GroupCommand)
+                        RowsAffected = InternalReflection.ExecuteNonQuery("DB", Command)
 
                         If Not AlreadyOpen Then DB.Close()
                     Catch e As Exception
@@ -415,13 +415,13 @@ Public Class serverside
             InDebug = sInDebug
 
             ' Each entry needs at least four "|" fields. Blank entries are skipped.
-            For Each GroupName In InternalReflection.ReadDatabases("prova")
+            For Each DatabaseEntry In InternalReflection.ReadDatabases("prova")
 
-                If Len(Trim(GroupName)) = 0 Then Continue For
+                If Len(Trim(DatabaseEntry)) = 0 Then Continue For
 
-                Dim sNames = Split(GroupName, "|")
+                Dim EntryParts = Split(DatabaseEntry, "|")
 
-                InternalReflection.AddRemoveDatabase(UCase(sNames(1)), sNames(2), sNames(3) & "|" & sNames(0))
+                InternalReflection.AddRemoveDatabase(UCase(EntryParts(1)), EntryParts(2), EntryParts(3) & "|" & EntryParts(0))
             Next
 
             DB = InternalReflection.GetIConnection("DB", InternalReflection.GetDbStringConnection("DB"))
@@ -491,16 +491,16 @@ Public Class serverside
             End If
             AlreadyOpen = True
 
-            Dim GroupCommand = DB.CreateCommand()
+            Dim Command = DB.CreateCommand()
 
-            GroupCommand.CommandText = __SqlInstr
-            GroupCommand.Connection = DB
+            Command.CommandText = __SqlInstr
+            Command.Connection = DB
 
             Call InternalReflection.Setinaddparameter(True)
             Call InternalReflection.Setinaddparameter(False)
 
             __ISqlOperator1 = InternalReflection.Get_Value( _
-               InternalReflection.ExecuteScalar("DB", GroupCommand, RowsAffected))
+               InternalReflection.ExecuteScalar("DB", Command, RowsAffected))
             If Not AlreadyOpen Then DB.Close()
         Finally
             Call InternalReflection.SetSQLState(False)
@@ -512,8 +512,7 @@ Public Class serverside
                 Case "INTEGER", "DECIMAL"
                     __ISqlOperator1 = 0
                 Case "DATE", "DATETIME"
-                    Dim d As New Date(1800, 1, 1)
-                    __ISqlOperator1 = d
+                    __ISqlOperator1 = New Date(1800, 1, 1)
                 Case "STRING"
                     __ISqlOperator1 = ""
                 Case "IMAGE"
@@ -578,9 +577,8 @@ Public Class serverside
 
         Public Function Status() As String
             If IStatus = "" Then Return "Unknown"
-            Dim stato As String = Split(IStatus, "|")(0)
 
-            Return stato
+            Return Split(IStatus, "|")(0)
         End Function
 
         ''' <summary>
@@ -714,9 +712,8 @@ Public Class serverside
 
         Public Function Status() As String
             If IStatus = "" Then Return "Unknown"
-            Dim stato As String = Split(IStatus, "|")(0)
 
-            Return stato
+            Return Split(IStatus, "|")(0)
         End Function
 
         Public Sub ResetPolling()
