@@ -228,7 +228,7 @@ Public Class ClsFormProcessor
         Public ObjectPath As String = ""
         Public ObjectAs As String = ""
 
-        Public For_mat As String = ""
+        Public Format As String = ""
         Public AutoRefreshText As Boolean = False
 
         Public NumbLimits As String = ""
@@ -572,7 +572,7 @@ Public Class ClsFormProcessor
                                         Fa.MaxLength = InternalReflection.Eval(Ps.GetNextUntilWord(";|&", " "))
 
                                     Case "FORMAT"
-                                        Fa.For_mat = InternalReflection.Eval(Ps.GetNextUntilWord(";|&", " "))
+                                        Fa.Format = InternalReflection.Eval(Ps.GetNextUntilWord(";|&", " "))
 
                                     ' LIMITS only sets NumbLimits and leaves the character set
                                     ' unchanged. Any word other than the keywords below is
@@ -1288,7 +1288,7 @@ Public Class ClsFormProcessor
                                 End If
                             End If
 
-                            BText.Defa_ult = Ctrl.Text
+                            BText.DefaultText = Ctrl.Text
 
                             If Not IsNothing(Ctrl.FontType) Then
                                 BText.TextBox1.Font = Ctrl.FontType
@@ -1669,11 +1669,11 @@ Public Class ClsFormProcessor
                                     FDgv.collCells.Add(Cell)
 
                                     If Cell.Casing = 1 Then
-                                        FDgv.U_pper.Add(UCase(Cell.Name), UCase(Cell.Name))
+                                        FDgv.Upper.Add(UCase(Cell.Name), UCase(Cell.Name))
                                     End If
 
                                     If Cell.Casing = 2 Then
-                                        FDgv.L_ower.Add(UCase(Cell.Name), UCase(Cell.Name))
+                                        FDgv.Lower.Add(UCase(Cell.Name), UCase(Cell.Name))
                                     End If
 
                                 End If

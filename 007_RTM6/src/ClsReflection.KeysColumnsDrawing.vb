@@ -282,27 +282,27 @@ Partial Public Class ClsReflection
 
                 ' The existing entry is removed first so SET replaces the value under that name
                 ' instead of adding a second one.
-                If Sha_red.Contains(shname) Then
-                    Sha_red.Remove(shname)
+                If SharedValues.Contains(shname) Then
+                    SharedValues.Remove(shname)
                 End If
-                Sha_red.Add(value, shname)
+                SharedValues.Add(value, shname)
                 retv = True
 
             Case "GET"
 
-                retv = Sha_red.Item(shname)
+                retv = SharedValues.Item(shname)
 
 
             Case "EXISTS"
 
-                retv = Sha_red.Contains(shname)
+                retv = SharedValues.Contains(shname)
 
             Case "REMOVE"
 
-                If Not Sha_red.Contains(shname) Then
+                If Not SharedValues.Contains(shname) Then
                     retv = False
                 Else
-                    Sha_red.Remove(shname)
+                    SharedValues.Remove(shname)
                     retv = True
                 End If
 

@@ -27,7 +27,7 @@ Public Module ModGlobals
     Public CollDatabasesRutime As New Collection
     Public CollDatabasesRutimeType As New Collection
     Public CollRules As New Collection
-    Public Sha_red As New Collection
+    Public SharedValues As New Collection
     Public colldbautoclose As New Collection
     Public collPaths As New Collection
     Public collBindingName As New Collection

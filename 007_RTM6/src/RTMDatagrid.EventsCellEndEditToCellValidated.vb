@@ -112,11 +112,11 @@ Partial Public Class RTMDatagrid
             ' Committing the edit first puts the typed text into the cell's Value, so the case
             ' change below works on what the user entered rather than on the old value.
             Me.DataGridView1.EndEdit()
-            ' Keys in U_pper and L_ower are the grid name, "§" and the column name, all in upper
+            ' Keys in Upper and Lower are the grid name, "§" and the column name, all in upper
             ' case, e.g. "DATAGRIDVIEW1§QTY". Contains checks keys, so entries must be added under
             ' such a key. Both collections must be set before the first cell is left, or this line
             ' throws.
-            If U_pper.Contains(UCase(Me.DataGridView1.Name & "§" & lastcell)) Then
+            If Upper.Contains(UCase(Me.DataGridView1.Name & "§" & lastcell)) Then
                 Me.DataGridView1.Rows(lastrow).Cells(lastcol).Value = UCase(Me.DataGridView1.Rows(lastrow).Cells(lastcol).Value)
                 ' Repainting at once shows the converted text before focus settles on the next
                 ' cell.
@@ -124,7 +124,7 @@ Partial Public Class RTMDatagrid
             End If
             ' When a column is listed in both collections, the lower-case step runs second and
             ' wins.
-            If L_ower.Contains(UCase(Me.DataGridView1.Name & "§" & lastcell)) Then
+            If Lower.Contains(UCase(Me.DataGridView1.Name & "§" & lastcell)) Then
                 Me.DataGridView1.Rows(lastrow).Cells(lastcol).Value = LCase(Me.DataGridView1.Rows(lastrow).Cells(lastcol).Value)
                 Me.DataGridView1.Refresh()
             End If

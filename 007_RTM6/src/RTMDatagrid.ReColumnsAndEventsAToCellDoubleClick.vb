@@ -75,7 +75,7 @@ Partial Public Class RTMDatagrid
                         ' A width of 0 or less keeps the current width.
                         If fld.Width > 0 Then column.Width = fld.Width
                         If fld.IsVisible = False Then column.Visible = False
-                        If (fld.For_mat <> "") Then SetColumnFormat(nn, fld.For_mat)
+                        If (fld.Format <> "") Then SetColumnFormat(nn, fld.Format)
                         If TypeOf (column) Is DataGridViewTextBoxColumn Then
                             ' Codes 1 and 3 align right. Every other code aligns left.
                             If fld.Contains = 1 Or fld.Contains = 3 Then

@@ -27,8 +27,8 @@ Partial Public Class RTMDatagrid
     Public CollFreezeIf As Collection = New Collection
     Public FreezeRow As Integer = -1
     Public FreezeRowFunct As String = ""
-    Public U_pper As Collection = New Collection
-    Public L_ower As Collection = New Collection
+    Public Upper As Collection = New Collection
+    Public Lower As Collection = New Collection
     Public MinimumHeight As Integer = 0
     Public AutoFocus As Boolean = True
 

@@ -33,7 +33,7 @@ Public Class RTMTextBox
     ''' <summary>
     ''' The TEXT of the definition: the text shown until a bound value replaces it.
     ''' </summary>
-    Public Defa_ult As String = ""
+    Public DefaultText As String = ""
     Public QbeAllowed As Boolean = False
     Public QbeField As String = ""
     Public Filter As String = ""
@@ -66,8 +66,8 @@ Public Class RTMTextBox
     Private Sub RTMTextBox_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
         MyParent = CObj(Me.ParentForm).MyParent
         InRefresh = True
-        TextBox1.Text = Defa_ult
-        CheckBox1.Text = Defa_ult
+        TextBox1.Text = DefaultText
+        CheckBox1.Text = DefaultText
         InRefresh = False
         RefreshField()
     End Sub
